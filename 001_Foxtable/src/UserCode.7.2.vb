@@ -1,0 +1,4 @@
+Partial Public Module UserCode
+
+
+End Module
