@@ -1,8 +1,8 @@
 Option Compare Text
 
-Partial Public Class UserCode
+Partial Public Module UserCode
 
-    Public Shared Sub A3bisDJpDV2FEBc2q(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub A3bisDJpDV2FEBc2q(ByVal e As Foxtable.ControlEventArgs)
         Dim btn As Foxtable.WinForm.Button
         Dim lbl As Foxtable.WinForm.Label = e.Form.Controls("记账情况")
         btn = e.Form.Controls("btn_记账")
@@ -20,14 +20,14 @@ Partial Public Class UserCode
     End Sub
 
     '抄表调整 窗体 加载 时
-    Public Shared Sub AflMRLeW1NZOU1gcj(ByVal e As Foxtable.FormEventArgs)
+    Public Sub AflMRLeW1NZOU1gcj(ByVal e As Foxtable.FormEventArgs)
         ' The empty filter shows every meter row.
         OO_00oOO.Tables("yibiao").Filter = ""
 
     End Sub
 
     'dropbox1 TextChanged 改变后
-    Public Shared Sub AZRzTHoob5gXxLVRe(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AZRzTHoob5gXxLVRe(ByVal e As Foxtable.ControlEventArgs)
         Dim btn As Foxtable.WinForm.Button
         btn = e.Form.Controls("sx")
         btn.PerformClick()
@@ -35,7 +35,7 @@ Partial Public Class UserCode
     End Sub
 
     'DropDown控件 DropDown 弹出时
-    Public Shared Sub ARakfzqUhP1SlZ3Vp(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub ARakfzqUhP1SlZ3Vp(ByVal e As Foxtable.ControlEventArgs)
         Dim dp As Foxtable.WinForm.DropDownBox
         dp = e.Sender
         ' Opening this dropdown is undone at once, so its list never stays shown.
@@ -45,13 +45,13 @@ Partial Public Class UserCode
 
     End Sub
 
-    Public Shared Sub Ag3yb8lrgqyDxc0yl(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub Ag3yb8lrgqyDxc0yl(ByVal e As Foxtable.ControlEventArgs)
         OO_00oOO.Forms("普通票据").Open(Integer.MaxValue, Integer.MaxValue)
 
     End Sub
 
     '收费_搜索 ComboBox 改变后
-    Public Shared Sub A0Wr8tjfksMOPNx5l(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub A0Wr8tjfksMOPNx5l(ByVal e As Foxtable.ControlEventArgs)
         Dim MinYear, MaxYear As Integer
         Dim dr As Foxtable.DataRow
         Dim myTable As Foxtable.DataTable = OO_00oOO.DataTables("Waterfee")
@@ -97,7 +97,7 @@ Partial Public Class UserCode
     End Sub
 
     '收费_搜索 提交收费 单击时
-    Public Shared Sub AgcXkKAbpEAzfAHZT(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AgcXkKAbpEAzfAHZT(ByVal e As Foxtable.ControlEventArgs)
         '获取房屋数据表
         Dim dtFw = OO_00oOO.DataTables("fangwuTable")
         '获取"房间费用设置"
@@ -166,7 +166,7 @@ Partial Public Class UserCode
         e.Form.Close()
     End Sub
 
-    Public Shared Sub AD9Ej6Crgv1axnHo2(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AD9Ej6Crgv1axnHo2(ByVal e As Foxtable.ControlEventArgs)
         Dim dp As Foxtable.WinForm.DropDownBox = e.Sender
         ' The list is filtered only while it is open.
         If dp.DroppedDown = False Then Return
@@ -185,7 +185,7 @@ Partial Public Class UserCode
     End Sub
 
     'DropDown控件2 TextChanged 改变后
-    Public Shared Sub A7bRlvkXsDhpLjl9Y(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub A7bRlvkXsDhpLjl9Y(ByVal e As Foxtable.ControlEventArgs)
         ' An emptied box falls back to its prompt text.
         If e.Sender.Value = "" Then
             e.Sender.Value = "查看历史租客"
@@ -193,7 +193,7 @@ Partial Public Class UserCode
     End Sub
 
     'DropDown控件2 DropDown 弹出时
-    Public Shared Sub AEi4jTl3wpcJ6hFcO(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AEi4jTl3wpcJ6hFcO(ByVal e As Foxtable.ControlEventArgs)
         Dim dp As Foxtable.WinForm.DropDownBox
         dp = e.Sender
         If dp.DroppedDown Then
@@ -202,7 +202,7 @@ Partial Public Class UserCode
 
     End Sub
 
-    Public Shared Sub AtfuuhfWkgeuwAm8W(ByVal e As Foxtable.ControlKeyPressEventArgs)
+    Public Sub AtfuuhfWkgeuwAm8W(ByVal e As Foxtable.ControlKeyPressEventArgs)
         Dim dp As Foxtable.WinForm.DropDownBox = e.Sender
         ' Any key press opens the list so matches show while typing.
         If dp.DroppedDown = False Then dp.OpenDropDown()
@@ -210,7 +210,7 @@ Partial Public Class UserCode
     End Sub
 
     'DropDown控件 KeyUp 鍵盤放開時
-    Public Shared Sub AK9dQQsORQQWmbUMu(ByVal e As Foxtable.ControlKeyEventArgs)
+    Public Sub AK9dQQsORQQWmbUMu(ByVal e As Foxtable.ControlKeyEventArgs)
         Dim dp As Foxtable.WinForm.DropDownBox = e.Sender
         If dp.DroppedDown Then
             Dim t As Foxtable.Table = OO_00oOO.Tables("房间历史租客_Table1")
@@ -228,14 +228,14 @@ Partial Public Class UserCode
     End Sub
 
     '租户_2_列表 窗体 加载 时
-    Public Shared Sub AiCnKulhIEakL2gUZ(ByVal e As Foxtable.FormEventArgs)
+    Public Sub AiCnKulhIEakL2gUZ(ByVal e As Foxtable.FormEventArgs)
         Dim btn As Foxtable.WinForm.Button
         btn = e.Form.Controls("Button1")
         btn.PerformClick()
     End Sub
 
     '执行搜索2 按钮 单击时
-    Public Shared Sub A6jnHtIUnxtW7ydnu(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub A6jnHtIUnxtW7ydnu(ByVal e As Foxtable.ControlEventArgs)
         Dim btn As Foxtable.WinForm.Button
         btn = e.Form.Controls("btn_时段查询")
         btn.PerformClick()
@@ -243,7 +243,7 @@ Partial Public Class UserCode
     End Sub
 
     '按月份搜索_2 ComboBox 改变后
-    Public Shared Sub AUcXpsNc6RulROdxm(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AUcXpsNc6RulROdxm(ByVal e As Foxtable.ControlEventArgs)
         Dim dr As Foxtable.DataRow
         Dim treeView As Foxtable.WinForm.TreeView = e.Form.Controls("Tree_月份")
         Dim tNode As Foxtable.WinForm.TreeNode
@@ -300,7 +300,7 @@ Partial Public Class UserCode
     End Sub
 
     '改 统计表_2 单据按钮 单击时
-    Public Shared Sub A1Xfg8Swp3K7uWIxH(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub A1Xfg8Swp3K7uWIxH(ByVal e As Foxtable.ControlEventArgs)
         Dim row = OO_00oOO.Tables("Waterfee").Current
         ' The button text decides the action: 作废 voids the payment, and any other text restores
         ' it.
@@ -339,13 +339,13 @@ Partial Public Class UserCode
     End Sub
 
     '缴费_搜索 全部照收 单击时
-    Public Shared Sub AECcalSZEH1QfyZqH(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AECcalSZEH1QfyZqH(ByVal e As Foxtable.ControlEventArgs)
         e.Form.Controls("Text_sfbz").Text = ""
         e.Form.Controls("DropBox1").Text = ""
     End Sub
 
     '收费 提示 单击时
-    Public Shared Sub A6ilnUoklLPMGrpcI(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub A6ilnUoklLPMGrpcI(ByVal e As Foxtable.ControlEventArgs)
         ' Unsaved rows in both tables are discarded so a cancelled charge leaves nothing pending
         ' for a later save.
         OO_00oOO.DataTables("ChargeDetails").RejectChanges()
@@ -354,14 +354,14 @@ Partial Public Class UserCode
     End Sub
 
     '方式按月统计查询_2 ComboBox 改变后
-    Public Shared Sub A22B3u9Z6HinUVoU4(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub A22B3u9Z6HinUVoU4(ByVal e As Foxtable.ControlEventArgs)
         Dim btn As Foxtable.WinForm.Button
         btn = e.Form.Controls("btn_sx")
         btn.PerformClick()
     End Sub
 
     '房间管理 窗体 关闭 后
-    Public Shared Sub APNudIleQELt6rO8I(ByVal e As Foxtable.FormEventArgs)
+    Public Sub APNudIleQELt6rO8I(ByVal e As Foxtable.FormEventArgs)
         ' Controls are only touched while the room form is open.
         If OO_00oOO.Forms("房间管理").Opened Then
             OO_00oOO.Forms("房间管理").Controls("dingwei").Text = False
@@ -370,7 +370,7 @@ Partial Public Class UserCode
 
 
     '表格形式的房屋情况表 窗体 加载 时
-    Public Shared Sub ALT7t4sA1DNp5dI1I(ByVal e As Foxtable.FormEventArgs)
+    Public Sub ALT7t4sA1DNp5dI1I(ByVal e As Foxtable.FormEventArgs)
         Dim rs As Foxtable.WinForm.RecordGrid
         rs = e.Form.Controls("RecordGrid1")
 
@@ -419,12 +419,12 @@ Partial Public Class UserCode
     End Sub
 
     '房屋收取按钮点击_3 按钮 单击时
-    Public Shared Sub AEs1lpl981iuFxyeR(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AEs1lpl981iuFxyeR(ByVal e As Foxtable.ControlEventArgs)
         OO_00oOO.Forms("抄表调整").Close()
     End Sub
 
     '收费时间轴 ComboBox 改变后
-    Public Shared Sub Acakh7Wnd3LX4PFLX(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub Acakh7Wnd3LX4PFLX(ByVal e As Foxtable.ControlEventArgs)
         Dim btn As Foxtable.WinForm.Button
         btn = e.Form.Controls("btn_房间流水查询")
         btn.PerformClick()
@@ -432,7 +432,7 @@ Partial Public Class UserCode
     End Sub
 
     '是否搜索_1 CheckBox 勾选後
-    Public Shared Sub ACFygsmwRY2ACYlhJ(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub ACFygsmwRY2ACYlhJ(ByVal e As Foxtable.ControlEventArgs)
         Dim dc = e.Form.Controls("DateTimePicker1")
         dc.Enabled = e.Sender.Checked
         ' The date resets to now whenever the box is toggled.
@@ -440,7 +440,7 @@ Partial Public Class UserCode
     End Sub
 
     '房屋留言 按钮 单击时
-    Public Shared Sub AB6DGvtLMmwbUNsiK(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AB6DGvtLMmwbUNsiK(ByVal e As Foxtable.ControlEventArgs)
         Dim tb As Foxtable.Table
         tb = OO_00oOO.Tables("日常管理_房屋情况表")
         tb.Position -= 1
@@ -448,7 +448,7 @@ Partial Public Class UserCode
     End Sub
 
     '改 租户列表_Form 窗体 加载 时
-    Public Shared Sub ACvxz1C7QVyIbIaXi(ByVal e As Foxtable.FormEventArgs)
+    Public Sub ACvxz1C7QVyIbIaXi(ByVal e As Foxtable.FormEventArgs)
 
         Dim dbd As Foxtable.DataTableBuilder
         dbd = New Foxtable.DataTableBuilder("zuhu")
@@ -475,7 +475,7 @@ Partial Public Class UserCode
     End Sub
 
     '按月份搜索 ComboBox 改变后
-    Public Shared Sub ASojeoeO0015k8mw5(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub ASojeoeO0015k8mw5(ByVal e As Foxtable.ControlEventArgs)
         Dim cxbz As String
         Dim MinDate, MaxDate As Date
         Dim MinYear, MaxYear As Integer
@@ -526,4 +526,4 @@ Partial Public Class UserCode
 
 
     End Sub
-End Class
+End Module

@@ -1,9 +1,9 @@
 Option Compare Text
 
-Partial Public Class UserCode
+Partial Public Module UserCode
 
     '计算过账到当前
-    Public Shared Sub AYNJB1KWxFZUkTVri(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AYNJB1KWxFZUkTVri(ByVal e As Foxtable.ControlEventArgs)
 
         Dim LvouFang1 As WinForm.ComboBox = e.Form.Controls("fwLouFang") '参数lvw控件名；
 
@@ -153,19 +153,19 @@ Fist:
 
     End Sub
 
-    Public Shared Sub AK2mFm6r4hZ6jm9zS(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AK2mFm6r4hZ6jm9zS(ByVal e As Foxtable.ControlEventArgs)
         Dim SourceButton As Object
         SourceButton = e.Sender
         SourceButton.ReadOnly = BooleanEnum.True
 
     End Sub
 
-    Public Shared Sub A6O3LTDRFca9JQfhR(ByVal e As Foxtable.FormEventArgs)
+    Public Sub A6O3LTDRFca9JQfhR(ByVal e As Foxtable.FormEventArgs)
         Tables(e.Form.Name & "_Table1").Filter = "paraType = '合同打印'" '过滤不同打印模板
 
     End Sub
 
-    Public Shared Sub AV9Mo7OOvArD6wvNl(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AV9Mo7OOvArD6wvNl(ByVal e As Foxtable.ControlEventArgs)
         '14.【切换房间】['导航按钮'（uz里）]
         Dim btnss As WinForm.Button
         Dim [declare] As WinForm.Button
@@ -181,7 +181,7 @@ Fist:
 
     End Sub
 
-    Public Shared Sub A69k9j28Jvs04sqIS(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub A69k9j28Jvs04sqIS(ByVal e As Foxtable.ControlEventArgs)
         Dim LvouFang As WinForm.ComboBox = e.Form.Controls("Comb_sdlf")
 
         Dim fangwutable As Table = Tables("fangwuTable")
@@ -309,7 +309,7 @@ Fist:
 
     End Sub
 
-    Public Shared Sub ALluFYJFm53sIyuDH(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub ALluFYJFm53sIyuDH(ByVal e As Foxtable.ControlEventArgs)
         Dim openFileDialog1 As New System.Windows.Forms.OpenFileDialog()
         openFileDialog1.Filter = "图片文件|*.jpg;*.png;*.gif"
         openFileDialog1.Title = "选择合同印章图片,建议使用 PNG 格式!"
@@ -334,7 +334,7 @@ Fist:
 
     End Sub
 
-    Public Shared Sub AknImtHRzTrRSYzmV(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AknImtHRzTrRSYzmV(ByVal e As Foxtable.ControlEventArgs)
         Dim orginalStr As String
 
         Dim passStr As String = e.Form.Controls("TextBox3").Value
@@ -353,13 +353,13 @@ Fist:
 
     End Sub
 
-    Public Shared Sub AI3c5SLxElSqPptjU(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AI3c5SLxElSqPptjU(ByVal e As Foxtable.ControlEventArgs)
         DataTables("parameter").RejectChanges()
         e.Form.Close()
 
     End Sub
 
-    Public Shared Sub AgJBnXaCdg8vNY7kv(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AgJBnXaCdg8vNY7kv(ByVal e As Foxtable.ControlEventArgs)
         Dim LvFang As WinForm.ListView
 
         LvFang = Forms("基础设置").Controls("fwLvw")
@@ -386,7 +386,7 @@ Fist:
         e.Form.Close()
     End Sub
 
-    Public Shared Sub AYzXXJLL0XjCcBa56(ByVal e As Foxtable.ControlEventArgs)
+    Public Sub AYzXXJLL0XjCcBa56(ByVal e As Foxtable.ControlEventArgs)
         '从附加表添加新记录
         Dim Table2 As Table = Tables("shebei")
         Dim Table4 As Table = Tables("fangwuTable")
@@ -396,4 +396,4 @@ Fist:
 
     End Sub
 
-End Class
+End Module

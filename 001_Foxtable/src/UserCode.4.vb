@@ -370,7 +370,7 @@ Partial Public Module UserCode
 
         ' The checkbox is set from the stored config value for the entered name, or False when
         ' none is stored.
-        e.Form.Controls("记住密码").Checked = ProjectConfig.GetConfigValue(e.Sender.Value, False)
+        e.Form.Controls("记住密码").Checked = Functions.Execute("GetConfigInfo", e.Sender.Value, False)
 
     End Sub
 #End Region

@@ -2,7 +2,7 @@ Option Compare Text
 Imports System.Data.SqlClient
 
 
-Public Module UserCode
+Partial Public Module UserCode
 
     Public Sub Portal_StripItemClick(ByVal e As Foxtable.StripItemEventArgs)  '门户_点击后
         Select Case e.StripItem.Name

@@ -230,7 +230,7 @@ Partial Public Module UserCode
         Dim yanzhengma As String = DecryptText(e.Form.Controls("TextBox1").Text, "<DECRYPT_KEY>", "<DECRYPT_SALT>")
 
         '登陆时需要读取登录号码
-        Dim login As String = ProjectConfig.GetConfigValue("TellNo", "")
+        Dim login As String = Functions.Execute("GetConfigInfo", "TellNo", "")
 
         If Not yanzhengma.Contains("|") Then
             MessageBox.Show("无效的验证码!", "提示")
@@ -239,7 +239,7 @@ Partial Public Module UserCode
             ' config is accepted, and the term part is saved as "Count".
             If yanzhengma.Split("|")(0) = login Then
                 '项目期限
-                ProjectConfig.SaveConfigValue("Count", yanzhengma.Split("|")(1))
+                Functions.Execute("SetConfigInfo", "Count", yanzhengma.Split("|")(1))
                 MessageBox.Show("验证通过,请重新登录", "提示")
                 e.Form.Close()
             Else

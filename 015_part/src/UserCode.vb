@@ -1,7 +1,7 @@
 Option Compare Text
 Imports Foxtable
 
-Public Module UserCode
+Partial Public Module UserCode
 
 '1.此文件用于放置在未注册的系统事件代码
 '2.系统事件由软件自动调用
@@ -77,33 +77,31 @@ Sub SetGlobalHandlers()
 	Next
 End Sub
 
-Sub SystemIdle()
-	Dim ldr As Foxtable.DataRow = OO_00oOO.DataTables("用户行为记录").Find("行为名称 = '锁屏时间'")
-	If ldr Is Nothing Then
-		Exit Sub
-	End If
-	' Locks only when the threshold is nonzero, the screen is not already locked, and idle ticks
-	' have reached the threshold.
-	If ldr("行为属性") = 0 OrElse ldr("属性二") = "是" OrElse OO_00oOO.LastInputTickCount < ldr("行为属性") Then
-	Else
-		Dim f As Foxtable.WinForm.Form
-		For Each f In OO_00oOO.Forms
-			If f.Opened Then
-				f.Close()
-			End If
-		Next
+    Public Sub SystemIdle()
+        Dim Dr As DataRow = DataTables("用户行为记录").Find("行为名称 = '锁屏时间'", "", 0)
+        If Dr Is Nothing Then Exit Sub
+        ' A threshold of 0 turns locking off, and 属性二 "是" marks the screen as already locked, so
+        ' repeated idle calls exit here.
+        If Dr("行为属性") = 0 OrElse Dr("属性二") = "是" Then Exit Sub
 
-		OO_00oOO.MainTable = OO_00oOO.Tables("用户行为记录")
-		' Marking the row locked makes later idle calls stop at the check above.
-		ldr("属性二") = "是"
-		OO_00oOO.Forms("Top").Close()
-		OO_00oOO.ConfigBar.Items("帮助").Enabled = False '禁用菜单，保证只能驱动锁屏事件隐藏窗口，不会再弹出新的窗口
-		OO_00oOO.ConfigBar.Items("锁屏").Enabled = False '禁用锁屏命令，保证只能驱动锁屏事件隐藏窗口，不会再弹出新的窗口
-		OO_00oOO.ConfigBar.Items("系统").Enabled = False '禁用系统命令，保证只能驱动锁屏事件隐藏窗口，不会再弹出新的窗口
+        If LastInputTickCount >= Dr("行为属性") Then
+            For Each v As WinForm.Form In Forms
+                If v.Opened Then
+                    v.Close()
+                End If
+            Next
+            MainTable = Tables("用户行为记录")
+            ' Set before the lock window opens, so later idle checks stop at the guard above.
+            Dr("属性二") = "是"
+            Forms("Top").Close()
+            ConfigBar.Items("今日统计").Enabled = False
+            ConfigBar.Items("帮助").Enabled = False
+            ConfigBar.Items("锁屏").Enabled = False
+            ConfigBar.Items("系统").Enabled = False
+            Forms("锁屏界面").Open(Integer.MaxValue, Integer.MaxValue)
+        End If
 
-		OO_00oOO.Forms("锁屏界面").Open
-	End If
-End Sub
+    End Sub
 
 Sub DataColChanged(ByVal e As DataColEventArgs)
 End Sub
@@ -124,4 +122,23 @@ Sub BeforeShowContextMenu(ByVal e As BeforeShowContextMenuEventArgs)
 	'屏蔽下拉菜单
 	e.Cancel = True
 End Sub
+
+    Public Sub AieGhNsjLOIn8syTi(ByVal e As Foxtable.BeforeConnectOuterDataSourceEventArgs)
+
+    End Sub
+
+
+    Public Sub ArkrqvKqaMjdLM6mc(ByVal e As Foxtable.BeforeLoadOuterTableEventArgs)
+
+    End Sub
+
+
+    Public Sub BeforeCloseProject(ByVal e As BeforeCloseProjectEventArgs)
+        Syscmd.Project.Save()
+    End Sub
+
+    Public Sub Timer_检查加密狗()
+    End Sub
+
+
 End Module

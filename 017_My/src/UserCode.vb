@@ -21,7 +21,7 @@ Imports Foxtable.RibbonGroup
 Imports Foxtable.Global
 Imports Foxtable.Syscmd
 
-Public Module UserCode
+Partial Public Module UserCode
 #Region "Ribbon事件"
 
 Public Sub ARPKLXShmXypCMBN3(ByVal e As Foxtable.RibbonButtonEventArgs)
@@ -82,6 +82,10 @@ Public Sub AJ165lnEwMpKybTL1(ByVal e As Foxtable.RibbonButtonEventArgs)
     ' button should set both values the same way.
     CType(Forms("Top").Controls("Panel1"),Panel).BackColor = Color.DimGray
     
+End Sub
+
+Public Sub Ae3jDO5qQ6KcH1OpH(ByVal e As Foxtable.RibbonButtonEventArgs)
+    Forms("初始化系统").Open()
 End Sub
 
 Public Sub ArsuCXm0yZTXNprQT(ByVal e As Foxtable.RibbonButtonEventArgs)

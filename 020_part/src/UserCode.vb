@@ -6,7 +6,7 @@ Imports Foxtable.Sys.Info
 Imports System.Collections.Generic
 Imports Foxtable.DataCalculator
 Imports System.Security.Cryptography
-Public Module UserCode
+Partial Public Module UserCode
         
     Sub PrepareEdit(ByVal e As Foxtable.RowColEventArgs)
         Select Case e.Col.Name
@@ -59,6 +59,25 @@ Public Module UserCode
 
             End If
         End Select
+    End Sub
+
+    '重画单元格
+    Public Sub DrawCell(ByVal e As Foxtable.DrawCellEventArgs)
+#Region "在这里写DrawCell事件代码"
+        Select Case e.Table.Name
+            Case e.Form.Name & "_ChTable"
+                ' Fills are layered: ivory base, mint for the quantity, total and select
+                ' columns, then red when the total is zero; the 1-pixel inset keeps grid lines
+                ' visible.
+                e.Graphics.FillRectangle(Brushes.Ivory, e.X + 1, e.Y + 1, e.Width - 1, e.Height - 1)
+                If e.Col.Name = "xiaoji" Or e.Col.Name = "select" Or e.Col.Name = "shuliang" Then
+                    e.Graphics.FillRectangle(Brushes.MintCream, e.X + 1, e.Y + 1, e.Width - 1, e.Height - 1)
+                    If e.Row("xiaoji") = 0 Then
+                        e.Graphics.FillRectangle(Brushes.Red, e.X + 1, e.Y + 1, e.Width - 1, e.Height - 1)
+                    End If
+                End If
+        End Select
+#End Region
     End Sub
 
     Sub Click(ByVal e As Foxtable.RowColEventArgs)

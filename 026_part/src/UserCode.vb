@@ -7,7 +7,7 @@ Imports System.Data.OleDb
 Imports System.Drawing
 Imports System.Windows.Forms
 
-Public Module UserCode
+Partial Public Module UserCode
 
     '生成下一个水费流水号
     Function AQ0Xq7gysxcgFFdc4(ByVal Args() As Object)
@@ -409,6 +409,31 @@ Public Module UserCode
             newRow.Save()
         End If
         Return Nothing
+    End Function
+
+    '设置文件路径
+    Function AhgGthnBLhZBX2iOa(ByVal Args() As Object)
+        Dim result As String, tp As String, aft As String
+        tp = Args(0)
+        aft = Args(1)
+        If tp = "df" Then
+            tp = "C:\lorvedex\soure\"
+
+        End If
+
+        ' For developer users, ProjectPath replaces any base folder, including one passed in by
+        ' the caller.
+        If User.Type = UserTypeEnum.Developer Then
+            tp = ProjectPath + "soure\"
+        End If
+        ' The result always ends in "\" so callers can append a file name directly. Calling this
+        ' creates the folder, even from the read function.
+        tp = tp + aft + "\"
+        If FileSys.DirectoryExists(tp) = False Then
+            FileSys.CreateDirectory(tp)
+        End If
+        result = tp
+        Return result
     End Function
 
 End Module

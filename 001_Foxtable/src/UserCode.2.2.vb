@@ -1,4 +1,0 @@
-Partial Public Module UserCode
-
-
-End Module

@@ -1,0 +1,504 @@
+' Stand-in for the host platform, written from the project's calls: the grid tables
+' (Foxtable.Table, Row, Col) over a WinForms DataGridView bound to a DataTable's rows.
+Imports System.Windows.Forms
+Imports SD = System.Data
+
+Namespace Foxtable
+
+    Public Class TableCollection
+        Implements IEnumerable(Of Table)
+        Private ReadOnly list As New List(Of Table)
+
+        Default Public ReadOnly Property Item(name As Object) As Table
+            Get
+                Dim n As String = CStr(name)
+                Dim t As Table = list.FindLast(Function(x) x.Name.Equals(n, StringComparison.OrdinalIgnoreCase))
+                If t Is Nothing Then Throw New ArgumentException("No table named " & n)
+                Return t
+            End Get
+        End Property
+
+        Public Function Contains(name As String) As Boolean
+            Return list.Exists(Function(x) x.Name.Equals(name, StringComparison.OrdinalIgnoreCase))
+        End Function
+
+        ''' <summary>Registers a table; a form's table opened again replaces the one before.</summary>
+        Friend Sub Add(t As Table)
+            list.RemoveAll(Function(x) x.Name.Equals(t.Name, StringComparison.OrdinalIgnoreCase))
+            list.Add(t)
+            t.Registered = True
+            If t.DataTable IsNot Nothing Then t.Raise("AfterLoadTableSetting", New TableEventArgs With {.Table = t})
+        End Sub
+
+        Friend Sub Clear()
+            list.Clear()
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator(Of Table) Implements IEnumerable(Of Table).GetEnumerator
+            Return list.ToList().GetEnumerator()
+        End Function
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Table
+        Public ReadOnly Property Name As String
+        Public ReadOnly Property Grid As New C1.Win.C1FlexGrid.C1FlexGrid
+        Friend ReadOnly Binding As New BindingSource
+        Private dataTableValue As DataTable
+        Private ReadOnly definition As XElement
+        Private part As String
+        Private formName As String
+        Friend Registered As Boolean
+
+        Public Property ExtendLastCol As Boolean
+        Public Property AllowResizeColumn As Boolean = True
+        Public Property MergeMode As MergeModeEnum
+        Public ReadOnly Property MergeCols As New List(Of String)
+        Public Property MergeSort As String
+        Public Property AllowMerge As Boolean
+        Public Property ListMode As Boolean
+        Public Property GrandTotal As Boolean
+        Public Property TreeVisible As Boolean
+        Public Property GroupAboveData As Boolean
+        Public Property SpillNode As Boolean
+        Public ReadOnly Property SubtotalGroups As New List(Of SubtotalGroup)
+        Public Property UseVisualStyle As Boolean
+        Public Property FocusRect As Boolean
+        Public Property EnterKeyActionDown As Boolean
+
+        ''' <summary>A grid named as a main table or as Form_Control, over a DataTable (or none until DataSource is set).</summary>
+        Public Sub New(name As String, dt As DataTable)
+            Me.Name = name
+            definition = FindDefinition(name)
+            part = definition?.@Part
+            Grid.AutoGenerateColumns = True
+            Grid.AllowUserToAddRows = False
+            Grid.DataSource = Binding
+            If dt IsNot Nothing Then DataSource = dt
+            If part Is Nothing AndAlso dt IsNot Nothing Then part = Host.TablePart(dt.Name)
+            AddHandler Binding.CurrentChanged, Sub() Raise("CurrentChanged", New TableEventArgs With {.Table = Me})
+            AddHandler Grid.CellClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("Click", e.RowIndex, e.ColumnIndex)
+            AddHandler Grid.CellDoubleClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("DoubleClick", e.RowIndex, e.ColumnIndex)
+            AddHandler Grid.CellBeginEdit, Sub(s, e) e.Cancel = RaiseCell("PrepareEdit", e.RowIndex, e.ColumnIndex).Cancel OrElse Rows(e.RowIndex).Locked
+            AddHandler Grid.CellEndEdit, Sub(s, e) RaiseCell("AfterEdit", e.RowIndex, e.ColumnIndex)
+            AddHandler Grid.KeyDown, Sub(s, e) Raise("KeyDown", New KeyEventArgs With {.Table = Me, .KeyCode = e.KeyCode})
+            AddHandler Grid.CellPainting, AddressOf PaintCell
+        End Sub
+
+        ''' <summary>The project's definition of this table: a main Table, or a form's Table control.</summary>
+        Private Function FindDefinition(name As String) As XElement
+            If Host.Definition Is Nothing Then Return Nothing
+            For Each t As XElement In Host.Definition.Elements("Table")
+                If t.@Name = name Then Return t
+            Next
+            For Each f As XElement In Host.Definition.Elements("Form")
+                For Each c As XElement In f.Descendants("Control")
+                    If f.@Name & "_" & c.@Name = name Then formName = f.@Name : Return c
+                Next
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>Calls the handler that the definition names for the event, or the serving part's handler of that name.</summary>
+        Friend Function Raise(Of T)(eventName As String, e As T) As T
+            If definition Is Nothing Then Return e
+            Dim reference As String = definition.Attribute(eventName)?.Value
+            If reference Is Nothing AndAlso part IsNot Nothing Then reference = part & ":" & eventName
+            Dim m = Host.FindHandler(reference)
+            If m Is Nothing Then Return e
+            Dim formArg = GetType(T).GetProperty("Form")
+            If formName IsNot Nothing AndAlso formArg IsNot Nothing Then formArg.SetValue(e, OO_00oOO.Forms(formName))
+            Host.Invoke(m, e)
+            Return e
+        End Function
+
+        Private Function RaiseCell(eventName As String, row As Integer, col As Integer) As RowColEventArgs
+            If row < 0 OrElse row >= Binding.Count Then Return New RowColEventArgs
+            Return Raise(eventName, New RowColEventArgs With {.Table = Me, .Row = Rows(row), .Col = Cols(col)})
+        End Function
+
+        Private Sub PaintCell(sender As Object, e As DataGridViewCellPaintingEventArgs)
+            If e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse e.RowIndex >= Binding.Count Then Exit Sub
+            If definition Is Nothing Then Exit Sub
+            Dim args As New DrawCellEventArgs With {.Table = Me, .Row = Rows(e.RowIndex), .Col = Cols(e.ColumnIndex), .Graphics = e.Graphics,
+                .X = e.CellBounds.X, .Y = e.CellBounds.Y, .Width = e.CellBounds.Width, .Height = e.CellBounds.Height, .Text = CStr(If(e.FormattedValue, ""))}
+            Raise("DrawCell", args)
+            If args.Text <> CStr(If(e.FormattedValue, "")) Then
+                e.PaintBackground(e.CellBounds, True)
+                TextRenderer.DrawText(e.Graphics, args.Text, Grid.Font, e.CellBounds, Grid.ForeColor, TextFormatFlags.VerticalCenter)
+                e.Handled = True
+            End If
+        End Sub
+
+        Public ReadOnly Property DataTable As DataTable
+            Get
+                Return dataTableValue
+            End Get
+        End Property
+
+        ''' <summary>The rows shown: a DataTable (e.g. from a DataTableBuilder).</summary>
+        Public Property DataSource As Object
+            Get
+                Return dataTableValue
+            End Get
+            Set(value As Object)
+                dataTableValue = DirectCast(value, DataTable)
+                Binding.DataSource = New SD.DataView(dataTableValue.Base)
+                If Registered Then Raise("AfterLoadTableSetting", New TableEventArgs With {.Table = Me})
+            End Set
+        End Property
+
+        Public Property Filter As String
+            Get
+                Return Binding.Filter
+            End Get
+            Set(value As String)
+                Binding.Filter = value
+            End Set
+        End Property
+
+        Public Property Sort As String
+            Get
+                Return Binding.Sort
+            End Get
+            Set(value As String)
+                Binding.Sort = value
+            End Set
+        End Property
+
+        Public Property Position As Integer
+            Get
+                Return Binding.Position
+            End Get
+            Set(value As Integer)
+                Binding.Position = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Current As Row
+            Get
+                If Binding.Position < 0 OrElse Binding.Position >= Binding.Count Then Return Nothing
+                Return Rows(Binding.Position)
+            End Get
+        End Property
+
+        Public ReadOnly Property Rows As New TableRows(Me)
+        Public ReadOnly Property Cols As New TableCols(Me)
+
+        ''' <summary>The index of the row shown for a DataRow or a filter; -1 when it isn't shown.</summary>
+        Public Function FindRow(target As Object) As Integer
+            Dim dr As DataRow = If(TypeOf target Is DataRow, DirectCast(target, DataRow), dataTableValue.Find(CStr(target)))
+            If dr Is Nothing Then Return -1
+            For i As Integer = 0 To Binding.Count - 1
+                If DirectCast(Binding(i), SD.DataRowView).Row Is dr.Base Then Return i
+            Next
+            Return -1
+        End Function
+
+        Public Function AddNew() As Row
+            Dim dr As DataRow = dataTableValue.AddNew()
+            Dim i As Integer = FindRow(dr)
+            If i < 0 Then Return New Row(Me, dr.Base)
+            Position = i
+            Return Rows(i)
+        End Function
+
+        ''' <summary>Computes over the rows the table shows.</summary>
+        Public Function Compute(expression As String, Optional filter As String = "") As Object
+            Dim f As String = Me.Filter
+            If Not String.IsNullOrEmpty(filter) Then f = If(String.IsNullOrEmpty(f), filter, "(" & f & ") And (" & filter & ")")
+            Return dataTableValue.Compute(expression, f)
+        End Function
+
+        ''' <summary>Shows the named columns with their widths ("col|width|col|width"), hides the rest.</summary>
+        Public Sub SetColVisibleWidth(spec As String)
+            Dim p() As String = spec.Split("|"c)
+            For Each c As DataGridViewColumn In Grid.Columns
+                c.Visible = False
+            Next
+            For i As Integer = 0 To p.Length - 2 Step 2
+                Dim c As DataGridViewColumn = Grid.Columns(p(i))
+                If c Is Nothing Then Continue For
+                c.Visible = True
+                c.Width = CInt(p(i + 1))
+                c.DisplayIndex = i \ 2
+            Next
+        End Sub
+
+        Public Sub AutoSizeCols(Optional mode As Integer = 0)
+            Grid.AutoResizeColumns()
+        End Sub
+
+        Public Sub StopRedraw()
+        End Sub
+        Public Sub ResumeRedraw()
+        End Sub
+        Public Sub ClearSubtotal()
+        End Sub
+        Public Sub Subtotal(Optional above As Boolean = False)
+        End Sub
+
+        Public Sub StartEditing()
+            Grid.BeginEdit(True)
+        End Sub
+
+        Public Sub FinishEditing()
+            Grid.EndEdit()
+            Binding.EndEdit()
+        End Sub
+
+        Public Sub [Select](row As Integer, col As Integer)
+            Position = row
+            If Grid.Rows.Count > row AndAlso Grid.Columns.Count > col Then Grid.CurrentCell = Grid.Rows(row).Cells(col)
+        End Sub
+
+        Public Sub ShowToolTip(text As String, row As Row, col As Col)
+            Grid.Rows(row.Index).Cells(col.Index).ToolTipText = text
+        End Sub
+
+        Public Sub HideToolTip()
+        End Sub
+
+        ''' <summary>The rows whose check box is ticked: none, the grid shows no check column.</summary>
+        Public Function GetCheckedRows() As List(Of Row)
+            Return New List(Of Row)
+        End Function
+
+        ''' <summary>Printing: the table's rows go as text to a file under the project folder.</summary>
+        Public Sub Print(Optional preview As Boolean = False, Optional showDialog As Boolean = False)
+            Dim doc As New PrintDoc
+            For Each r As Row In Rows
+                doc.Text.AppendLine(String.Join(vbTab, Cols.Select(Function(c) CStr(If(r(c.Name), "")))))
+            Next
+            doc.Print()
+        End Sub
+
+        Public Property Font As Font
+            Get
+                Return Grid.Font
+            End Get
+            Set(value As Font)
+                Grid.Font = value
+            End Set
+        End Property
+
+        Public Property DefaultRowHeight As Integer
+            Get
+                Return Grid.RowTemplate.Height
+            End Get
+            Set(value As Integer)
+                Grid.RowTemplate.Height = value
+            End Set
+        End Property
+
+        Public Sub SetHeaderRowHeight(ParamArray heights() As Integer)
+            Grid.ColumnHeadersHeight = heights.Sum()
+        End Sub
+    End Class
+
+    Public Class TableRows
+        Implements IEnumerable(Of Row)
+        Private ReadOnly table As Table
+
+        Friend Sub New(table As Table)
+            Me.table = table
+        End Sub
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return table.Binding.Count
+            End Get
+        End Property
+
+        Default Public ReadOnly Property Item(index As Integer) As Row
+            Get
+                Return New Row(table, DirectCast(table.Binding(index), SD.DataRowView).Row)
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator(Of Row) Implements IEnumerable(Of Row).GetEnumerator
+            Return Enumerable.Range(0, Count).Select(Function(i) Item(i)).ToList().GetEnumerator()
+        End Function
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+    End Class
+
+    Public Class TableCols
+        Implements IEnumerable(Of Col)
+        Private ReadOnly table As Table
+        Public Property Frozen As Integer
+
+        Friend Sub New(table As Table)
+            Me.table = table
+        End Sub
+
+        Default Public ReadOnly Property Item(name As Object) As Col
+            Get
+                Dim c As DataGridViewColumn = If(TypeOf name Is String, table.Grid.Columns(CStr(name)), table.Grid.Columns(CInt(name)))
+                If c Is Nothing Then Throw New ArgumentException("No column named " & CStr(name))
+                Return New Col(table, c)
+            End Get
+        End Property
+
+        Public ReadOnly Property Count As Integer
+            Get
+                Return table.Grid.Columns.Count
+            End Get
+        End Property
+
+        Public Function GetEnumerator() As IEnumerator(Of Col) Implements IEnumerable(Of Col).GetEnumerator
+            Return table.Grid.Columns.Cast(Of DataGridViewColumn)().Select(Function(c) New Col(table, c)).ToList().GetEnumerator()
+        End Function
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+    End Class
+
+    Public Class Row
+        Public ReadOnly Property Table As Table
+        Friend ReadOnly Base As SD.DataRow
+        Private Shared ReadOnly lockedRows As New HashSet(Of SD.DataRow)
+
+        Friend Sub New(table As Table, base As SD.DataRow)
+            Me.Table = table
+            Me.Base = base
+        End Sub
+
+        Public ReadOnly Property DataRow As DataRow
+            Get
+                Return Table.DataTable.Wrap(Base)
+            End Get
+        End Property
+
+        Default Public Property Item(col As Object) As Object
+            Get
+                Return DataRow(col)
+            End Get
+            Set(value As Object)
+                DataRow(col) = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Index As Integer
+            Get
+                Return Table.FindRow(DataRow)
+            End Get
+        End Property
+
+        Public ReadOnly Property IsGroup As Boolean
+            Get
+                Return False
+            End Get
+        End Property
+
+        Public Property Locked As Boolean
+            Get
+                Return lockedRows.Contains(Base)
+            End Get
+            Set(value As Boolean)
+                If value Then lockedRows.Add(Base) Else lockedRows.Remove(Base)
+            End Set
+        End Property
+
+        Public Function IsNull(col As Object) As Boolean
+            Return DataRow.IsNull(col)
+        End Function
+
+        Public Sub Save()
+            DataRow.Save()
+        End Sub
+
+        Public Sub Delete()
+            Base.Delete()
+        End Sub
+
+        Public Sub Reject()
+            Base.RejectChanges()
+        End Sub
+
+        ''' <summary>A new row of the same table with this row's values.</summary>
+        Public ReadOnly Property Clone As Row
+            Get
+                Dim r As Row = Table.AddNew()
+                For Each c As SD.DataColumn In Base.Table.Columns
+                    If c.ColumnName <> "_Identify" Then r.Base(c) = Base(c)
+                Next
+                Return r
+            End Get
+        End Property
+    End Class
+
+    Public Class Col
+        Public ReadOnly Property Table As Table
+        Friend ReadOnly Column As DataGridViewColumn
+        Private Shared ReadOnly comboLists As New Dictionary(Of DataGridViewColumn, String)
+
+        Friend Sub New(table As Table, column As DataGridViewColumn)
+            Me.Table = table
+            Me.Column = column
+        End Sub
+
+        Public ReadOnly Property Name As String
+            Get
+                Return If(Column.DataPropertyName, Column.Name)
+            End Get
+        End Property
+
+        Public ReadOnly Property Index As Integer
+            Get
+                Return Column.Index
+            End Get
+        End Property
+
+        Public Property Caption As String
+            Get
+                Return Column.HeaderText
+            End Get
+            Set(value As String)
+                Column.HeaderText = value
+            End Set
+        End Property
+
+        Public WriteOnly Property ShortCaption As String
+            Set(value As String)
+                Column.HeaderText = value
+            End Set
+        End Property
+
+        Public Property Visible As Boolean
+            Get
+                Return Column.Visible
+            End Get
+            Set(value As Boolean)
+                Column.Visible = value
+            End Set
+        End Property
+
+        ''' <summary>The choices offered when the cell is edited, "a|b|c".</summary>
+        Public Property ComboList As String
+            Get
+                Dim s As String = Nothing
+                comboLists.TryGetValue(Column, s)
+                Return s
+            End Get
+            Set(value As String)
+                comboLists(Column) = value
+            End Set
+        End Property
+
+        Public ReadOnly Property IsNumeric As Boolean
+            Get
+                Dim t As Type = Column.ValueType
+                Return t Is GetType(Integer) OrElse t Is GetType(Double) OrElse t Is GetType(Decimal) OrElse t Is GetType(Single) OrElse t Is GetType(Long) OrElse t Is GetType(Short)
+            End Get
+        End Property
+
+        Public Property TextAlign As TextAlignEnum
+        Public Property TextAlignFixed As TextAlignEnum
+        Public Property GrandTotal As Boolean
+    End Class
+
+End Namespace
