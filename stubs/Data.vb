@@ -294,24 +294,31 @@ Namespace Foxtable
             Base.AcceptChanges()
         End Sub
 
-        Private oldValue As Object
+        ''' <summary>The values before each change in progress (changes nest when handlers change cells).</summary>
+        Private ReadOnly oldValues As New Stack(Of Object)
 
+        ''' <summary>DataColChanging and DataColChanged are raised only when a cell's value really changes.</summary>
         Private Sub OnColumnChanging(sender As Object, e As SD.DataColumnChangeEventArgs)
             If e.Column.ColumnName = "_Identify" Then Exit Sub
-            oldValue = Wrap(e.Row)(e.Column.ColumnName)
+            Dim old As Object = Wrap(e.Row)(e.Column.ColumnName)
+            oldValues.Push(old)
+            If Equals(old, If(IsDBNull(e.ProposedValue), Nothing, e.ProposedValue)) Then Exit Sub
             Dim args As New DataColEventArgs(Me, Wrap(e.Row), New DataCol(e.Column, Me), e.ProposedValue)
-            Host.RaiseDataEvent(Me, "DataColChanging", args)
-            If args.Cancel Then
-                e.ProposedValue = e.Row(e.Column)
-            Else
-                e.ProposedValue = If(args.NewValue, DBNull.Value)
-            End If
+            Try
+                Host.RaiseDataEvent(Me, "DataColChanging", args)
+            Catch
+                oldValues.Pop()
+                Throw
+            End Try
+            e.ProposedValue = If(args.Cancel, e.Row(e.Column), If(args.NewValue, DBNull.Value))
         End Sub
 
         Private Sub OnColumnChanged(sender As Object, e As SD.DataColumnChangeEventArgs)
-            If e.Column.ColumnName = "_Identify" OrElse e.Row.RowState = SD.DataRowState.Detached Then Exit Sub
-            Dim args As New DataColEventArgs(Me, Wrap(e.Row), New DataCol(e.Column, Me), e.ProposedValue) With {.OldValue = oldValue}
-            Host.RaiseDataEvent(Me, "DataColChanged", args)
+            If e.Column.ColumnName = "_Identify" Then Exit Sub
+            Dim old As Object = oldValues.Pop()
+            Dim row As DataRow = Wrap(e.Row)
+            If e.Row.RowState = SD.DataRowState.Detached OrElse Equals(old, row(e.Column.ColumnName)) Then Exit Sub
+            Host.RaiseDataEvent(Me, "DataColChanged", New DataColEventArgs(Me, row, New DataCol(e.Column, Me), e.ProposedValue) With {.OldValue = old})
         End Sub
     End Class
 

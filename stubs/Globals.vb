@@ -24,6 +24,8 @@ Namespace Foxtable
             End Get
             Set(value As Table)
                 Host.MainTable = value
+                Dim w As MainWindow = TryCast(Host.MainWindow, MainWindow)
+                If w IsNot Nothing AndAlso w.Tabs.TabPages.ContainsKey(value.Name) Then w.Tabs.SelectedTab = w.Tabs.TabPages(value.Name)
             End Set
         End Property
 
@@ -42,7 +44,7 @@ Namespace Foxtable
 
         Public ReadOnly Property ModifierKey As Keys
             Get
-                Return Control.ModifierKeys
+                Return If(Host.ModifierKeysOverride, Control.ModifierKeys)
             End Get
         End Property
 

@@ -9,7 +9,10 @@ Namespace Foxtable
 
     Public Module Host
         Friend MainTable As Table
-        Friend LastInputTick As Integer = Environment.TickCount
+        ''' <summary>The tick count of the user's last key press or mouse move in the program.</summary>
+        Public Property LastInputTick As Integer = Environment.TickCount
+        ''' <summary>Modifier keys taken as held down, for a test that can't press them (Nothing: the keyboard's).</summary>
+        Public Property ModifierKeysOverride As Keys?
         ''' <summary>The project's definitions: every project/*.xml file's elements.</summary>
         Friend Definition As XElement
         ''' <summary>When set (by tests), a handler's exception is thrown to the caller instead of shown.</summary>
@@ -20,12 +23,14 @@ Namespace Foxtable
         Private ReadOnly connections As New List(Of Connection)
         Private idleTimer As Timer
         Private closing As Boolean
+        Private context As ApplicationContext
 
         <STAThread>
         Public Sub Main(args() As String)
             Application.EnableVisualStyles()
             Open(If(args.Length > 0, args(0), "project"))
-            Application.Run(MainWindow)
+            context = New ApplicationContext(MainWindow)
+            Application.Run(context)
         End Sub
 
         ''' <summary>Turns a Windows path into one this machine reads: a drive letter stands for the root.</summary>
@@ -45,7 +50,10 @@ Namespace Foxtable
                 Definition.Add(XElement.Load(f).Elements())
             Next
             closing = False
+            LastInputTick = Environment.TickCount
+            MainTable = Nothing
             OO_00oOO.DataTables.Clear()
+            OO_00oOO.Tables.Clear()
             connections.Clear()
             For Each ds As XElement In Definition.Elements("DataSource")
                 Dim e As New BeforeConnectOuterDataSourceEventArgs(ds.@Name, OO_00oOO.ProjectPath)
@@ -76,8 +84,8 @@ Namespace Foxtable
             Application.AddMessageFilter(InputWatcher.Instance)
         End Sub
 
-        ''' <summary>Raises BeforeCloseProject and closes every window of the project.</summary>
-        Public Sub Close()
+        ''' <summary>Raises BeforeCloseProject and closes every window of the project (the main window too, unless kept).</summary>
+        Public Sub Close(Optional keepMainWindow As Boolean = False)
             If closing Then Exit Sub
             closing = True
             If idleTimer IsNot Nothing Then idleTimer.Dispose()
@@ -85,20 +93,22 @@ Namespace Foxtable
             For Each f As WinForm.Form In OO_00oOO.Forms
                 If f.Opened Then f.Close()
             Next
-            If MainWindow IsNot Nothing AndAlso Not MainWindow.IsDisposed Then MainWindow.Close()
+            If Not keepMainWindow AndAlso MainWindow IsNot Nothing AndAlso Not MainWindow.IsDisposed Then MainWindow.Close()
         End Sub
 
+        ''' <summary>Closes the project and opens it again in a new main window.</summary>
         Friend Sub Reload()
-            Dim folder As String = OO_00oOO.ProjectPath
             Dim old As System.Windows.Forms.Form = MainWindow
-            Close()
-            Open(folder)
-            If old IsNot Nothing AndAlso Application.OpenForms.Count > 0 Then MainWindow.Show()
+            Close(True)
+            Open(LocalPath(OO_00oOO.ProjectPath))
+            If context IsNot Nothing Then context.MainForm = MainWindow
+            MainWindow.Show()
+            old.Close()
         End Sub
 
+        ''' <summary>Closing the main window ends the program.</summary>
         Friend Sub ExitProject()
             Close()
-            Application.ExitThread()
         End Sub
 
         Friend Function AllConnections() As List(Of Connection)
@@ -197,8 +207,12 @@ Namespace Foxtable
         Private Class InputWatcher
             Implements IMessageFilter
             Public Shared ReadOnly Instance As New InputWatcher
+            Private lastPointer As Point = Control.MousePosition
             Public Function PreFilterMessage(ByRef m As Message) As Boolean Implements IMessageFilter.PreFilterMessage
-                If (m.Msg >= &H100 AndAlso m.Msg <= &H109) OrElse (m.Msg >= &H200 AndAlso m.Msg <= &H20E) Then
+                ' A mouse move counts only where the pointer really moved (windows opening under it send moves too).
+                Dim moved As Boolean = m.Msg = &H200 AndAlso Control.MousePosition <> lastPointer
+                lastPointer = Control.MousePosition
+                If moved OrElse (m.Msg >= &H100 AndAlso m.Msg <= &H109) OrElse (m.Msg > &H200 AndAlso m.Msg <= &H20E) Then
                     LastInputTick = Environment.TickCount
                 End If
                 Return False
@@ -209,7 +223,7 @@ Namespace Foxtable
     ''' <summary>The main window: the menu of project/*.xml and a tab with a grid for each main table.</summary>
     Friend Class MainWindow
         Inherits System.Windows.Forms.Form
-        Private ReadOnly menu As New MenuStrip
+        Private ReadOnly menuBar As New MenuStrip
         Friend ReadOnly Tabs As New TabControl With {.Dock = DockStyle.Fill}
 
         Public Sub New()
@@ -219,7 +233,7 @@ Namespace Foxtable
             Dim m As XElement = Host.Definition.Element("Menu")
             If m IsNot Nothing Then
                 For Each g As XElement In m.Elements()
-                    menu.Items.Add(MenuItem(g))
+                    menuBar.Items.Add(MenuItem(g))
                 Next
             End If
             For Each dt As DataTable In OO_00oOO.DataTables
@@ -233,8 +247,8 @@ Namespace Foxtable
             Next
             AddHandler Tabs.SelectedIndexChanged, Sub() Host.MainTable = OO_00oOO.Tables(Tabs.SelectedTab.Name)
             Controls.Add(Tabs)
-            Controls.Add(menu)
-            MainMenuStrip = menu
+            Controls.Add(menuBar)
+            MainMenuStrip = menuBar
         End Sub
 
         Private Function MenuItem(x As XElement) As ToolStripMenuItem
@@ -249,13 +263,22 @@ Namespace Foxtable
         End Function
 
         Friend Function FindItem(name As String) As ToolStripItem
-            Dim found() As ToolStripItem = menu.Items.Find(name, True)
-            If found.Length = 0 Then Throw New ArgumentException("No menu item named " & name)
-            Return found(0)
+            Dim found As ToolStripItem = Find(menuBar.Items, name)
+            If found Is Nothing Then Throw New ArgumentException("No menu item named " & name)
+            Return found
+        End Function
+
+        Private Shared Function Find(items As ToolStripItemCollection, name As String) As ToolStripItem
+            For Each item As ToolStripItem In items
+                If item.Name = name Then Return item
+                Dim inner As ToolStripItem = If(TypeOf item Is ToolStripMenuItem, Find(DirectCast(item, ToolStripMenuItem).DropDownItems, name), Nothing)
+                If inner IsNot Nothing Then Return inner
+            Next
+            Return Nothing
         End Function
 
         Protected Overrides Sub OnFormClosing(e As FormClosingEventArgs)
-            Host.Close()
+            If Me Is Host.MainWindow Then Host.Close()
             MyBase.OnFormClosing(e)
         End Sub
     End Class

@@ -83,14 +83,13 @@ Public Module Harness
 
     ''' <summary>Closes the open message box or input box with the queued answer, noting its text.</summary>
     Private Sub AnswerDialogs(sender As Object, e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+        For Each f As Form In Application.OpenForms.Cast(Of Form)().ToArray()
             If f.GetType().Name = "MessageBoxForm" Then
                 Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
                 Messages.Add(CStr(f.GetType().GetField("msgbox_text", flags).GetValue(f)))
                 Dim wanted As DialogResult = If(answers.Count > 0, answers.Dequeue(), DialogResult.OK)
                 Dim buttons() As Button = DirectCast(f.GetType().GetField("buttons", flags).GetValue(f), Button())
-                Dim b As Button = buttons.FirstOrDefault(Function(x) x IsNot Nothing AndAlso x.DialogResult = wanted)
-                If b Is Nothing Then b = buttons.First(Function(x) x IsNot Nothing)
+                Dim b As Button = buttons.First(Function(x) x IsNot Nothing AndAlso x.Text.Replace("&", "") = wanted.ToString())
                 b.PerformClick()
                 Exit Sub
             ElseIf f.Modal AndAlso inputs.Count > 0 AndAlso f.Controls.OfType(Of TextBox)().Any() Then
