@@ -163,7 +163,7 @@ Namespace Foxtable
         Public Property Form As WinForm.Form
         Public Property Sender As Object
         Public Property Strip As WinForm.Strip
-        Public Property StripItem As Object
+        Public Property StripItem As WinForm.StripItem
     End Class
 
     Public Class TopicLinkEventArgs

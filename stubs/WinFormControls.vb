@@ -339,6 +339,18 @@ Namespace Foxtable.WinForm
             EventSource.Focus()
         End Sub
 
+        ''' <summary>Selects the text of a text, combo, numeric or drop-down box (the code calls it on e.Sender when it gets focus).</summary>
+        Public Sub SelectAll()
+            Dim s As SWF.Control = EventSource
+            If TypeOf s Is SWF.TextBoxBase Then
+                DirectCast(s, SWF.TextBoxBase).SelectAll()
+            ElseIf TypeOf s Is SWF.ComboBox Then
+                DirectCast(s, SWF.ComboBox).SelectAll()
+            ElseIf TypeOf s Is SWF.UpDownBase Then
+                DirectCast(s, SWF.UpDownBase).Select(0, s.Text.Length)
+            End If
+        End Sub
+
         ''' <summary>Raises the control's Click as a user's click does, if it is enabled.</summary>
         Public Sub PerformClick()
             If Base.Enabled Then Raise("Click")
@@ -416,9 +428,6 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        Public Sub SelectAll()
-            Box.SelectAll()
-        End Sub
     End Class
 
     ''' <summary>A font name.</summary>
@@ -616,10 +625,6 @@ Namespace Foxtable.WinForm
 
         Public Sub OpenDropDown()
             Box.DroppedDown = True
-        End Sub
-
-        Public Sub SelectAll()
-            Box.SelectAll()
         End Sub
     End Class
 

@@ -27,6 +27,19 @@ Public Class StartTests
     End Sub
 
     <Fact>
+    Public Sub ANewRowIsSavedAndTakesItsCounterAsIDThroughTheSharedHandlers()
+        Run(Sub()
+                Dim folder As String = OpenProject()
+                Dim row As DataRow = OO_00oOO.DataTables("customerInfo").AddNew()
+                Assert.Equal(row("_Identify"), row("ID"))
+                Dim saved As New System.Data.DataSet
+                saved.ReadXml(Path.Combine(folder, "Source", "Data", "lorvedexData.mdb"), System.Data.XmlReadMode.ReadSchema)
+                Assert.Equal(1, saved.Tables("customerInfo").Rows.Count)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ConfigValuesAreStoredUnderTheirTagAndReadBack()
         Run(Sub()
                 OpenProject()

@@ -166,6 +166,11 @@ Public Class SystemTests
                     Assert.False(OO_00oOO.ConfigBar.Items(item).Enabled, item)
                 Next
                 Assert.Equal("用户行为记录", OO_00oOO.MainTable.Name)
+
+                ' Once locked, later idle calls leave newly opened forms alone.
+                OO_00oOO.Forms("关于").Open()
+                Wait(1500)
+                Assert.True(OO_00oOO.Forms("关于").Opened)
                 CloseProject()
             End Sub)
     End Sub
