@@ -220,8 +220,14 @@ Namespace Foxtable.WinForm
                 Dim c As ControlBase = DirectCast(Activator.CreateInstance(t, True), ControlBase)
                 Items(x.@Name) = c
                 c.Init(Me, x)
-                If c.HasCaption Then container.Controls.Add(New SWF.Label With {.Text = If(x.@Caption, x.@Name), .AutoSize = True, .Margin = New SWF.Padding(3, 8, 0, 3)})
-                container.Controls.Add(c.Base)
+                Dim placed As SWF.Control = c.Base
+                If c.HasCaption Then
+                    ' The caption stays on the line of its control.
+                    placed = New SWF.FlowLayoutPanel With {.AutoSize = True, .WrapContents = False, .Margin = New SWF.Padding(0)}
+                    placed.Controls.Add(New SWF.Label With {.Text = If(x.@Caption, x.@Name), .AutoSize = True, .Margin = New SWF.Padding(3, 8, 0, 3)})
+                    placed.Controls.Add(c.Base)
+                End If
+                container.Controls.Add(placed)
             Next
         End Sub
 
