@@ -23,7 +23,7 @@ Namespace Foxtable
                 old.Base.Rows.Clear()
                 old.Base.Columns.Clear()
                 For Each c As SD.DataColumn In table.Columns
-                    old.Base.Columns.Add(New SD.DataColumn(c.ColumnName, c.DataType) With {.Caption = c.Caption, .MaxLength = c.MaxLength, .Expression = c.Expression})
+                    old.Base.Columns.Add(CopyColumn(c))
                 Next
                 For Each r As SD.DataRow In table.Rows
                     old.Base.ImportRow(r)
@@ -35,15 +35,42 @@ Namespace Foxtable
             OO_00oOO.DataTables.Add(dt)
             Return dt
         End Function
+
+        ''' <summary>A new column of the same name, type, caption, length and expression.</summary>
+        Function CopyColumn(c As SD.DataColumn) As SD.DataColumn
+            Return New SD.DataColumn(c.ColumnName, c.DataType) With {.Caption = c.Caption, .MaxLength = c.MaxLength, .Expression = c.Expression}
+        End Function
     End Module
 
-    Public Class DataTableBuilder
-        Private ReadOnly name As String
-        Private ReadOnly defs As New List(Of SD.DataColumn)
+    ''' <summary>What the table builders share: the name, and Build and BuildDataSource over the table Make makes.</summary>
+    Public MustInherit Class TableBuilder
+        Protected ReadOnly name As String
         Private built As DataTable
 
-        Public Sub New(name As String)
+        Protected Sub New(name As String)
             Me.name = name
+        End Sub
+
+        Protected MustOverride Function Make() As SD.DataTable
+
+        ''' <summary>Makes the table and registers it in DataTables under the builder's name.</summary>
+        Public Sub Build(Optional replace As Boolean = False)
+            built = Register(Make())
+        End Sub
+
+        ''' <summary>The built table (made now, unregistered, when Build was not called).</summary>
+        Public Function BuildDataSource() As DataTable
+            If built Is Nothing Then built = New DataTable(Make(), Nothing)
+            Return built
+        End Function
+    End Class
+
+    Public Class DataTableBuilder
+        Inherits TableBuilder
+        Private ReadOnly defs As New List(Of SD.DataColumn)
+
+        Public Sub New(name As String)
+            MyBase.New(name)
         End Sub
 
         Public Sub AddDef(name As String, type As Type, Optional length As Integer = 0, Optional expression As String = "", Optional caption As String = "")
@@ -58,23 +85,12 @@ Namespace Foxtable
             AddDef(name, type, 0, expression, caption)
         End Sub
 
-        Private Function Make() As SD.DataTable
+        Protected Overrides Function Make() As SD.DataTable
             Dim t As New SD.DataTable(name)
             For Each c As SD.DataColumn In defs
-                t.Columns.Add(New SD.DataColumn(c.ColumnName, c.DataType) With {.Caption = c.Caption, .MaxLength = c.MaxLength, .Expression = c.Expression})
+                t.Columns.Add(CopyColumn(c))
             Next
             Return t
-        End Function
-
-        ''' <summary>Makes the table and registers it in DataTables under the builder's name.</summary>
-        Public Sub Build(Optional replace As Boolean = False)
-            built = Register(Make())
-        End Sub
-
-        ''' <summary>The built table (made now, unregistered, when Build was not called).</summary>
-        Public Function BuildDataSource() As DataTable
-            If built Is Nothing Then built = New DataTable(Make(), Nothing)
-            Return built
         End Function
     End Class
 
@@ -83,9 +99,8 @@ Namespace Foxtable
     ''' value of the VGroups columns (and per total), each cell the sum of the Totals column.
     ''' </summary>
     Public Class CrossTableBuilder
-        Private ReadOnly name As String
+        Inherits TableBuilder
         Private ReadOnly source As DataTable
-        Private built As DataTable
         Public Property Filter As String
         Public ReadOnly Property HGroups As New CrossGroups
         Public ReadOnly Property VGroups As New CrossGroups
@@ -94,7 +109,7 @@ Namespace Foxtable
         Public Property Subtotal As Boolean
 
         Public Sub New(name As String, source As DataTable)
-            Me.name = name
+            MyBase.New(name)
             Me.source = source
         End Sub
 
@@ -158,7 +173,7 @@ Namespace Foxtable
             Return String.Join(ChrW(1), key.Select(Function(v) If(IsDBNull(v), "", v.ToString())))
         End Function
 
-        Private Function Make() As SD.DataTable
+        Protected Overrides Function Make() As SD.DataTable
             Dim src As SD.DataTable = source.Base
             Dim rows() As SD.DataRow = src.Select(If(Filter, ""), "", SD.DataViewRowState.CurrentRows)
             Dim hKeys As New Dictionary(Of String, Object())
@@ -225,16 +240,6 @@ Namespace Foxtable
             Next
             result.AcceptChanges()
             Return result
-        End Function
-
-        ''' <summary>Makes the cross table and registers it in DataTables under the builder's name.</summary>
-        Public Sub Build(Optional replace As Boolean = False)
-            built = Register(Make())
-        End Sub
-
-        Public Function BuildDataSource() As DataTable
-            If built Is Nothing Then built = New DataTable(Make(), Nothing)
-            Return built
         End Function
     End Class
 

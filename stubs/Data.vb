@@ -123,28 +123,10 @@ Namespace Foxtable
     End Class
 
     Public Class DataTableCollection
-        Implements IEnumerable(Of DataTable)
-        Private ReadOnly list As New List(Of DataTable)
+        Inherits NamedCollection(Of DataTable)
 
-        Default Public ReadOnly Property Item(name As Object) As DataTable
-            Get
-                Dim n As String = CStr(name)
-                Dim dt As DataTable = list.Find(Function(t) t.Name.Equals(n, StringComparison.OrdinalIgnoreCase))
-                If dt Is Nothing Then Throw New ArgumentException("No table named " & n)
-                Return dt
-            End Get
-        End Property
-
-        Public Function Contains(name As String) As Boolean
-            Return list.Exists(Function(t) t.Name.Equals(name, StringComparison.OrdinalIgnoreCase))
-        End Function
-
-        Friend Sub Add(dt As DataTable)
-            list.Add(dt)
-        End Sub
-
-        Friend Sub Clear()
-            list.Clear()
+        Friend Sub New()
+            MyBase.New("table", Function(t) t.Name)
         End Sub
 
         ''' <summary>Loads a table that stands in a data source but was not loaded yet.</summary>
@@ -157,13 +139,6 @@ Namespace Foxtable
                 End If
             Next
         End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of DataTable) Implements IEnumerable(Of DataTable).GetEnumerator
-            Return list.ToList().GetEnumerator()
-        End Function
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
     Public Class DataTable

@@ -112,6 +112,57 @@ Namespace Foxtable
         End Property
     End Class
 
+    ''' <summary>
+    ''' Items found by name, case ignored (DataTables, Tables, Forms): the item of a name (an error
+    ''' if none), Contains, and For Each over a copy, so the loop may change the collection.
+    ''' </summary>
+    Public Class NamedCollection(Of T As Class)
+        Implements IEnumerable(Of T)
+        Friend ReadOnly list As New List(Of T)
+        Private ReadOnly kind As String
+        Private ReadOnly itemName As Func(Of T, String)
+
+        ''' <param name="kind">What the items are, for the error ("table", "form").</param>
+        ''' <param name="itemName">An item's name.</param>
+        Friend Sub New(kind As String, itemName As Func(Of T, String))
+            Me.kind = kind
+            Me.itemName = itemName
+        End Sub
+
+        ''' <summary>True for the items of that name.</summary>
+        Friend Function Named(name As String) As Predicate(Of T)
+            Return Function(x) itemName(x).Equals(name, StringComparison.OrdinalIgnoreCase)
+        End Function
+
+        Default Public ReadOnly Property Item(name As Object) As T
+            Get
+                Dim n As String = CStr(name)
+                Dim found As T = list.Find(Named(n))
+                If found Is Nothing Then Throw New ArgumentException("No " & kind & " named " & n)
+                Return found
+            End Get
+        End Property
+
+        Public Function Contains(name As String) As Boolean
+            Return list.Exists(Named(name))
+        End Function
+
+        Friend Overridable Sub Add(item As T)
+            list.Add(item)
+        End Sub
+
+        Friend Sub Clear()
+            list.Clear()
+        End Sub
+
+        Public Function GetEnumerator() As IEnumerator(Of T) Implements IEnumerable(Of T).GetEnumerator
+            Return list.ToList().GetEnumerator()
+        End Function
+        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return GetEnumerator()
+        End Function
+    End Class
+
     Public Class VarCollection
         Private ReadOnly values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         Default Public Property Item(name As String) As Object

@@ -5,41 +5,21 @@ Imports SD = System.Data
 
 Namespace Foxtable
 
+    ''' <summary>The grid tables: Add replaces a table of the same name, so each name stands once.</summary>
     Public Class TableCollection
-        Implements IEnumerable(Of Table)
-        Private ReadOnly list As New List(Of Table)
+        Inherits NamedCollection(Of Table)
 
-        Default Public ReadOnly Property Item(name As Object) As Table
-            Get
-                Dim n As String = CStr(name)
-                Dim t As Table = list.FindLast(Function(x) x.Name.Equals(n, StringComparison.OrdinalIgnoreCase))
-                If t Is Nothing Then Throw New ArgumentException("No table named " & n)
-                Return t
-            End Get
-        End Property
-
-        Public Function Contains(name As String) As Boolean
-            Return list.Exists(Function(x) x.Name.Equals(name, StringComparison.OrdinalIgnoreCase))
-        End Function
+        Friend Sub New()
+            MyBase.New("table", Function(t) t.Name)
+        End Sub
 
         ''' <summary>Registers a table; a form's table opened again replaces the one before.</summary>
-        Friend Sub Add(t As Table)
-            list.RemoveAll(Function(x) x.Name.Equals(t.Name, StringComparison.OrdinalIgnoreCase))
-            list.Add(t)
+        Friend Overrides Sub Add(t As Table)
+            list.RemoveAll(Named(t.Name))
+            MyBase.Add(t)
             t.Registered = True
             If t.DataTable IsNot Nothing Then t.Raise("AfterLoadTableSetting", New TableEventArgs With {.Table = t})
         End Sub
-
-        Friend Sub Clear()
-            list.Clear()
-        End Sub
-
-        Public Function GetEnumerator() As IEnumerator(Of Table) Implements IEnumerable(Of Table).GetEnumerator
-            Return list.ToList().GetEnumerator()
-        End Function
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
     End Class
 
     Public Class Table

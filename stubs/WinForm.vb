@@ -35,35 +35,18 @@ Imports SWF = System.Windows.Forms
 Namespace Foxtable
 
     Public Class FormCollection
-        Implements IEnumerable(Of WinForm.Form)
-        Private ReadOnly list As New List(Of WinForm.Form)
+        Inherits NamedCollection(Of WinForm.Form)
 
-        Friend Sub Load(definition As XElement)
-            list.Clear()
-            For Each x As XElement In definition.Elements("Form")
-                list.Add(New WinForm.Form(x))
-            Next
+        Friend Sub New()
+            MyBase.New("form", Function(f) f.Name)
         End Sub
 
-        Default Public ReadOnly Property Item(name As Object) As WinForm.Form
-            Get
-                Dim n As String = CStr(name)
-                Dim f As WinForm.Form = list.Find(Function(x) x.Name.Equals(n, StringComparison.OrdinalIgnoreCase))
-                If f Is Nothing Then Throw New ArgumentException("No form named " & n)
-                Return f
-            End Get
-        End Property
-
-        Public Function Contains(name As String) As Boolean
-            Return list.Exists(Function(x) x.Name.Equals(name, StringComparison.OrdinalIgnoreCase))
-        End Function
-
-        Public Function GetEnumerator() As IEnumerator(Of WinForm.Form) Implements IEnumerable(Of WinForm.Form).GetEnumerator
-            Return list.ToList().GetEnumerator()
-        End Function
-        Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return GetEnumerator()
-        End Function
+        Friend Sub Load(definition As XElement)
+            Clear()
+            For Each x As XElement In definition.Elements("Form")
+                Add(New WinForm.Form(x))
+            Next
+        End Sub
     End Class
 
 End Namespace
@@ -212,6 +195,20 @@ Namespace Foxtable.WinForm
             Building = False
         End Sub
 
+        ''' <summary>The control or strip of that name (the form makes its controls first, if not yet); an error if none.</summary>
+        Friend Function Find(Of T)(list As Dictionary(Of String, T), name As String, kind As String) As T
+            Build()
+            Dim found As T = Nothing
+            If Not list.TryGetValue(name, found) Then Throw New ArgumentException("No " & kind & " named " & name & " on form " & Me.Name)
+            Return found
+        End Function
+
+        ''' <summary>Whether the list has that name (the form makes its controls first, if not yet).</summary>
+        Friend Function Has(Of T)(list As Dictionary(Of String, T), name As String) As Boolean
+            Build()
+            Return list.ContainsKey(name)
+        End Function
+
         ''' <summary>Makes the Control elements under a definition element and puts them in a container.</summary>
         Friend Sub AddControls(container As SWF.Control, parent As XElement)
             For Each x As XElement In parent.Elements("Control")
@@ -303,16 +300,12 @@ Namespace Foxtable.WinForm
         ''' <summary>A control of the form; a form not opened yet makes its controls now, and Open shows them.</summary>
         Default Public ReadOnly Property Item(name As Object) As Object
             Get
-                form.Build()
-                Dim c As ControlBase = Nothing
-                If Not form.Items.TryGetValue(CStr(name), c) Then Throw New ArgumentException("No control named " & CStr(name) & " on form " & form.Name)
-                Return c
+                Return form.Find(form.Items, CStr(name), "control")
             End Get
         End Property
 
         Public Function Contains(name As Object) As Boolean
-            form.Build()
-            Return form.Items.ContainsKey(CStr(name))
+            Return form.Has(form.Items, CStr(name))
         End Function
     End Class
 
@@ -325,16 +318,12 @@ Namespace Foxtable.WinForm
 
         Default Public ReadOnly Property Item(name As String) As Strip
             Get
-                form.Build()
-                Dim s As Strip = Nothing
-                If Not form.StripList.TryGetValue(name, s) Then Throw New ArgumentException("No strip named " & name & " on form " & form.Name)
-                Return s
+                Return form.Find(form.StripList, name, "strip")
             End Get
         End Property
 
         Public Function Contains(name As String) As Boolean
-            form.Build()
-            Return form.StripList.ContainsKey(name)
+            Return form.Has(form.StripList, name)
         End Function
 
         ''' <summary>A new empty strip; its handlers come from a Strip element of that name, if the form has one.</summary>

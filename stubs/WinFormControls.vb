@@ -435,25 +435,17 @@ Namespace Foxtable.WinForm
         Inherits TextBox
     End Class
 
-    Public Class CheckBox
+    ''' <summary>What CheckBox and RadioButton share: the value is Checked, and a change of it raises CheckedChanged.</summary>
+    Public MustInherit Class CheckControlBase
         Inherits ControlBase
-        Friend Overrides Function MakeBase() As SWF.Control
-            Dim c As New SWF.CheckBox With {.AutoSize = True}
-            AddHandler c.CheckedChanged, Sub()
-                                             Raise("CheckedChanged")
-                                             CheckValue()
-                                         End Sub
-            Return c
-        End Function
 
-        Public Property Checked As Boolean
-            Get
-                Return DirectCast(Base, SWF.CheckBox).Checked
-            End Get
-            Set(value As Boolean)
-                DirectCast(Base, SWF.CheckBox).Checked = value
-            End Set
-        End Property
+        Public MustOverride Property Checked As Boolean
+
+        ''' <summary>A change of Checked: raises CheckedChanged, then checks the value.</summary>
+        Friend Sub CheckedChange()
+            Raise("CheckedChanged")
+            CheckValue()
+        End Sub
 
         Public Overrides Property Value As Object
             Get
@@ -465,32 +457,38 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    Public Class RadioButton
-        Inherits ControlBase
+    Public Class CheckBox
+        Inherits CheckControlBase
         Friend Overrides Function MakeBase() As SWF.Control
-            Dim c As New SWF.RadioButton With {.AutoSize = True}
-            AddHandler c.CheckedChanged, Sub()
-                                             Raise("CheckedChanged")
-                                             CheckValue()
-                                         End Sub
+            Dim c As New SWF.CheckBox With {.AutoSize = True}
+            AddHandler c.CheckedChanged, Sub() CheckedChange()
             Return c
         End Function
 
-        Public Property Checked As Boolean
+        Public Overrides Property Checked As Boolean
+            Get
+                Return DirectCast(Base, SWF.CheckBox).Checked
+            End Get
+            Set(value As Boolean)
+                DirectCast(Base, SWF.CheckBox).Checked = value
+            End Set
+        End Property
+    End Class
+
+    Public Class RadioButton
+        Inherits CheckControlBase
+        Friend Overrides Function MakeBase() As SWF.Control
+            Dim c As New SWF.RadioButton With {.AutoSize = True}
+            AddHandler c.CheckedChanged, Sub() CheckedChange()
+            Return c
+        End Function
+
+        Public Overrides Property Checked As Boolean
             Get
                 Return DirectCast(Base, SWF.RadioButton).Checked
             End Get
             Set(value As Boolean)
                 DirectCast(Base, SWF.RadioButton).Checked = value
-            End Set
-        End Property
-
-        Public Overrides Property Value As Object
-            Get
-                Return Checked
-            End Get
-            Set(value As Object)
-                Checked = Not (value Is Nothing OrElse IsDBNull(value)) AndAlso CBool(value)
             End Set
         End Property
     End Class
@@ -519,10 +517,25 @@ Namespace Foxtable.WinForm
         End Function
     End Class
 
-    ''' <summary>A combo box: its items come from ComboList ("a|b|c") or from a table's rows (strings shown).</summary>
-    Public Class ComboBox
+    ''' <summary>
+    ''' What ComboBox and ListBox share: items from ComboList ("a|b|c") or from a table's rows (strings
+    ''' shown), and the selection by index or by an item's text.
+    ''' </summary>
+    Public MustInherit Class ListControlBase(Of TItems As IList)
         Inherits ControlBase
-        Private source As RowSource
+        Friend source As RowSource
+
+        ''' <summary>The box's items (SWF.ComboBox.ObjectCollection, SWF.ListBox.ObjectCollection).</summary>
+        Public MustOverride ReadOnly Property Items As TItems
+
+        ''' <summary>The box's own Items.AddRange.</summary>
+        Friend MustOverride Sub AddItems(texts As Object())
+
+        ''' <summary>The box's own FindStringExact: the index of the item of that text, or -1.</summary>
+        Friend MustOverride Function FindExact(text As String) As Integer
+
+        ''' <summary>The box's own SelectedItem.</summary>
+        Friend MustOverride ReadOnly Property BoxItem As Object
 
         Friend Overrides ReadOnly Property HasCaption As Boolean
             Get
@@ -530,33 +543,82 @@ Namespace Foxtable.WinForm
             End Get
         End Property
 
+        ''' <summary>A change of selection: raises SelectedIndexChanged, then checks the value.</summary>
+        Friend Sub SelectionChanged()
+            Raise("SelectedIndexChanged")
+            CheckValue()
+        End Sub
+
+        Friend Overrides Sub Setup()
+            If Def.@DataTable IsNot Nothing Then
+                source = New RowSource(Def)
+                Fill()
+            End If
+            If Def.@ComboList IsNot Nothing Then ComboList = Def.@ComboList
+        End Sub
+
+        ''' <summary>Adds the texts of the source's rows to the items.</summary>
+        Friend Overridable Sub Fill()
+            AddItems(source.Texts())
+        End Sub
+
+        Public Property ComboList As String
+            Get
+                Return String.Join("|", Items.Cast(Of Object).Select(Function(o) CStr(o)))
+            End Get
+            Set(value As String)
+                Items.Clear()
+                If Not String.IsNullOrEmpty(value) Then AddItems(value.Split("|"c))
+            End Set
+        End Property
+
+        Public Property SelectedIndex As Integer
+            Get
+                Return DirectCast(Base, SWF.ListControl).SelectedIndex
+            End Get
+            Set(value As Integer)
+                DirectCast(Base, SWF.ListControl).SelectedIndex = value
+            End Set
+        End Property
+
+        ''' <summary>The selected item's text, or Nothing.</summary>
+        Public Property SelectedValue As Object
+            Get
+                Return BoxItem
+            End Get
+            Set(value As Object)
+                SelectedIndex = FindExact(CStr(value))
+            End Set
+        End Property
+
+        ''' <summary>Selects the item of the value's text (none for Nothing), then checks the value.</summary>
+        Friend Sub SelectText(value As Object)
+            SelectedIndex = If(value Is Nothing OrElse IsDBNull(value), -1, FindExact(CStr(value)))
+            CheckValue()
+        End Sub
+    End Class
+
+    ''' <summary>A combo box: its items come from ComboList or from a table's rows.</summary>
+    Public Class ComboBox
+        Inherits ListControlBase(Of SWF.ComboBox.ObjectCollection)
+
         Friend Overrides Function MakeBase() As SWF.Control
             Dim c As New SWF.ComboBox With {.Width = 160}
             If Def.@DropDownStyle = "DropDownList" Then c.DropDownStyle = SWF.ComboBoxStyle.DropDownList
-            AddHandler c.SelectedIndexChanged, Sub()
-                                                   Raise("SelectedIndexChanged")
-                                                   CheckValue()
-                                               End Sub
+            AddHandler c.SelectedIndexChanged, Sub() SelectionChanged()
             AddHandler c.DropDown, Sub()
-                                       If source IsNot Nothing Then Refill()
+                                       If source IsNot Nothing Then Fill()
                                        Raise("DropDownOpening")
                                    End Sub
             AddHandler c.DropDownClosed, Sub() Raise("DropDownClosed")
             Return c
         End Function
 
-        Friend Overrides Sub Setup()
-            If Def.@DataTable IsNot Nothing Then
-                source = New RowSource(Def)
-                Refill()
-            End If
-            If Def.@ComboList IsNot Nothing Then ComboList = Def.@ComboList
-        End Sub
-
-        Private Sub Refill()
+        ''' <summary>Fills the items anew from the rows, keeping the text.</summary>
+        Friend Overrides Sub Fill()
             Dim t As String = Box.Text
             Box.Items.Clear()
-            Box.Items.AddRange(source.Texts())
+            MyBase.Fill()
             Box.Text = t
         End Sub
 
@@ -566,39 +628,24 @@ Namespace Foxtable.WinForm
             End Get
         End Property
 
-        Public ReadOnly Property Items As SWF.ComboBox.ObjectCollection
+        Public Overrides ReadOnly Property Items As SWF.ComboBox.ObjectCollection
             Get
                 Return Box.Items
             End Get
         End Property
 
-        Public Property ComboList As String
-            Get
-                Return String.Join("|", Box.Items.Cast(Of Object).Select(Function(o) CStr(o)))
-            End Get
-            Set(value As String)
-                Box.Items.Clear()
-                If Not String.IsNullOrEmpty(value) Then Box.Items.AddRange(value.Split("|"c))
-            End Set
-        End Property
+        Friend Overrides Sub AddItems(texts As Object())
+            Box.Items.AddRange(texts)
+        End Sub
 
-        Public Property SelectedIndex As Integer
-            Get
-                Return Box.SelectedIndex
-            End Get
-            Set(value As Integer)
-                Box.SelectedIndex = value
-            End Set
-        End Property
+        Friend Overrides Function FindExact(text As String) As Integer
+            Return Box.FindStringExact(text)
+        End Function
 
-        ''' <summary>The selected item's text, or Nothing.</summary>
-        Public Property SelectedValue As Object
+        Friend Overrides ReadOnly Property BoxItem As Object
             Get
                 Return Box.SelectedItem
             End Get
-            Set(value As Object)
-                Box.SelectedIndex = Box.FindStringExact(CStr(value))
-            End Set
         End Property
 
         ''' <summary>For items from a table, the row shown (Nothing if none); otherwise the item.</summary>
@@ -615,8 +662,7 @@ Namespace Foxtable.WinForm
             End Get
             Set(value As Object)
                 If Box.DropDownStyle = SWF.ComboBoxStyle.DropDownList Then
-                    Box.SelectedIndex = If(value Is Nothing OrElse IsDBNull(value), -1, Box.FindStringExact(CStr(value)))
-                    CheckValue()
+                    SelectText(value)
                 Else
                     MyBase.Value = value
                 End If
@@ -630,31 +676,13 @@ Namespace Foxtable.WinForm
 
     ''' <summary>A list box: items from ComboList or a table's rows, like ComboBox.</summary>
     Public Class ListBox
-        Inherits ControlBase
-        Private source As RowSource
-
-        Friend Overrides ReadOnly Property HasCaption As Boolean
-            Get
-                Return True
-            End Get
-        End Property
+        Inherits ListControlBase(Of SWF.ListBox.ObjectCollection)
 
         Friend Overrides Function MakeBase() As SWF.Control
             Dim c As New SWF.ListBox With {.Width = 160, .Height = 120, .IntegralHeight = False}
-            AddHandler c.SelectedIndexChanged, Sub()
-                                                   Raise("SelectedIndexChanged")
-                                                   CheckValue()
-                                               End Sub
+            AddHandler c.SelectedIndexChanged, Sub() SelectionChanged()
             Return c
         End Function
-
-        Friend Overrides Sub Setup()
-            If Def.@DataTable IsNot Nothing Then
-                source = New RowSource(Def)
-                Box.Items.AddRange(source.Texts())
-            End If
-            If Def.@ComboList IsNot Nothing Then ComboList = Def.@ComboList
-        End Sub
 
         Private ReadOnly Property Box As SWF.ListBox
             Get
@@ -662,38 +690,24 @@ Namespace Foxtable.WinForm
             End Get
         End Property
 
-        Public ReadOnly Property Items As SWF.ListBox.ObjectCollection
+        Public Overrides ReadOnly Property Items As SWF.ListBox.ObjectCollection
             Get
                 Return Box.Items
             End Get
         End Property
 
-        Public Property ComboList As String
-            Get
-                Return String.Join("|", Box.Items.Cast(Of Object).Select(Function(o) CStr(o)))
-            End Get
-            Set(value As String)
-                Box.Items.Clear()
-                If Not String.IsNullOrEmpty(value) Then Box.Items.AddRange(value.Split("|"c))
-            End Set
-        End Property
+        Friend Overrides Sub AddItems(texts As Object())
+            Box.Items.AddRange(texts)
+        End Sub
 
-        Public Property SelectedIndex As Integer
-            Get
-                Return Box.SelectedIndex
-            End Get
-            Set(value As Integer)
-                Box.SelectedIndex = value
-            End Set
-        End Property
+        Friend Overrides Function FindExact(text As String) As Integer
+            Return Box.FindStringExact(text)
+        End Function
 
-        Public Property SelectedValue As Object
+        Friend Overrides ReadOnly Property BoxItem As Object
             Get
                 Return Box.SelectedItem
             End Get
-            Set(value As Object)
-                Box.SelectedIndex = Box.FindStringExact(CStr(value))
-            End Set
         End Property
 
         Public ReadOnly Property SelectedItem As Object
@@ -709,8 +723,7 @@ Namespace Foxtable.WinForm
                 Return Box.SelectedItem
             End Get
             Set(value As Object)
-                Box.SelectedIndex = If(value Is Nothing OrElse IsDBNull(value), -1, Box.FindStringExact(CStr(value)))
-                CheckValue()
+                SelectText(value)
             End Set
         End Property
     End Class
