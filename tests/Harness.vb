@@ -109,6 +109,14 @@ Public Module Harness
         End While
     End Sub
 
+    ''' <summary>Lets the program run until the condition holds, five seconds at most.</summary>
+    Public Sub WaitFor(condition As Func(Of Boolean))
+        Dim until As Date = Now.AddSeconds(5)
+        While Not condition() AndAlso Now < until
+            Wait(50)
+        End While
+    End Sub
+
     Public Sub CloseProject()
         Host.Close()
     End Sub

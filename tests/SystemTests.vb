@@ -158,7 +158,7 @@ Public Class SystemTests
                 Dim setting As DataRow = OO_00oOO.DataTables("用户行为记录").Find("行为名称 = '锁屏时间'")
                 Assert.Equal(60000, CInt(setting("行为属性")))
                 Host.LastInputTick = Environment.TickCount - 61000
-                Wait(1500)
+                WaitFor(Function() OO_00oOO.Forms("锁屏界面").Opened)
                 Assert.False(OO_00oOO.Forms("关于").Opened)
                 Assert.True(OO_00oOO.Forms("锁屏界面").Opened)
                 Assert.Equal("是", setting("属性二"))
