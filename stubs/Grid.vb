@@ -30,6 +30,7 @@ Namespace Foxtable
         Private ReadOnly definition As XElement
         Private part As String
         Private formName As String
+        Private ReadOnly checkedRows As New HashSet(Of SD.DataRow)
         Friend Registered As Boolean
 
         Public Property ExtendLastCol As Boolean
@@ -65,6 +66,22 @@ Namespace Foxtable
             AddHandler Grid.CellEndEdit, Sub(s, e) RaiseCell("AfterEdit", e.RowIndex, e.ColumnIndex)
             AddHandler Grid.KeyDown, Sub(s, e) Raise("KeyDown", New KeyEventArgs With {.Table = Me, .KeyCode = e.KeyCode})
             AddHandler Grid.CellPainting, AddressOf PaintCell
+            AddHandler Grid.RowHeaderMouseClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.RowIndex < Binding.Count Then ToggleCheck(e.RowIndex)
+            AddHandler Grid.CellMouseEnter, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("MouseEnterCell", e.RowIndex, e.ColumnIndex)
+            AddHandler Grid.CellMouseLeave, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("MouseLeaveCell", e.RowIndex, e.ColumnIndex)
+            AddHandler Grid.MouseUp, Sub(s, e) If e.Button = MouseButtons.Right Then Raise("BeforeShowContextMenu", New BeforeShowContextMenuEventArgs With {.Table = Me})
+            AddHandler Grid.EditingControlShowing, Sub(s, e)
+                                                       RemoveHandler e.Control.KeyPress, AddressOf EditKeyPress
+                                                       AddHandler e.Control.KeyPress, AddressOf EditKeyPress
+                                                   End Sub
+            AddHandler Grid.RowPrePaint, Sub(s, e)
+                                             Dim args As DrawRowEventArgs = Raise("BeforeDrawRow", New DrawRowEventArgs With {.Table = Me, .Height = Grid.Rows(e.RowIndex).Height})
+                                             If args.Height > 0 AndAlso args.Height <> Grid.Rows(e.RowIndex).Height Then Grid.Rows(e.RowIndex).Height = args.Height
+                                         End Sub
+        End Sub
+
+        Private Sub EditKeyPress(sender As Object, e As KeyPressEventArgs)
+            e.Handled = Raise("KeyPressEdit", New KeyPressEditEventArgs With {.Table = Me, .Col = Cols(Grid.CurrentCell.ColumnIndex)}).Cancel
         End Sub
 
         ''' <summary>The project's definition of this table: a main Table, or a form's Table control.</summary>
@@ -104,12 +121,15 @@ Namespace Foxtable
             If definition Is Nothing Then Exit Sub
             Dim args As New DrawCellEventArgs With {.Table = Me, .Row = Rows(e.RowIndex), .Col = Cols(e.ColumnIndex), .Graphics = e.Graphics,
                 .X = e.CellBounds.X, .Y = e.CellBounds.Y, .Width = e.CellBounds.Width, .Height = e.CellBounds.Height, .Text = CStr(If(e.FormattedValue, ""))}
+            ' The handler paints over the cell's background; the text (its own, if it set one) goes on top.
+            e.PaintBackground(e.CellBounds, True)
             Raise("DrawCell", args)
             If args.Text <> CStr(If(e.FormattedValue, "")) Then
-                e.PaintBackground(e.CellBounds, True)
                 TextRenderer.DrawText(e.Graphics, args.Text, Grid.Font, e.CellBounds, Grid.ForeColor, TextFormatFlags.VerticalCenter)
-                e.Handled = True
+            Else
+                e.PaintContent(e.CellBounds)
             End If
+            e.Handled = True
         End Sub
 
         Public ReadOnly Property DataTable As DataTable
@@ -241,10 +261,21 @@ Namespace Foxtable
         Public Sub HideToolTip()
         End Sub
 
-        ''' <summary>The rows whose check box is ticked: none, the grid shows no check column.</summary>
+        ''' <summary>The rows ticked in the row header, in the order shown.</summary>
         Public Function GetCheckedRows() As List(Of Row)
-            Return New List(Of Row)
+            Return Rows.Where(Function(r) checkedRows.Contains(r.Base)).ToList()
         End Function
+
+        ''' <summary>A click on a row's header ticks it (unless BeforeCheckRow cancels) or clears its tick.</summary>
+        Private Sub ToggleCheck(rowIndex As Integer)
+            Dim r As Row = Rows(rowIndex)
+            If checkedRows.Remove(r.Base) Then
+                Grid.Rows(rowIndex).HeaderCell.Value = Nothing
+            ElseIf Not Raise("BeforeCheckRow", New RowColEventArgs With {.Table = Me, .Row = r}).Cancel Then
+                checkedRows.Add(r.Base)
+                Grid.Rows(rowIndex).HeaderCell.Value = "√"
+            End If
+        End Sub
 
         ''' <summary>Printing: the table's rows go as text to a file under the project folder.</summary>
         Public Sub Print(Optional preview As Boolean = False, Optional showDialog As Boolean = False)
