@@ -20,7 +20,7 @@
 '       <Item Name="a" Text=".." Click=".." Type="Separator"><Item .. /></Item>
 '     </Strip>
 '   </Form>
-' Type is the WinForm class name (Button, TextBox, Label, CheckBox, RadioButton, ComboBox, ListBox,
+' Type is the WinForm class name (Button, TextBox, Label, CheckBox, ComboBox, ListBox,
 ' DateTimePicker, NumericComboBox, DropDownBox, FontPicker, PictureBox, ProgressBar, WebBrowser,
 ' Panel, SplitContainer, TabControl, TreeView, ListView, Chart, TopicBar, RecordGrid, Table).
 ' An event attribute holds a handler "part:Method" (bare "Method" = part 001); the handler gets the

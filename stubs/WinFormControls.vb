@@ -223,15 +223,6 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        Public Property Left As Integer
-            Get
-                Return Base.Left
-            End Get
-            Set(value As Integer)
-                Base.Left = value
-            End Set
-        End Property
-
         Public Property Width As Integer
             Get
                 Return Base.Width
@@ -335,10 +326,6 @@ Namespace Foxtable.WinForm
             EventSource.Select()
         End Sub
 
-        Public Sub Focus()
-            EventSource.Focus()
-        End Sub
-
         ''' <summary>Selects the text of a text, combo, numeric or drop-down box (the code calls it on e.Sender when it gets focus).</summary>
         Public Sub SelectAll()
             Dim s As SWF.Control = EventSource
@@ -435,37 +422,19 @@ Namespace Foxtable.WinForm
         Inherits TextBox
     End Class
 
-    ''' <summary>What CheckBox and RadioButton share: the value is Checked, and a change of it raises CheckedChanged.</summary>
-    Public MustInherit Class CheckControlBase
-        Inherits ControlBase
-
-        Public MustOverride Property Checked As Boolean
-
-        ''' <summary>A change of Checked: raises CheckedChanged, then checks the value.</summary>
-        Friend Sub CheckedChange()
-            Raise("CheckedChanged")
-            CheckValue()
-        End Sub
-
-        Public Overrides Property Value As Object
-            Get
-                Return Checked
-            End Get
-            Set(value As Object)
-                Checked = Not (value Is Nothing OrElse IsDBNull(value)) AndAlso CBool(value)
-            End Set
-        End Property
-    End Class
-
+    ''' <summary>A check box: its value is Checked, and a change of it raises CheckedChanged.</summary>
     Public Class CheckBox
-        Inherits CheckControlBase
+        Inherits ControlBase
         Friend Overrides Function MakeBase() As SWF.Control
             Dim c As New SWF.CheckBox With {.AutoSize = True}
-            AddHandler c.CheckedChanged, Sub() CheckedChange()
+            AddHandler c.CheckedChanged, Sub()
+                                             Raise("CheckedChanged")
+                                             CheckValue()
+                                         End Sub
             Return c
         End Function
 
-        Public Overrides Property Checked As Boolean
+        Public Property Checked As Boolean
             Get
                 Return DirectCast(Base, SWF.CheckBox).Checked
             End Get
@@ -473,22 +442,13 @@ Namespace Foxtable.WinForm
                 DirectCast(Base, SWF.CheckBox).Checked = value
             End Set
         End Property
-    End Class
 
-    Public Class RadioButton
-        Inherits CheckControlBase
-        Friend Overrides Function MakeBase() As SWF.Control
-            Dim c As New SWF.RadioButton With {.AutoSize = True}
-            AddHandler c.CheckedChanged, Sub() CheckedChange()
-            Return c
-        End Function
-
-        Public Overrides Property Checked As Boolean
+        Public Overrides Property Value As Object
             Get
-                Return DirectCast(Base, SWF.RadioButton).Checked
+                Return Checked
             End Get
-            Set(value As Boolean)
-                DirectCast(Base, SWF.RadioButton).Checked = value
+            Set(value As Object)
+                Checked = Not (value Is Nothing OrElse IsDBNull(value)) AndAlso CBool(value)
             End Set
         End Property
     End Class
@@ -912,15 +872,6 @@ Namespace Foxtable.WinForm
                 DirectCast(Base, SWF.ProgressBar).Value = CInt(value)
             End Set
         End Property
-
-        Public Property Maximum As Integer
-            Get
-                Return DirectCast(Base, SWF.ProgressBar).Maximum
-            End Get
-            Set(value As Integer)
-                DirectCast(Base, SWF.ProgressBar).Maximum = value
-            End Set
-        End Property
     End Class
 
     ''' <summary>A page of text; no browser engine runs here, so Print prints that text.</summary>
@@ -929,15 +880,6 @@ Namespace Foxtable.WinForm
         Friend Overrides Function MakeBase() As SWF.Control
             Return New SWF.RichTextBox With {.Width = 600, .Height = 400, .ReadOnly = True}
         End Function
-
-        Public Property DocumentText As String
-            Get
-                Return Text
-            End Get
-            Set(value As String)
-                Text = value
-            End Set
-        End Property
 
         Public Sub Print()
             Dim doc As New PrintDoc
