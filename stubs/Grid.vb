@@ -423,11 +423,11 @@ Namespace Foxtable
         End Sub
 
         Public Sub Delete()
-            Base.Delete()
+            DataRow.Delete()
         End Sub
 
         Public Sub Reject()
-            Base.RejectChanges()
+            DataRow.Reject()
         End Sub
 
         ''' <summary>A new row of the same table with this row's values.</summary>
