@@ -102,7 +102,8 @@ Namespace Foxtable
         Friend Function Raise(Of T)(eventName As String, e As T) As T
             If definition Is Nothing Then Return e
             Dim reference As String = definition.Attribute(eventName)?.Value
-            If reference Is Nothing AndAlso part IsNot Nothing Then reference = part & ":" & eventName
+            ' Part may name several parts ("006_My 002_part"): the first that has the handler serves it.
+            If reference Is Nothing AndAlso part IsNot Nothing Then reference = part.Split(" "c).Select(Function(p) p & ":" & eventName).FirstOrDefault(Function(r) Host.FindHandler(r) IsNot Nothing)
             Dim m = Host.FindHandler(reference)
             If m Is Nothing Then Return e
             Dim formArg = GetType(T).GetProperty("Form")

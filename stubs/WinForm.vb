@@ -10,6 +10,7 @@
 '              BindingField="table.column" Width=".." Height=".." Enabled="False" Visible="False"
 '              Click=".." ValueChanged=".." .. />
 '     <Control Name="Table1" Type="Table" DataTable="Login" Part="016_My" Filter=".." />
+'       (Part="006_My 002_part": each grid event goes to the first of these parts that has its handler)
 '     <Control Name="Panel1" Type="Panel"><Control .. /></Control>
 '     <Control Name="SplitContainer1" Type="SplitContainer"><Panel1><Control/></Panel1><Panel2/></Control>
 '     <Control Name="TabControl1" Type="TabControl"><Page Name="p1" Text=".."><Control/></Page></Control>
