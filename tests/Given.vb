@@ -1,0 +1,77 @@
+''' <summary>
+''' Buildings, floors and rooms for any test, made as a user of 基础设置 makes them (the project must be
+''' open). Building and floor IDs are fangwuTable IDs, as the tree's node names are.
+''' </summary>
+Public Module Given
+
+    ''' <summary>Adds a building (新增楼房 in 基础设置, name and NCfree fee items in 编辑楼房) and its floors
+    ''' 1层 .. n层 (新增楼层 on the building's node); returns the building's ID.</summary>
+    Public Function Building(name As String, Optional floors As Integer = 1, Optional feeItems As Integer = 0) As Integer
+        Dim f As WinForm.Form = OO_00oOO.Forms("基础设置")
+        If Not f.Opened Then f.Open()
+        f.Controls("新增楼房").PerformClick()
+        Dim edit As WinForm.Form = OO_00oOO.Forms("编辑楼房")
+        edit.Controls("TextName").Value = name
+        edit.Controls("NCfree").Value = feeItems
+        edit.Controls("确定").PerformClick()
+        Dim id As Integer = IdOf(name, 0)
+        For i As Integer = 1 To floors
+            Floor(id, i & "层")
+        Next
+        Return id
+    End Function
+
+    ''' <summary>Adds a floor to the building (新增楼层 with its node selected); returns the floor's ID.</summary>
+    Public Function Floor(building As Integer, name As String) As Integer
+        Dim f As WinForm.Form = OO_00oOO.Forms("基础设置")
+        SelectNode(building)
+        f.Controls("新增楼层").PerformClick()
+        Dim edit As WinForm.Form = OO_00oOO.Forms("编辑楼房")
+        edit.Controls("TextName").Value = name
+        edit.Controls("确定").PerformClick()
+        Return IdOf(name, building)
+    End Function
+
+    ''' <summary>
+    ''' Adds rooms of one area and type to a floor; returns their IDs. The code holds no handler for
+    ''' 编辑房间's add button, so the rows are added to fangwuTable as the code's readers take rooms
+    ''' (levelType 房间, fuID the floor, louID the building), through the table's shared handlers (ID, save).
+    ''' </summary>
+    Public Function Rooms(building As Integer, floor As Integer, area As Double, type As String, ParamArray names() As String) As Integer()
+        Dim dt As DataTable = OO_00oOO.DataTables("fangwuTable")
+        Dim ids As New List(Of Integer)
+        For Each n As String In names
+            Dim r As DataRow = dt.AddNew()
+            r("fuID") = floor
+            r("louID") = building
+            r("fwName") = n
+            r("levelType") = "房间"
+            r("fwArea") = area
+            r("housingType") = type
+            r("roompic") = "H_fw_"
+            r("addDate") = Date.Today
+            ids.Add(CInt(r("ID")))
+        Next
+        dt.Save()
+        Return ids.ToArray()
+    End Function
+
+    ''' <summary>Selects the building's or floor's node in 基础设置's tree, as a click on it does.</summary>
+    Public Sub SelectNode(id As Integer)
+        Dim tree As WinForm.TreeView = OO_00oOO.Forms("基础设置").Controls("fwTree")
+        tree.SelectedNode = Find(tree.Nodes, CStr(id))
+    End Sub
+
+    Private Function Find(nodes As WinForm.TreeNodes, name As String) As WinForm.TreeNode
+        For Each n As WinForm.TreeNode In nodes
+            If n.Name = name Then Return n
+            Dim inner As WinForm.TreeNode = Find(n.Nodes, name)
+            If inner IsNot Nothing Then Return inner
+        Next
+        Return Nothing
+    End Function
+
+    Private Function IdOf(name As String, parent As Integer) As Integer
+        Return CInt(OO_00oOO.DataTables("fangwuTable").Select("fuID = " & parent & " and usingState = 1").First(Function(r) CStr(r("fwName")) = name)("ID"))
+    End Function
+End Module
