@@ -60,4 +60,45 @@ Public Class RoomsTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub RoomsOfTheSelectedFloorAreListedWithTheirAreaAndType()
+        Run(Sub()
+                OpenProject()
+                Dim b As Integer = Given.Building("A座", 0)
+                Dim f1 As Integer = Given.Floor(b, "1层")
+                Dim f2 As Integer = Given.Floor(b, "2层")
+                Dim basic As WinForm.Form = Form("基础设置")
+
+                ' 新增房间 wants a floor; on a floor it opens 编辑房间 in that mode.
+                Given.SelectNode(b)
+                basic.Controls("新增房间").PerformClick()
+                Assert.Equal("请选择要新增房间的楼层!", Messages.Last())
+                Given.SelectNode(f1)
+                basic.Controls("新增房间").PerformClick()
+                Assert.True(Form("编辑房间").Opened)
+                Assert.Equal("新增房间", basic.Controls("btn_sx").Text)
+                Form("编辑房间").Controls("btnReturn").PerformClick()
+                Assert.False(Form("编辑房间").Opened)
+
+                Given.Rooms(b, f1, 25.5, "单间", "101", "102")
+                Given.Rooms(b, f2, 40, "一房一厅", "201")
+                basic.Controls("Tab_loufang").SelectedIndex = 1
+                Dim pigai As WinForm.ListBox = basic.Controls("Pigai")
+                Dim grid As Table = OO_00oOO.Tables("基础设置_TablePigai")
+                Assert.Equal("房间名字", pigai.Value)
+                pigai.Value = "房间面积"
+                Assert.Equal({"101", "102"}, grid.Rows.Select(Function(r) CStr(r("fwName"))))
+                Assert.All(grid.Rows, Sub(r) Assert.Equal(25.5, CDbl(r("fwArea"))))
+                Assert.True(grid.Cols("fwArea").Visible)
+                Assert.False(grid.Cols("housingType").Visible)
+                pigai.Value = "房间类型"
+                Assert.True(grid.Cols("housingType").Visible)
+                Assert.All(grid.Rows, Sub(r) Assert.Equal("单间", r("housingType")))
+                Given.SelectNode(f2)
+                Assert.Equal({"201"}, grid.Rows.Select(Function(r) CStr(r("fwName"))))
+                Assert.Equal("一房一厅", grid.Rows(0)("housingType"))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
