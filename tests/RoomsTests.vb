@@ -101,4 +101,120 @@ Public Class RoomsTests
                 CloseProject()
             End Sub)
     End Sub
+
+    ''' <summary>Picks an item of the tree's menu on the node of that row ID.</summary>
+    Private Shared Sub MenuOn(id As Integer, item As String)
+        Given.SelectNode(id)
+        Form("基础设置").Strips("楼房树右键菜单").Items(item).PerformClick()
+    End Sub
+
+    ''' <summary>Types the text into the tree's label edit box and ends the edit, as Enter does.</summary>
+    Private Shared Sub TypeLabel(text As String)
+        Dim t As System.Windows.Forms.TreeView = Form("基础设置").BaseForm.Controls.Find("fwTree", True).OfType(Of System.Windows.Forms.TreeView)().Single()
+        t.Controls.OfType(Of System.Windows.Forms.TextBox)().Single().Text = text
+        t.SelectedNode.EndEdit(False)
+    End Sub
+
+    <Fact>
+    Public Sub TheTreeMenuDeletesOnlyEmptyBuildingsAndFloorsAndRefusesUsedNames()
+        Run(Sub()
+                OpenProject()
+                Dim a As Integer = Given.Building("A座", 0)
+                Dim f1 As Integer = Given.Floor(a, "1层")
+                Dim f2 As Integer = Given.Floor(a, "2层")
+                Dim b As Integer = Given.Building("B座", 0)
+                Given.Rooms(a, f1, 30, "单间", "101")
+
+                Answer(DialogResult.Yes)
+                MenuOn(a, "删除楼房")
+                Assert.Equal("楼房下有楼层,不允许删除楼房,请先删除楼层!", Messages.Last())
+                Answer(DialogResult.Yes)
+                MenuOn(f1, "删除楼层")
+                Assert.Equal("楼层下有房间,不允许删除楼层,请先删除房间!", Messages.Last())
+                Answer(DialogResult.No)
+                MenuOn(f2, "删除楼层")
+                Assert.Equal(1, Rows("ID = " & f2 & " and usingState = 1").Count)
+                Answer(DialogResult.Yes)
+                MenuOn(f2, "删除楼层")
+                Assert.Equal("删除成功!", Messages.Last())
+                Answer(DialogResult.Yes)
+                MenuOn(b, "删除楼房")
+                Assert.Equal("删除成功!", Messages.Last())
+                Assert.Equal(2, Rows("usingState = 0 and ID in (" & f2 & "," & b & ")").Count)
+                Assert.Equal({"A座"}, Tree().Nodes(0).Nodes.Select(Function(n) n.Text))
+                Assert.Equal({"1层"}, Tree().Nodes(0).Nodes(0).Nodes.Select(Function(n) n.Text))
+
+                ' Renaming: an empty name, or the name of another building (a deleted one too), is refused.
+                MenuOn(a, "编辑楼房")
+                TypeLabel("")
+                Assert.Equal("名称不可以为空!", Messages.Last())
+                MenuOn(a, "编辑楼房")
+                TypeLabel("B座")
+                Assert.Equal("已经有相同名称的楼房了", Messages.Last())
+                Assert.Equal("A座", Tree().Nodes(0).Nodes(0).Text)
+                Assert.Equal("A座", Rows("ID = " & a).Single()("fwName"))
+                CloseProject()
+            End Sub)
+    End Sub
+    ''' <summary>
+    ''' Clicks a cell of the grid (or, click False, presses F2 on it); where its editing starts, types
+    ''' the value and ends the edit. False where no editing started.
+    ''' </summary>
+    Private Shared Function EditCell(grid As Table, row As Integer, col As String, value As Object, Optional click As Boolean = True) As Boolean
+        Dim g As DataGridView = grid.Grid
+        g.CurrentCell = g.Rows(row).Cells(col)
+        If click Then
+            GetType(DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(g.CurrentCell.ColumnIndex, row)})
+        Else
+            g.BeginEdit(True)
+        End If
+        If Not g.IsCurrentCellInEditMode Then Return False
+        If g.EditingControl IsNot Nothing Then
+            g.EditingControl.Text = CStr(value)
+        Else
+            DirectCast(g.CurrentCell, IDataGridViewEditingCell).EditingCellFormattedValue = value
+            g.NotifyCurrentCellDirty(True)
+        End If
+        g.EndEdit()
+        Return True
+    End Function
+
+    <Fact>
+    Public Sub BatchEditsRoomNamesAndAreasAndCopiesABuildingsSettingsToRoomsWithoutTheirOwn()
+        Run(Sub()
+                OpenProject()
+                Dim a As Integer = Given.Building("A座", 0)
+                Dim f1 As Integer = Given.Floor(a, "1层")
+                Dim rooms() As Integer = Given.Rooms(a, f1, 20, "单间", "101", "102")
+                Dim basic As WinForm.Form = Form("基础设置")
+                Dim pigai As WinForm.ListBox = basic.Controls("Pigai")
+                Dim grid As Table = OO_00oOO.Tables("基础设置_TablePigai")
+                Given.SelectNode(f1)
+                basic.Controls("Tab_loufang").SelectedIndex = 1
+
+                ' 房间名字: a click on a name edits it.
+                Assert.True(EditCell(grid, 0, "fwName", "101A"))
+                Assert.Equal("101A", Rows("ID = " & rooms(0)).Single()("fwName"))
+                ' 房间面积: a click on an area edits it; a name stays locked even through F2.
+                pigai.Value = "房间面积"
+                Assert.True(EditCell(grid, 1, "fwArea", "35.5"))
+                Assert.Equal(35.5, CDbl(Rows("ID = " & rooms(1)).Single()("fwArea")))
+                Assert.False(EditCell(grid, 1, "fwName", "X", False))
+                Assert.Equal("102", Rows("ID = " & rooms(1)).Single()("fwName"))
+                ' Room 102 gets its own setting (收费提醒 shows IndSetting).
+                pigai.Value = "收费提醒"
+                Assert.True(EditCell(grid, 1, "IndSetting", True, False))
+                Assert.Equal(1, Rows("IndSetting = 1").Count)
+
+                ' The building's own row: its new type goes to its floor and to 101, not to 102.
+                Given.SelectNode(a)
+                pigai.Value = "房间类型"
+                Assert.Equal(a, CInt(grid.Rows.Single()("ID")))
+                Assert.True(EditCell(grid, 0, "housingType", "一房一厅", False))
+                Assert.Equal("一房一厅", Rows("ID = " & f1).Single()("housingType"))
+                Assert.Equal("一房一厅", Rows("ID = " & rooms(0)).Single()("housingType"))
+                Assert.Equal("单间", Rows("ID = " & rooms(1)).Single()("housingType"))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
