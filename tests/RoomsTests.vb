@@ -217,4 +217,25 @@ Public Class RoomsTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub TheFloorCountOfANewBuildingStaysWithin0To30()
+        Run(Sub()
+                OpenProject()
+                Form("新增楼房").Open()
+                Dim count As WinForm.NumericComboBox = Form("新增楼房").Controls("楼层数量")
+                Dim floors As Table = OO_00oOO.Tables("新增楼房_Table1")
+                count.Value = 3
+                Assert.Equal({"第 1 层", "第 2 层", "第 3 层"}, floors.Rows.Select(Function(r) CStr(r("楼层名称"))))
+                Assert.All(floors.Rows, Sub(r) Assert.Equal("套", r("单位")))
+                count.Value = 40
+                Assert.Equal(30, CInt(count.Value))
+                Assert.Equal(30, floors.Rows.Count)
+                Assert.Equal("第 30 层", floors.Rows(29)("楼层名称"))
+                count.Value = -2
+                Assert.Equal(0, CInt(count.Value))
+                Assert.Equal(0, floors.Rows.Count)
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
