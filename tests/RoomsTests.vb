@@ -238,4 +238,27 @@ Public Class RoomsTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ThePagesOf基础设置LoadTheTreeAndThePersonalSettings()
+        Run(Sub()
+                OpenProject()
+                Dim a As Integer = Given.Building("A座", 1)
+                Form("基础设置").Close()
+                Form("基础设置").Open()
+                Assert.Equal(0, Tree().Nodes.Count)
+                Dim pages As WinForm.TabControl = Form("基础设置").Controls("TabControl1")
+                pages.SelectedIndex = 1
+                Dim seal As WinForm.CheckBox = Form("基础设置").Controls("票据印章")
+                Assert.False(seal.Checked)
+                seal.Checked = True
+                Assert.True(CBool(OO_00oOO.DataTables("parameter").Find("paraName = '票据印章'")("moren")))
+                Assert.False(OO_00oOO.DataTables("parameter").HasChanges)
+
+                pages.SelectedIndex = 0
+                Assert.Equal(CStr(a), Tree().SelectedNode.Name)
+                Assert.Equal({"1层"}, Tree().SelectedNode.Nodes.Select(Function(n) n.Text))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
