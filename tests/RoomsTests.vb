@@ -108,6 +108,17 @@ Public Class RoomsTests
         Form("基础设置").Strips("楼房树右键菜单").Items(item).PerformClick()
     End Sub
 
+    ''' <summary>Right-clicks the node of that row ID (0: the root); returns the menu items then shown.</summary>
+    Private Shared Function RightClick(id As Integer) As String()
+        If id = 0 Then Tree().SelectedNode = Tree().Nodes(0) Else Given.SelectNode(id)
+        Dim t As System.Windows.Forms.TreeView = Form("基础设置").BaseForm.Controls.Find("fwTree", True).OfType(Of System.Windows.Forms.TreeView)().Single()
+        GetType(System.Windows.Forms.Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(t, {New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0)})
+        Dim menu As WinForm.Strip = Form("基础设置").Strips("楼房树右键菜单")
+        Dim shown() As String = {"新增楼房", "编辑楼房", "删除楼房", "新增楼层", "编辑楼层", "删除楼层", "新增房间"}.Where(Function(n) menu.Items(n).Visible).ToArray()
+        menu.Close()
+        Return shown
+    End Function
+
     ''' <summary>Types the text into the tree's label edit box and ends the edit, as Enter does.</summary>
     Private Shared Sub TypeLabel(text As String)
         Dim t As System.Windows.Forms.TreeView = Form("基础设置").BaseForm.Controls.Find("fwTree", True).OfType(Of System.Windows.Forms.TreeView)().Single()
@@ -124,6 +135,9 @@ Public Class RoomsTests
                 Dim f2 As Integer = Given.Floor(a, "2层")
                 Dim b As Integer = Given.Building("B座", 0)
                 Given.Rooms(a, f1, 30, "单间", "101")
+                Assert.Equal({"新增楼房"}, RightClick(0))
+                Assert.Equal({"编辑楼房", "删除楼房", "新增楼层"}, RightClick(a))
+                Assert.Equal({"编辑楼层", "删除楼层", "新增房间"}, RightClick(f1))
 
                 Answer(DialogResult.Yes)
                 MenuOn(a, "删除楼房")
