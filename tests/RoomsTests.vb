@@ -111,7 +111,7 @@ Public Class RoomsTests
     ''' <summary>Right-clicks the node of that row ID (0: the root); returns the menu items then shown.</summary>
     Private Shared Function RightClick(id As Integer) As String()
         If id = 0 Then Tree().SelectedNode = Tree().Nodes(0) Else Given.SelectNode(id)
-        Dim t As System.Windows.Forms.TreeView = Form("基础设置").BaseForm.Controls.Find("fwTree", True).OfType(Of System.Windows.Forms.TreeView)().Single()
+        Dim t As System.Windows.Forms.TreeView = Form("基础设置").BaseForm.Controls.Find("fwTree", True).Single()
         GetType(System.Windows.Forms.Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(t, {New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0)})
         Dim menu As WinForm.Strip = Form("基础设置").Strips("楼房树右键菜单")
         Dim shown() As String = {"新增楼房", "编辑楼房", "删除楼房", "新增楼层", "编辑楼层", "删除楼层", "新增房间"}.Where(Function(n) menu.Items(n).Visible).ToArray()
@@ -121,7 +121,7 @@ Public Class RoomsTests
 
     ''' <summary>Types the text into the tree's label edit box and ends the edit, as Enter does.</summary>
     Private Shared Sub TypeLabel(text As String)
-        Dim t As System.Windows.Forms.TreeView = Form("基础设置").BaseForm.Controls.Find("fwTree", True).OfType(Of System.Windows.Forms.TreeView)().Single()
+        Dim t As System.Windows.Forms.TreeView = Form("基础设置").BaseForm.Controls.Find("fwTree", True).Single()
         t.Controls.OfType(Of System.Windows.Forms.TextBox)().Single().Text = text
         t.SelectedNode.EndEdit(False)
     End Sub
@@ -170,6 +170,7 @@ Public Class RoomsTests
                 CloseProject()
             End Sub)
     End Sub
+
     ''' <summary>
     ''' Clicks a cell of the grid (or, click False, presses F2 on it); where its editing starts, types
     ''' the value and ends the edit. False where no editing started.
