@@ -350,6 +350,10 @@ Namespace Foxtable
         Default Public ReadOnly Property Item(name As Object) As Col
             Get
                 Dim c As DataGridViewColumn = If(TypeOf name Is String, table.Grid.Columns(CStr(name)), table.Grid.Columns(CInt(name)))
+                If c Is Nothing AndAlso TypeOf name Is String AndAlso table.DataTable IsNot Nothing AndAlso table.DataTable.Base.Columns.Contains(CStr(name)) Then
+                    ' A column added to the DataTable since the grid was bound: the grid takes it up.
+                    c = table.Grid.Columns(table.Grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = CStr(name), .DataPropertyName = CStr(name), .HeaderText = CStr(name)}))
+                End If
                 If c Is Nothing Then Throw New ArgumentException("No column named " & CStr(name))
                 Return New Col(table, c)
             End Get

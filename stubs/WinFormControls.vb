@@ -537,6 +537,8 @@ Namespace Foxtable.WinForm
                 Return DirectCast(Base, SWF.ListControl).SelectedIndex
             End Get
             Set(value As Integer)
+                ' A list over a table's rows shows them as they are now (rows added since it was made).
+                If source IsNot Nothing AndAlso Items.Count <> source.Rows().Count Then Items.Clear() : Fill()
                 DirectCast(Base, SWF.ListControl).SelectedIndex = value
             End Set
         End Property

@@ -23,6 +23,131 @@ Public Class FeesTests
         Return editing
     End Function
 
+
+    ''' <summary>The fee grid of 基础设置's 费用管理 page (a building's master fee rows).</summary>
+    Private Shared ReadOnly Property Master As Table
+        Get
+            Return OO_00oOO.Tables("基础设置_FreeTable")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property Fees As DataTable
+        Get
+            Return OO_00oOO.DataTables("CostSetting")
+        End Get
+    End Property
+
+    ''' <summary>Opens the project; a building with one floor and rooms 101, 102 (单间), 103 (套房); 基础设置's 费用管理 page shows its fee grid,
+    ''' and 新增费用 has added one fee item (a master row and a row per room). Returns the rooms' IDs.</summary>
+    Private Shared Function BuildingWithAFeeItem() As Integer()
+        OpenProject()
+        Dim b As Integer = Given.Building("A座", 0)
+        Dim floor As Integer = Given.Floor(b, "1层")
+        Dim rooms() As Integer = Given.Rooms(b, floor, 20, "单间", "101", "102").Concat(Given.Rooms(b, floor, 40, "套房", "103")).ToArray()
+        Dim f As WinForm.Form = OO_00oOO.Forms("基础设置")
+        f.Controls("TabControl1").SelectedIndex = f.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
+        Answer(DialogResult.Yes)
+        f.Controls("新增费用").PerformClick()
+        Assert.Equal("费用项目新增成功!", Messages.Last())
+        Return rooms
+    End Function
+
+    <Fact>
+    Public Sub ChoosingAFeeNameSetsItsDefaultsAndSwitchingItOnSelectsIt()
+        Run(Sub()
+                BuildingWithAFeeItem()
+                Assert.Equal(1, Master.Rows.Count)
+                Master.Current("freeName") = "水费"
+                For Each r As DataRow In Fees.Select("")
+                    Assert.Equal({"水费", "元/立方", "用量计费", "水表"}, {r("freeName"), r("Unit"), r("freeType"), r("ybName")})
+                    Assert.Equal({2.0, 1.0, 1.0}, {CDbl(r("precision")), CDbl(r("Rate")), CDbl(r("chargeCycle"))})
+                Next
+                Master.Current("freeName") = "押金"
+                Assert.Equal({"元", "押金", "0"}, {Master.Current("Unit"), Master.Current("freeType"), CStr(Master.Current("chargeCycle"))})
+                Master.Current("freeName") = "物业费"
+                Assert.Equal({"元/平方", "面积计费", "1"}, {Master.Current("Unit"), Master.Current("freeType"), CStr(Master.Current("chargeCycle"))})
+                Master.Current("OKfree") = True
+                Assert.All(Fees.Select(""), Sub(r) Assert.True(CBool(r("selected"))))
+                Master.Current("OKfree") = False
+                Assert.All(Fees.Select(""), Sub(r) Assert.False(CBool(r("selected"))))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AMasterFeeRowPushesItsEditsToTheRoomsWithoutTheirOwnSetting()
+        Run(Sub()
+                Dim rooms() As Integer = BuildingWithAFeeItem()
+                Dim price As Func(Of Integer, Object) = Function(room) Fees.Find("roomID = " & room)("Price")
+                Dim before As Object = price(rooms(0))
+                Master.Current("freeName") = "租金"
+                Master.Current("Price") = 500
+                Assert.Equal({500.0, 500.0, 500.0}, {price(rooms(0)), price(rooms(1)), price(rooms(2))})
+
+                ' Room 102 gets its own setting in 费用设置; the master marked as having own settings spares it.
+                OO_00oOO.Forms("费用设置").Open()
+                Dim all As Table = OO_00oOO.Tables("费用设置_Table1")
+                all.Rows(all.FindRow("roomID = " & rooms(1)))("IndSetting") = True
+                Master.Current("IndSetting") = True
+                Master.Current("Price") = 600
+                Assert.Equal({600.0, 500.0}, {price(rooms(0)), price(rooms(1))})
+                Master.Current("IndSetting") = False
+                Master.Current("Price") = 700
+                Assert.Equal({700.0, 700.0}, {price(rooms(0)), price(rooms(1))})
+
+                ' Closing 费用设置 asks to save the edits; No drops them.
+                Answer(DialogResult.No)
+                OO_00oOO.Forms("费用设置").Close()
+                Assert.Equal("费用设置表已经被修改,是否保存?", Messages.Last())
+                Assert.False(Fees.HasChanges)
+                Assert.Equal(before, price(rooms(0)))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub PricesPerRoomTypeAndTierPricesIntoTheFormula()
+        Run(Sub()
+                Dim rooms() As Integer = BuildingWithAFeeItem()
+                Master.Current("freeName") = "租金"
+                Master.Current("OKfree") = True
+                OO_00oOO.Forms("基础设置").Controls("按房型设置单价").PerformClick()
+                Dim f As WinForm.Form = OO_00oOO.Forms("按房型设置单价")
+                Assert.True(f.Opened)
+                Assert.Equal("租金", f.Controls("ListBox2").Value)
+                Dim t As Table = OO_00oOO.Tables("按房型设置单价_Table1")
+                f.Controls("ListBox1").Value = "单间"
+                Assert.Equal(2, t.Rows.Count)
+                For Each r As Row In t.Rows
+                    r("Price") = 800
+                Next
+                f.Controls("ListBox1").Value = "套房"
+                Assert.Equal(1, t.Rows.Count)
+                t.Rows(0)("Price") = 1200
+                Assert.Equal({800.0, 800.0, 1200.0}, rooms.Select(Function(room) Fees.Find("roomID = " & room)("Price")))
+                f.Close()
+
+                ' Tiers: each row's from, to and price, joined into the current fee's Formula and saved.
+                Master.Current("freeName") = "阶梯电费"
+                Dim tiers As Table = OO_00oOO.Tables("基础设置_jtTable")
+                For Each tier As Double() In {New Double() {0, 100, 0.5}, New Double() {100, 200, 0.8}}
+                    Dim r As Row = tiers.AddNew()
+                    r("起始用量") = tier(0) : r("结束用量") = tier(1) : r("单价") = tier(2)
+                Next
+                OO_00oOO.Forms("基础设置").Controls("保存阶梯").PerformClick()
+                Assert.Equal("保存成功!", Messages.Last())
+                Assert.False(Fees.HasChanges)
+                Assert.All(Fees.Select(""), Sub(r) Assert.Equal("0-100-0.5|100-200-0.8", r("Formula")))
+
+                ' A limit fee keeps its least and limit amounts as the Formula.
+                OO_00oOO.Forms("基础设置").Controls("Txt_Less").Value = "10"
+                OO_00oOO.Forms("基础设置").Controls("Txt_limit").Value = "100"
+                OO_00oOO.Forms("基础设置").Controls("btn_baocun").PerformClick()
+                Assert.Equal("10|100", Master.Current("Formula"))
+                CloseProject()
+            End Sub)
+    End Sub
+
     <Fact>
     Public Sub ParameterGridsGiveValueListsLockNamesAndTrimUses()
         Run(Sub()
