@@ -164,14 +164,45 @@ Public Class FeesTests
                 Assert.False(CanEdit(t, 0, "paraName"))
                 Assert.False(CanEdit(t, 0, "moren"))
                 Assert.True(CanEdit(t, 0, "paraValue"))
+                ' 取消 drops the edit, 保存 stores it.
+                Dim params As DataTable = OO_00oOO.DataTables("parameter")
                 t.Rows(t.FindRow("paraName = '默认收费方式'"))("paraValue") = "微信"
-                Assert.Equal("微信", OO_00oOO.DataTables("parameter").Find("paraName = '默认收费方式'")("paraValue"))
+                Control("系统设置", "btn_qx").PerformClick()
+                Assert.Equal("现金", params.Find("paraName = '默认收费方式'")("paraValue"))
+                OO_00oOO.ConfigBar.Items("系统设置").PerformClick()
+                t = OO_00oOO.Tables("系统设置_Table1")
+                t.Rows(t.FindRow("paraName = '默认收费方式'"))("paraValue") = "微信"
+                Control("系统设置", "保存").PerformClick()
+                Assert.Equal("保存成功!", Messages.Last())
+                Assert.False(params.HasChanges)
+                Assert.Equal("微信", params.Find("paraName = '默认收费方式'")("paraValue"))
 
                 ' The main parameter table leaves the names editable; a use loses its outer dashes.
                 Dim main As Table = OO_00oOO.Tables("parameter")
                 Assert.True(CanEdit(main, main.FindRow("paraName = '房屋用途'"), "paraName"))
                 main.Rows(main.FindRow("paraName = '房屋用途'"))("paraValue") = "--商铺-住宅-"
                 Assert.Equal("商铺-住宅", OO_00oOO.DataTables("parameter").Find("paraName = '房屋用途'")("paraValue"))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ThePersonalSettingsPageShowsAndStoresTheChargeParameters()
+        Run(Sub()
+                OpenProject()
+                Given.Building("A座")
+                Dim f As WinForm.Form = OO_00oOO.Forms("基础设置")
+                f.Controls("TabControl1").SelectedIndex = f.Controls("TabControl1").TabPages.IndexOfKey("个性设置")
+                Assert.Equal("正常计算", f.Controls("小数处理").Value)
+                Assert.Equal("2 位", f.Controls("保留小数位数").Value)
+                Dim params As DataTable = OO_00oOO.DataTables("parameter")
+                f.Controls("保留小数位数").Value = "0 位"
+                Assert.Equal("0 位", params.Find("paraName = '保留小数位数'")("paraValue"))
+                Assert.False(params.HasChanges)
+                ' Opening the list steps to the next value and wraps at the end.
+                f.Controls("默认收费方式").Value = "支付宝"
+                f.Controls("默认收费方式").OpenDropDown()
+                Assert.Equal("现金", params.Find("paraName = '默认收费方式'")("paraValue"))
                 CloseProject()
             End Sub)
     End Sub
