@@ -77,6 +77,10 @@ Namespace Foxtable
             OO_00oOO.Forms.Load(Definition)
             MainWindow = New MainWindow()
             RaiseProjectEvent("AfterOpenProject", Nothing)
+            ' Forms marked AutoOpen (the Top bar) open with the project.
+            For Each f As XElement In Definition.Elements("Form").Where(Function(x) x.@AutoOpen = "True")
+                OO_00oOO.Forms(f.@Name).Open()
+            Next
             idleTimer = New Timer With {.Interval = 1000}
             AddHandler idleTimer.Tick, Sub() RaiseProjectEvent("SystemIdle", Nothing)
             idleTimer.Start()
@@ -220,10 +224,12 @@ Namespace Foxtable
         End Class
     End Module
 
-    ''' <summary>The main window: the menu of project/*.xml and a tab with a grid for each main table.</summary>
+    ''' <summary>The main window: the menu of project/*.xml, the host's 增加行 command (a new row in the
+    ''' shown main table, as the host's own table commands do) and a tab with a grid for each main table.</summary>
     Friend Class MainWindow
         Inherits System.Windows.Forms.Form
         Private ReadOnly menuBar As New MenuStrip
+        Public ReadOnly AddRow As New ToolStripButton("增加行") With {.Name = "增加行"}
         Friend ReadOnly Tabs As New TabControl With {.Dock = DockStyle.Fill}
 
         Public Sub New()
@@ -246,7 +252,9 @@ Namespace Foxtable
                 If Host.MainTable Is Nothing Then Host.MainTable = t
             Next
             AddHandler Tabs.SelectedIndexChanged, Sub() Host.MainTable = OO_00oOO.Tables(Tabs.SelectedTab.Name)
+            AddHandler AddRow.Click, Sub() Host.MainTable.AddNew()
             Controls.Add(Tabs)
+            Controls.Add(New ToolStrip(New ToolStripItem() {AddRow}))
             Controls.Add(menuBar)
             MainMenuStrip = menuBar
         End Sub

@@ -4,7 +4,7 @@
 ' Form definitions are elements of project/*.xml (root <Project>); no coordinates, the controls
 ' flow in reading order, and input controls get a caption label (Caption, else Name):
 '   <Form Name="Login" Text="title" Width="640" Height="480" AfterLoad="016_My:AfterLoad"
-'         BeforeClose=".." AfterClose=".." TimerTick=".." DropDownClosed="..">
+'         BeforeClose=".." AfterClose=".." TimerTick=".." DropDownClosed=".." AutoOpen="True (opens with the project)">
 '     <Control Name="UserName" Type="ComboBox" Caption=".." Text=".." Value=".." ComboList="a|b"
 '              DataTable="fangwuTable" DisplayField="fwName" Filter=".." Sort=".."
 '              BindingField="table.column" Width=".." Height=".." Enabled="False" Visible="False"

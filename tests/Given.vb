@@ -8,7 +8,7 @@ Public Module Given
     ''' 1层 .. n层 (新增楼层 on the building's node); returns the building's ID.</summary>
     Public Function Building(name As String, Optional floors As Integer = 1, Optional feeItems As Integer = 0) As Integer
         Dim f As WinForm.Form = OO_00oOO.Forms("基础设置")
-        If Not f.Opened Then f.Open()
+        If Not f.Opened Then OO_00oOO.Forms("Top").Controls("Btn_基础设置").PerformClick()
         f.Controls("新增楼房").PerformClick()
         Dim edit As WinForm.Form = OO_00oOO.Forms("编辑楼房")
         edit.Controls("TextName").Value = name
@@ -33,26 +33,27 @@ Public Module Given
     End Function
 
     ''' <summary>
-    ''' Adds rooms of one area and type to a floor; returns their IDs. The code holds no handler for
-    ''' 编辑房间's add button, so the rows are added to fangwuTable as the code's readers take rooms
-    ''' (levelType 房间, fuID the floor, louID the building), through the table's shared handlers (ID, save).
+    ''' Adds rooms of one area and type to a floor; returns their IDs. No form of the code makes rooms: a
+    ''' user adds them as rows of the main table fangwuTable (the host's 增加行) and types the cells the
+    ''' code reads rooms by (levelType 房间, fuID the floor, louID the building).
     ''' </summary>
     Public Function Rooms(building As Integer, floor As Integer, area As Double, type As String, ParamArray names() As String) As Integer()
-        Dim dt As DataTable = OO_00oOO.DataTables("fangwuTable")
+        OO_00oOO.MainTable = OO_00oOO.Tables("fangwuTable")
         Dim ids As New List(Of Integer)
         For Each n As String In names
-            Dim r As DataRow = dt.AddNew()
+            DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
+            Dim r As Row = OO_00oOO.Tables("fangwuTable").Current
             r("fuID") = floor
             r("louID") = building
             r("fwName") = n
             r("levelType") = "房间"
             r("fwArea") = area
             r("housingType") = type
-            r("roompic") = "H_fw_"
+            r("usingState") = 1
             r("addDate") = Date.Today
             ids.Add(CInt(r("ID")))
         Next
-        dt.Save()
+        OO_00oOO.DataTables("fangwuTable").Save()
         Return ids.ToArray()
     End Function
 

@@ -17,7 +17,7 @@ Public Class RoomsTests
     Public Sub AddsABuildingWithItsFeeItemsAndFloorsAndRefusesADuplicateName()
         Run(Sub()
                 OpenProject()
-                Form("基础设置").Open()
+                Form("Top").Controls("Btn_基础设置").PerformClick()
                 Form("基础设置").Controls("新增楼房").PerformClick()
                 Dim edit As WinForm.Form = Form("编辑楼房")
                 Assert.Equal("新增楼房", edit.Text)
