@@ -146,6 +146,9 @@ Namespace Foxtable
             Set(value As Object)
                 dataTableValue = DirectCast(value, DataTable)
                 Binding.DataSource = New SD.DataView(dataTableValue.Base)
+                ' The grid makes the new source's columns only when bound again (Mono keeps the old ones).
+                Grid.DataSource = Nothing
+                Grid.DataSource = Binding
                 If Registered Then Raise("AfterLoadTableSetting", New TableEventArgs With {.Table = Me})
             End Set
         End Property
