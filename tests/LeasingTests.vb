@@ -1,0 +1,196 @@
+''' <summary>The leasing area: bookings, check-in, contracts, room change and check-out, driven through their forms.</summary>
+Public Class LeasingTests
+
+    ''' <summary>Room 101 on floor 1层 of building A栋, made through 基础设置.</summary>
+    Private Shared Function FreeRoom() As Integer
+        Dim building As Integer = Given.Building("A栋", 0)
+        Return Given.Rooms(building, Given.Floor(building, "1层"), 20, "单间", "101")(0)
+    End Function
+
+    ''' <summary>Drops down 订房登记's room tree and clicks the first room (building, floor, room).</summary>
+    Private Shared Sub PickTheFirstRoom()
+        Control("订房登记", "DropBox1").OpenDropDown()
+        Dim tree As WinForm.TreeView = Control("订房选择房间", "TreeView1")
+        tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
+    End Sub
+
+    Private Shared Function Control(form As String, name As String) As Object
+        Return OO_00oOO.Forms(form).Controls(name)
+    End Function
+
+    <Fact>
+    Public Sub CheckInWritesTheContractAndTenantAndRentsTheRoom()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = FreeRoom()
+                Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
+                rooms.Position = rooms.FindRow("ID = " & room)
+                OO_00oOO.Tables("RentManagement").AddNew()
+                OO_00oOO.Tables("customerInfo").AddNew()
+                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").PerformClick()
+                Assert.True(OO_00oOO.Forms("入住登记").Opened)
+
+                Control("入住登记", "customerName").Value = "张三"
+                Control("入住登记", "Tell").Value = "13800000000"
+                Control("入住登记", "CheckInDate").Value = Date.Today
+                Control("入住登记", "Term").Value = 12
+                Control("入住登记", "Btn_Save").PerformClick()
+                Assert.Equal("请设置合同截止日期!", Messages.Last())
+                Assert.True(OO_00oOO.Forms("入住登记").Opened)
+
+                Control("入住登记", "outDay").Value = Date.Today.AddMonths(12)
+                Control("入住登记", "Btn_Save").PerformClick()
+                Assert.Equal("张三   入住登记成功!", Messages.Last())
+                Assert.False(OO_00oOO.Forms("入住登记").Opened)
+
+                Dim contract As DataRow = OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)
+                Assert.Equal("在租", contract("ContractStatus"))
+                Dim tenant As DataRow = OO_00oOO.DataTables("customerInfo").Find("ID = " & contract("customerID"))
+                Assert.Equal("张三", tenant("customerName"))
+                Assert.True(CBool(tenant("IsIn")))
+                Assert.True(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("rentalState")))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ABookingTakesADepositListsAndSearchesAndABreachFreesTheRoom()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = FreeRoom()
+                OO_00oOO.Forms("日常管理").Open()
+                Control("日常管理", "fwLouFang").Value = "A栋"
+                OO_00oOO.Forms("订房管理").Open()
+                Control("订房管理", "订房").PerformClick()
+                Control("订房登记", "客户名称").Value = "李四"
+                Control("订房登记", "联系电话").Value = "13900000000"
+                Control("订房登记", "订金").Value = 500
+                Control("订房登记", "支付方式").Value = "现金"
+                PickTheFirstRoom()
+                Assert.Equal("A栋 - 1层 - 101", Control("订房登记", "DropBox1").Value)
+                Answer(DialogResult.Yes)
+                Control("订房登记", "确定").PerformClick()
+                Assert.Equal("保存成功!", Messages.Last())
+
+                Assert.True(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("IsBook")))
+                Dim contract As DataRow = OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)
+                Assert.Equal("预订", contract("ContractStatus"))
+                Assert.Equal("李四", OO_00oOO.DataTables("customerInfo").Find("ID = " & contract("customerID"))("customerName"))
+                Dim deposit As DataRow = OO_00oOO.DataTables("Waterfee").Find("rentID = " & contract("ID"))
+                Assert.Equal("订金", deposit("ChargeType"))
+                Assert.Equal(500.0, deposit("paid"))
+
+                Dim list As Table = OO_00oOO.Tables("订房管理_Table1")
+                Assert.Equal(1, list.Rows.Count)
+                Assert.Equal("A栋-101", list.Rows(0)("预订房间"))
+                Control("订房管理", "TextBox1").Value = "王五"
+                Assert.Equal(0, list.Rows.Count)
+                Control("订房管理", "TextBox1").Value = "1390"
+                Assert.Equal(1, list.Rows.Count)
+
+                ' Breach: with the booking's rows current, its deposit becomes a penalty and the room is free.
+                Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
+                rooms.Position = rooms.FindRow("ID = " & room)
+                OO_00oOO.Forms("违约处理").Open()
+                Control("违约处理", "beizhu").Value = "未按期入住"
+                Answer(DialogResult.Yes)
+                Control("违约处理", "确定").PerformClick()
+                Assert.Equal("处理完成!", Messages.Last())
+                Assert.Equal("违约", contract("ContractStatus"))
+                Assert.Equal("违约金", deposit("ChargeType"))
+                Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("IsBook")))
+                Assert.Equal(0, list.Rows.Count)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ATermChangeIsSavedAndThePrintedContractHoldsItsValues()
+        Run(Sub()
+                Dim folder As String = OpenProject()
+                Dim room As Integer = FreeRoom()
+                Dim contract As Integer = Given.Tenant(room, "张三", "13800000000")
+                OO_00oOO.Forms("合同管理").Open()
+                Assert.Equal("张三", Control("合同管理", "customerName").Value)
+                Control("合同管理", "Term").Value = 24
+                Control("合同管理", "修改租期").PerformClick()
+                Assert.Equal("修改租期成功!", Messages.Last())
+                Assert.Equal(24, CInt(OO_00oOO.DataTables("RentManagement").Find("ID = " & contract)("Term")))
+                Assert.False(OO_00oOO.DataTables("RentManagement").HasChanges)
+
+                OO_00oOO.Forms("合同打印").Open()
+                Control("合同打印", "打印").PerformClick()
+                Dim printed As String = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(folder, "Print")).Single())
+                Assert.Contains("租户: 张三", printed)
+                Assert.Contains("房间: 101", printed)
+                Assert.Contains("租期: 24", printed)
+                Assert.Contains("合同编号: " & CStr(OO_00oOO.DataTables("RentManagement").Find("ID = " & contract)("bianhao")), printed)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ANormalCheckOutIsRefusedWhileTheDepositIsHeldAnAbnormalOneFreesTheRoom()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = FreeRoom()
+                Dim contract As Integer = Given.Tenant(room, "张三")
+                OO_00oOO.Forms("日常管理").Open()
+                Control("日常管理", "fwLouFang").Value = "A栋"
+                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("退房管理").PerformClick()
+                Control("退房登记", "DateTimePicker1").Value = Date.Today
+                Control("退房登记", "退房方式").Checked = True
+                Assert.Equal("正常退房", Control("退房登记", "退房方式").Text)
+                Assert.Contains("该房间的押金还没退还,请先退费!", CStr(Control("退房登记", "记账情况").Text))
+                Control("退房登记", "确认").PerformClick()
+                Assert.Equal("您还没退还押金 !", Messages.Last())
+                Dim rent As DataRow = OO_00oOO.DataTables("RentManagement").Find("ID = " & contract)
+                Assert.Equal("在租", rent("ContractStatus"))
+
+                Control("退房登记", "退房方式").Checked = False
+                Answer(DialogResult.Yes)
+                Control("退房登记", "确认").PerformClick()
+                Assert.Equal("退房成功!", Messages.Last())
+                Assert.Equal("退房", rent("ContractStatus"))
+                Assert.Equal(Date.Today, rent("outDate"))
+                Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("rentalState")))
+                Assert.False(OO_00oOO.Forms("退房登记").Opened)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BookingAndCheckInRefuseIncompleteEntries()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = FreeRoom()
+                OO_00oOO.Forms("订房登记").Open()
+                Control("订房登记", "客户名称").Value = "李四"
+                Control("订房登记", "确定").PerformClick()
+                Assert.Equal("请选择要预订的房间!", Messages.Last())
+                PickTheFirstRoom()
+                Control("订房登记", "确定").PerformClick()
+                Assert.Equal("订金金额不可小于或等于0!", Messages.Last())
+                Control("订房登记", "订金").Value = 500
+                Control("订房登记", "入住日期").Value = Date.Today.AddDays(-1)
+                Control("订房登记", "确定").PerformClick()
+                Assert.Equal("入住日期不能小于预订日期!", Messages.Last())
+                Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("IsBook")))
+                Assert.Equal(0, OO_00oOO.DataTables("RentManagement").DataRows.Count)
+
+                Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
+                rooms.Position = rooms.FindRow("ID = " & room)
+                OO_00oOO.Tables("RentManagement").AddNew()
+                OO_00oOO.Tables("customerInfo").AddNew()
+                OO_00oOO.Forms("入住登记").Open()
+                Control("入住登记", "outDay").Value = Date.Today.AddMonths(12)
+                Control("入住登记", "Btn_Save").PerformClick()
+                Assert.Equal("用户名称不可以为空", Messages.Last())
+                Assert.Equal("请填写租户名称!", Control("入住登记", "customerName").Error)
+                OO_00oOO.Forms("入住登记").Close()
+                Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("rentalState")))
+                Assert.Equal(0, OO_00oOO.DataTables("RentManagement").Select("ContractStatus = '在租'").Count)
+                CloseProject()
+            End Sub)
+    End Sub
+End Class
