@@ -147,6 +147,9 @@ Namespace Foxtable
         Public ReadOnly Property GlobalHandler As New GlobalHandler
         Public ReadOnly Property DataRows As DataRows
         Public ReadOnly Property DataCols As DataCols
+        ''' <summary>For a form's own table: the part serving its data events, and the form they name.</summary>
+        Friend ServingPart As String
+        Friend ServedForm As WinForm.Form
 
         Friend Sub New(base As SD.DataTable, db As DatabaseFile)
             Me.Base = base

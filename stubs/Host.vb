@@ -180,7 +180,8 @@ Namespace Foxtable
 
         ''' <summary>Raises a data event for the table's own part, and for the project where its global handler is on.</summary>
         Friend Sub RaiseDataEvent(table As DataTable, name As String, e As Object)
-            Dim part As String = TablePart(table.Name)
+            Dim part As String = If(table.ServingPart, TablePart(table.Name))
+            If table.ServedForm IsNot Nothing Then e.GetType().GetProperty("Form")?.SetValue(e, table.ServedForm)
             If part IsNot Nothing Then Invoke(part & ":" & name, e)
             Dim flag As PropertyInfo = GetType(GlobalHandler).GetProperty(name)
             If flag IsNot Nothing AndAlso CBool(flag.GetValue(table.GlobalHandler)) Then RaiseProjectEvent(name, e)

@@ -1,6 +1,7 @@
 ' Stand-in for the host platform, written from the project's calls: the form controls, each a
 ' real WinForms control made from its <Control> element (format: top of WinForm.vb).
 Imports SWF = System.Windows.Forms
+Imports SD = System.Data
 
 Namespace Foxtable.WinForm
 
@@ -998,12 +999,52 @@ Namespace Foxtable.WinForm
         Public ReadOnly Property Table As Foxtable.Table
 
         Friend Overrides Function MakeBase() As SWF.Control
-            _Table = New Foxtable.Table(Owner.Name & "_" & Def.@Name, If(Def.@DataTable Is Nothing, Nothing, OO_00oOO.DataTables(Def.@DataTable)))
+            Dim dt As Foxtable.DataTable = If(Def.@DataTable Is Nothing, Nothing, OO_00oOO.DataTables(Def.@DataTable))
+            If Def.@Columns IsNot Nothing Then dt = LocalTable()
+            _Table = New Foxtable.Table(Owner.Name & "_" & Def.@Name, dt)
             OO_00oOO.Tables.Add(_Table)
             If Def.@Filter IsNot Nothing Then _Table.Filter = Def.@Filter
             _Table.Grid.Width = 700
             _Table.Grid.Height = 260
             Return _Table.Grid
+        End Function
+
+        ''' <summary>
+        ''' The form's own table (Columns="name:Type=default|.."), made anew at each opening: the rows of
+        ''' Query (a data table) that Where picks, {table.col} standing for a grid table's current
+        ''' value, or Rows empty rows. Its data events go to the control's Part, with this form.
+        ''' </summary>
+        Private Function LocalTable() As Foxtable.DataTable
+            Dim t As New SD.DataTable(Owner.Name & "_" & Def.@Name)
+            If Def.@Query IsNot Nothing Then
+                Dim where As String = System.Text.RegularExpressions.Regex.Replace(If(Def.@Where, ""), "\{(\w+)\.(\w+)\}",
+                    Function(m)
+                        Dim cur As Foxtable.Row = OO_00oOO.Tables(m.Groups(1).Value).Current
+                        Dim v As Object = If(cur Is Nothing, Nothing, cur(m.Groups(2).Value))
+                        Return If(v Is Nothing, "Null", "'" & CStr(v).Replace("'", "''") & "'")
+                    End Function)
+                Dim source As SD.DataTable = OO_00oOO.DataTables(Def.@Query).Base
+                t = source.Clone()
+                t.TableName = Owner.Name & "_" & Def.@Name
+                For Each r As SD.DataRow In source.Select(where, If(Def.@Sort, ""))
+                    t.ImportRow(r)
+                Next
+            End If
+            For Each spec As String In Def.@Columns.Split("|"c)
+                Dim p() As String = spec.Split(":"c, "="c)
+                Dim c As SD.DataColumn = If(t.Columns.Contains(p(0)), t.Columns(p(0)), t.Columns.Add(p(0), Type.GetType("System." & p(1))))
+                If p.Length > 2 Then
+                    c.DefaultValue = Convert.ChangeType(p(2), c.DataType)
+                    For Each r As SD.DataRow In t.Rows
+                        r(c) = c.DefaultValue
+                    Next
+                End If
+            Next
+            For i As Integer = 1 To CInt(If(Def.@Rows, "0"))
+                t.Rows.Add(t.NewRow())
+            Next
+            t.AcceptChanges()
+            Return New Foxtable.DataTable(t, Nothing) With {.ServingPart = Def.@Part, .ServedForm = Owner}
         End Function
     End Class
 
