@@ -163,6 +163,14 @@ Namespace Foxtable.WinForm
             doc.Text.AppendLine(Text)
             For Each c As ControlBase In Items.Values
                 If TypeOf c Is Button Then Continue For
+                If TypeOf c Is Table Then
+                    ' A grid prints its rows as shown, one line each.
+                    Dim t As Foxtable.Table = DirectCast(c, Table).Table
+                    For Each r As Foxtable.Row In t.Rows
+                        doc.Text.AppendLine(String.Join(vbTab, t.Grid.Columns.Cast(Of SWF.DataGridViewColumn).Where(Function(col) col.Visible).Select(Function(col) CStr(If(r(col.Name), "")))))
+                    Next
+                    Continue For
+                End If
                 doc.Text.AppendLine(c.Name & ": " & CStr(If(c.Value, "")))
             Next
             Return doc

@@ -1000,7 +1000,7 @@ Namespace Foxtable.WinForm
 
         Friend Overrides Function MakeBase() As SWF.Control
             Dim dt As Foxtable.DataTable = If(Def.@DataTable Is Nothing, Nothing, OO_00oOO.DataTables(Def.@DataTable))
-            If Def.@Columns IsNot Nothing Then dt = LocalTable()
+            If Def.@Columns IsNot Nothing OrElse Def.@Query IsNot Nothing Then dt = LocalTable()
             _Table = New Foxtable.Table(Owner.Name & "_" & Def.@Name, dt)
             OO_00oOO.Tables.Add(_Table)
             If Def.@Filter IsNot Nothing Then _Table.Filter = Def.@Filter
@@ -1030,7 +1030,7 @@ Namespace Foxtable.WinForm
                     t.ImportRow(r)
                 Next
             End If
-            For Each spec As String In Def.@Columns.Split("|"c)
+            For Each spec As String In If(Def.@Columns, "").Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
                 Dim p() As String = spec.Split(":"c, "="c)
                 Dim c As SD.DataColumn = If(t.Columns.Contains(p(0)), t.Columns(p(0)), t.Columns.Add(p(0), Type.GetType("System." & p(1))))
                 If p.Length > 2 Then
