@@ -1010,7 +1010,7 @@ Namespace Foxtable.WinForm
         End Function
 
         ''' <summary>
-        ''' The form's own table (Columns="name:Type=default|.."), made anew at each opening: the rows of
+        ''' The form's own table (Columns="name:Type=default|name:Type=(expression)|.."), made anew at each opening: the rows of
         ''' Query (a data table) that Where picks, {table.col} standing for a grid table's current
         ''' value, or Rows empty rows. Its data events go to the control's Part, with this form.
         ''' </summary>
@@ -1033,7 +1033,9 @@ Namespace Foxtable.WinForm
             For Each spec As String In If(Def.@Columns, "").Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
                 Dim p() As String = spec.Split(":"c, "="c)
                 Dim c As SD.DataColumn = If(t.Columns.Contains(p(0)), t.Columns(p(0)), t.Columns.Add(p(0), Type.GetType("System." & p(1))))
-                If p.Length > 2 Then
+                If p.Length > 2 AndAlso p(2).StartsWith("(") Then
+                    c.Expression = p(2)
+                ElseIf p.Length > 2 Then
                     c.DefaultValue = Convert.ChangeType(p(2), c.DataType)
                     For Each r As SD.DataRow In t.Rows
                         r(c) = c.DefaultValue
