@@ -97,9 +97,8 @@ Partial Public Module UserCode
             e.Form.Controls("删除作废").Visible = False
         End If
 
-        ' From here tab3 is 房间管理_freeTable, so the subtotals always go to that table, whatever
-        ' form raised the event.
-        tab3 = Tables("房间管理_freeTable")
+        ' From here tab3 is the raising form's _freeTable, so the subtotals go to the table shown.
+        tab3 = tab
         tab3.SubtotalGroups.Clear()
         tab3.GroupAboveData = False
         tab3.TreeVisible = True
