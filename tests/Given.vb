@@ -74,4 +74,49 @@ Public Module Given
     Private Function IdOf(name As String, parent As Integer) As Integer
         Return CInt(OO_00oOO.DataTables("fangwuTable").Select("fuID = " & parent & " and usingState = 1").First(Function(r) CStr(r("fwName")) = name)("ID"))
     End Function
+    ''' <summary>
+    ''' Charges the room under its latest contract through 记账-收费, as a user does: the room and
+    ''' contract picked, each named fee ticked with its quantity (name, quantity, name, quantity ..),
+    ''' dated today, the serial typed, 确认 clicked. Returns the serial.
+    ''' </summary>
+    Public Function Charge(room As Integer, serial As String, ParamArray feeQuantities() As Object) As String
+        Pick(room)
+        Dim f As WinForm.Form = OO_00oOO.Forms("记账-收费")
+        f.Open()
+        Dim lines As Table = OO_00oOO.Tables("记账-收费_ChTable")
+        For i As Integer = 0 To feeQuantities.Length - 1 Step 2
+            Dim row As Integer = lines.FindRow("freeName = '" & CStr(feeQuantities(i)) & "'")
+            ClickCell(lines, row, "select")
+            EditCell(lines, row, "shuliang", feeQuantities(i + 1))
+        Next
+        f.Controls("dtp_收费日期").Value = Date.Today
+        f.Controls("流水号").Value = serial
+        f.Controls("确认").PerformClick()
+        Return serial
+    End Function
+
+    ''' <summary>Makes the room and its latest contract current, as picking them in the main tables does.</summary>
+    Public Sub Pick(room As Integer)
+        Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
+        rooms.Position = rooms.FindRow("ID = " & room)
+        Dim rents As Table = OO_00oOO.Tables("RentManagement")
+        rents.Position = rents.FindRow(OO_00oOO.DataTables("RentManagement").Find("roomID = " & room, "ID DESC"))
+    End Sub
+
+    ''' <summary>A user's click on a grid cell.</summary>
+    Public Sub ClickCell(table As Table, row As Integer, col As String)
+        Dim g As Windows.Forms.DataGridView = table.Grid
+        Dim m As Reflection.MethodInfo = GetType(Windows.Forms.DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        m.Invoke(g, {New Windows.Forms.DataGridViewCellEventArgs(g.Columns(col).Index, row)})
+    End Sub
+
+    ''' <summary>A user's edit of a grid cell: editing starts (PrepareEdit may refuse), the value is typed, the cell left.</summary>
+    Public Sub EditCell(table As Table, row As Integer, col As String, value As Object)
+        Dim g As Windows.Forms.DataGridView = table.Grid
+        g.CurrentCell = g.Rows(row).Cells(col)
+        If g.BeginEdit(True) Then
+            If g.EditingControl IsNot Nothing Then g.EditingControl.Text = CStr(value) Else g.CurrentCell.Value = value
+            table.FinishEditing()
+        End If
+    End Sub
 End Module
