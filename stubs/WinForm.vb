@@ -4,7 +4,7 @@
 ' Form definitions are elements of project/*.xml (root <Project>); no coordinates, the controls
 ' flow in reading order, and input controls get a caption label (Caption, else Name):
 '   <Form Name="Login" Text="title" Width="640" Height="480" AfterLoad="016_My:AfterLoad"
-'         BeforeClose=".." AfterClose=".." TimerTick=".." DropDownClosed="..">
+'         BeforeClose=".." AfterClose=".." TimerTick=".." DropDownClosed=".." AutoOpen="True (opens with the project)">
 '     <Control Name="UserName" Type="ComboBox" Caption=".." Text=".." Value=".." ComboList="a|b"
 '              DataTable="fangwuTable" DisplayField="fwName" Filter=".." Sort=".."
 '              BindingField="table.column" Width=".." Height=".." Enabled="False" Visible="False"
@@ -164,6 +164,14 @@ Namespace Foxtable.WinForm
             doc.Text.AppendLine(Text)
             For Each c As ControlBase In Items.Values
                 If TypeOf c Is Button Then Continue For
+                If TypeOf c Is Table Then
+                    ' A grid prints its rows as shown, one line each.
+                    Dim t As Foxtable.Table = DirectCast(c, Table).Table
+                    For Each r As Foxtable.Row In t.Rows
+                        doc.Text.AppendLine(String.Join(vbTab, t.Grid.Columns.Cast(Of SWF.DataGridViewColumn).Where(Function(col) col.Visible).Select(Function(col) CStr(If(r(col.Name), "")))))
+                    Next
+                    Continue For
+                End If
                 doc.Text.AppendLine(c.Name & ": " & CStr(If(c.Value, "")))
             Next
             Return doc

@@ -208,7 +208,7 @@ Public Class FeesTests
     End Sub
 
     <Fact>
-    Public Sub PrintSettingsListPrintersAndPresetsFillSizes()
+    Public Sub PrintSettingsPresetsFillSizesAndSaveStoresThem()
         Run(Sub()
                 OpenProject()
                 OO_00oOO.Forms("打印设置").Open()
@@ -224,6 +224,13 @@ Public Class FeesTests
                 Assert.False(Control("打印设置", "Width").Enabled)
                 Control("打印设置", "纸张").Value = "自定义"
                 Assert.True(Control("打印设置", "Width").Enabled)
+                Control("打印设置", "Width").Value = 200
+                Control("打印设置", "Landscape").Checked = True
+                Control("打印设置", "btn_保存").PerformClick()
+                Assert.Equal("保存成功!", Messages.Last())
+                Dim settings As DataTable = OO_00oOO.DataTables("打印设置")
+                Assert.False(settings.HasChanges)
+                Assert.Equal({"PDF", "True", "200", "93"}, {"PrinterName", "Landscape", "Width", "Height"}.Select(Function(n) CStr(settings.Find("项目 = '" & n & "'")("参数"))))
                 CloseProject()
             End Sub)
     End Sub

@@ -8,7 +8,7 @@ Public Module Given
     ''' 1层 .. n层 (新增楼层 on the building's node); returns the building's ID.</summary>
     Public Function Building(name As String, Optional floors As Integer = 1, Optional feeItems As Integer = 0) As Integer
         Dim f As WinForm.Form = OO_00oOO.Forms("基础设置")
-        If Not f.Opened Then f.Open()
+        If Not f.Opened Then OO_00oOO.Forms("Top").Controls("Btn_基础设置").PerformClick()
         f.Controls("新增楼房").PerformClick()
         Dim edit As WinForm.Form = OO_00oOO.Forms("编辑楼房")
         edit.Controls("TextName").Value = name
@@ -33,27 +33,49 @@ Public Module Given
     End Function
 
     ''' <summary>
-    ''' Adds rooms of one area and type to a floor; returns their IDs. The code holds no handler for
-    ''' 编辑房间's add button, so the rows are added to fangwuTable as the code's readers take rooms
-    ''' (levelType 房间, fuID the floor, louID the building), through the table's shared handlers (ID, save).
+    ''' Adds rooms of one area and type to a floor; returns their IDs. No form of the code makes rooms: a
+    ''' user adds them as rows of the main table fangwuTable (the host's 增加行) and types the cells the
+    ''' code reads rooms by (levelType 房间, fuID the floor, louID the building).
     ''' </summary>
     Public Function Rooms(building As Integer, floor As Integer, area As Double, type As String, ParamArray names() As String) As Integer()
-        Dim dt As DataTable = OO_00oOO.DataTables("fangwuTable")
+        OO_00oOO.MainTable = OO_00oOO.Tables("fangwuTable")
         Dim ids As New List(Of Integer)
         For Each n As String In names
-            Dim r As DataRow = dt.AddNew()
+            DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
+            Dim r As Row = OO_00oOO.Tables("fangwuTable").Current
             r("fuID") = floor
             r("louID") = building
             r("fwName") = n
             r("levelType") = "房间"
             r("fwArea") = area
             r("housingType") = type
-            r("roompic") = "H_fw_"
+            r("usingState") = 1
             r("addDate") = Date.Today
             ids.Add(CInt(r("ID")))
         Next
-        dt.Save()
+        OO_00oOO.DataTables("fangwuTable").Save()
         Return ids.ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Checks a tenant into a free room through 入住登记 (opened from 房间管理's room menu), as a user does;
+    ''' returns the contract's ID. The room is selected in fangwuTable and a blank contract and tenant are
+    ''' added to RentManagement and customerInfo, as the room view leaves them for a free room.
+    ''' </summary>
+    Public Function Tenant(room As Integer, name As String, Optional tell As String = "13800000000", Optional months As Integer = 12) As Integer
+        Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
+        rooms.Position = rooms.FindRow("ID = " & room)
+        OO_00oOO.Tables("RentManagement").AddNew()
+        OO_00oOO.Tables("customerInfo").AddNew()
+        OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").PerformClick()
+        Dim f As WinForm.Form = OO_00oOO.Forms("入住登记")
+        f.Controls("customerName").Value = name
+        f.Controls("Tell").Value = tell
+        f.Controls("CheckInDate").Value = Date.Today
+        f.Controls("Term").Value = months
+        f.Controls("outDay").Value = Date.Today.AddMonths(months)
+        f.Controls("Btn_Save").PerformClick()
+        Return CInt(OO_00oOO.Tables("RentManagement").Current("ID"))
     End Function
 
     ''' <summary>Selects the building's or floor's node in 基础设置's tree, as a click on it does.</summary>
@@ -74,4 +96,49 @@ Public Module Given
     Private Function IdOf(name As String, parent As Integer) As Integer
         Return CInt(OO_00oOO.DataTables("fangwuTable").Select("fuID = " & parent & " and usingState = 1").First(Function(r) CStr(r("fwName")) = name)("ID"))
     End Function
+    ''' <summary>
+    ''' Charges the room under its latest contract through 记账-收费, as a user does: the room and
+    ''' contract picked, each named fee ticked with its quantity (name, quantity, name, quantity ..),
+    ''' dated today, the serial typed, 确认 clicked. Returns the serial.
+    ''' </summary>
+    Public Function Charge(room As Integer, serial As String, ParamArray feeQuantities() As Object) As String
+        Pick(room)
+        Dim f As WinForm.Form = OO_00oOO.Forms("记账-收费")
+        f.Open()
+        Dim lines As Table = OO_00oOO.Tables("记账-收费_ChTable")
+        For i As Integer = 0 To feeQuantities.Length - 1 Step 2
+            Dim row As Integer = lines.FindRow("freeName = '" & CStr(feeQuantities(i)) & "'")
+            ClickCell(lines, row, "select")
+            EditCell(lines, row, "shuliang", feeQuantities(i + 1))
+        Next
+        f.Controls("dtp_收费日期").Value = Date.Today
+        f.Controls("流水号").Value = serial
+        f.Controls("确认").PerformClick()
+        Return serial
+    End Function
+
+    ''' <summary>Makes the room and its latest contract current, as picking them in the main tables does.</summary>
+    Public Sub Pick(room As Integer)
+        Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
+        rooms.Position = rooms.FindRow("ID = " & room)
+        Dim rents As Table = OO_00oOO.Tables("RentManagement")
+        rents.Position = rents.FindRow(OO_00oOO.DataTables("RentManagement").Find("roomID = " & room, "ID DESC"))
+    End Sub
+
+    ''' <summary>A user's click on a grid cell.</summary>
+    Public Sub ClickCell(table As Table, row As Integer, col As String)
+        Dim g As Windows.Forms.DataGridView = table.Grid
+        Dim m As Reflection.MethodInfo = GetType(Windows.Forms.DataGridView).GetMethod("OnCellClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        m.Invoke(g, {New Windows.Forms.DataGridViewCellEventArgs(g.Columns(col).Index, row)})
+    End Sub
+
+    ''' <summary>A user's edit of a grid cell: editing starts (PrepareEdit may refuse), the value is typed, the cell left.</summary>
+    Public Sub EditCell(table As Table, row As Integer, col As String, value As Object)
+        Dim g As Windows.Forms.DataGridView = table.Grid
+        g.CurrentCell = g.Rows(row).Cells(col)
+        If g.BeginEdit(True) Then
+            If g.EditingControl IsNot Nothing Then g.EditingControl.Text = CStr(value) Else g.CurrentCell.Value = value
+            table.FinishEditing()
+        End If
+    End Sub
 End Module
