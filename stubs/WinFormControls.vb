@@ -132,7 +132,8 @@ Namespace Foxtable.WinForm
         End Sub
 
         Private Sub ShowFormatted(raw As Object)
-            Dim e As Object = Fire(Def.@Formatting, Owner, Me, "Value", raw, "Text", CStr(If(raw, "")))
+            ' Formatting runs whenever the value is shown, also while the form is made (no form passed, so it is not held back).
+            Dim e As Object = Fire(Def.@Formatting, Nothing, Me, "Form", Owner, "Value", raw, "Text", CStr(If(raw, "")))
             Text = CStr(If(GetArg(e, "Text"), If(raw, "")))
         End Sub
 

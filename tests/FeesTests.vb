@@ -1,17 +1,9 @@
-Imports System.Reflection
-
 ''' <summary>Fee settings and parameters: the parameter grids, print settings, the fee grids.</summary>
 Public Class FeesTests
 
     Private Shared Function Control(form As String, name As String) As Object
         Return OO_00oOO.Forms(form).Controls(name)
     End Function
-
-    ''' <summary>Clicks a cell of a grid as the mouse does.</summary>
-    Private Shared Sub ClickCell(t As Table, row As Integer, col As String)
-        Dim cell As New DataGridViewCellEventArgs(t.Cols(col).Index, row)
-        GetType(DataGridView).GetMethod("OnCellClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(t.Grid, {cell})
-    End Sub
 
     ''' <summary>Starts typing into a cell; False where the grid refuses the edit.</summary>
     Private Shared Function CanEdit(t As Table, row As Integer, col As String) As Boolean
@@ -149,6 +141,27 @@ Public Class FeesTests
     End Sub
 
     <Fact>
+    Public Sub TheRoomMenuOpensTheFeeAndReminderSettingsOfTheCurrentRoom()
+        Run(Sub()
+                Dim rooms() As Integer = BuildingWithAFeeItem()
+                Given.Pick(rooms(0))
+                Dim menu As WinForm.Strip = OO_00oOO.Forms("房间管理").Strips("房间管理菜单")
+                menu.Items("费用设置").PerformClick()
+                Assert.True(OO_00oOO.Forms("费用设置").Opened)
+                menu.Items("收费提醒设置").PerformClick()
+                Dim mode As Object = Control("收费提醒设置", "reminderMode")
+                mode.Value = "按租赁月提醒"
+                Control("收费提醒设置", "tiqianDay").Value = 3
+                Dim room As DataRow = OO_00oOO.DataTables("fangwuTable").Find("ID = " & rooms(0))
+                Assert.Equal({"按租赁月提醒", "3"}, {room("reminderMode"), CStr(room("tiqianDay"))})
+                OO_00oOO.Forms("收费提醒设置").Close()
+                menu.Items("收费提醒设置").PerformClick()
+                Assert.Equal("按租赁月提醒: 即每隔一个月(可以设置多个月)提醒收费", Control("收费提醒设置", "reminderMode").ToolTip)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ParameterGridsGiveValueListsLockNamesAndTrimUses()
         Run(Sub()
                 OpenProject()
@@ -158,7 +171,7 @@ Public Class FeesTests
                 Dim lists As String(,) = {{"小数处理", "正常计算|四舍五入|小数抹零|小数进位"}, {"保留小数位数", "2 位|1 位|0 位|不处理"}, {"默认收费方式", "现金|转账|微信|支付宝"}}
                 For i As Integer = 0 To 2
                     Dim r As Integer = t.FindRow("paraName = '" & lists(i, 0) & "'")
-                    ClickCell(t, r, "paraValue")
+                    Given.ClickCell(t, r, "paraValue")
                     Assert.Equal(lists(i, 1), t.Cols("paraValue").ComboList)
                 Next
                 Assert.False(CanEdit(t, 0, "paraName"))
