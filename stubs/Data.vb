@@ -296,6 +296,8 @@ Namespace Foxtable
             Dim old As Object = oldValues.Pop()
             Dim row As DataRow = Wrap(e.Row)
             If e.Row.RowState = SD.DataRowState.Detached OrElse Equals(old, row(e.Column.ColumnName)) Then Exit Sub
+            ' The change is committed first, as the host's is: the handler's filters and finds see the new value.
+            If e.Row.HasVersion(SD.DataRowVersion.Proposed) Then e.Row.EndEdit()
             Host.RaiseDataEvent(Me, "DataColChanged", New DataColEventArgs(Me, row, New DataCol(e.Column, Me), e.ProposedValue) With {.OldValue = old})
         End Sub
     End Class

@@ -76,14 +76,16 @@ Public Class FeesTests
                 Master.Current("Price") = 500
                 Assert.Equal({500.0, 500.0, 500.0}, {price(rooms(0)), price(rooms(1)), price(rooms(2))})
 
-                ' Room 102 gets its own setting in 费用设置; the master marked as having own settings spares it.
+                ' Room 102 gets its own setting in 费用设置: that marks the master, whose edits then spare it.
                 OO_00oOO.Forms("费用设置").Open()
                 Dim all As Table = OO_00oOO.Tables("费用设置_Table1")
                 all.Rows(all.FindRow("roomID = " & rooms(1)))("IndSetting") = True
-                Master.Current("IndSetting") = True
+                Assert.True(CBool(Master.Current("IndSetting")))
                 Master.Current("Price") = 600
                 Assert.Equal({600.0, 500.0}, {price(rooms(0)), price(rooms(1))})
-                Master.Current("IndSetting") = False
+                ' With no room keeping its own setting, the master's mark goes and its edits reach every room.
+                all.Rows(all.FindRow("roomID = " & rooms(1)))("IndSetting") = False
+                Assert.False(CBool(Master.Current("IndSetting")))
                 Master.Current("Price") = 700
                 Assert.Equal({700.0, 700.0}, {price(rooms(0)), price(rooms(1))})
 

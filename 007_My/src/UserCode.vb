@@ -60,8 +60,8 @@ Public Module UserCode
     End Sub
     Public Sub DataColChanged(ByVal e As DataColEventArgs)
         ' Only rows with lfID = 0 push edits out. The rows they update have lfID equal to this
-        ' row's roomID and the same senID.
-        If e.DataRow("lfID") = 0 Then
+        ' row's roomID and the same senID. A room row's IndSetting change marks its master rows.
+        If e.DataRow("lfID") = 0 OrElse e.DataCol.Name = "IndSetting" Then
             Select Case e.DataCol.Name
                 Case "selected", "freeName", "Price", "Rate", "freeType", "Unit", "OKfree", "Formula", "ybName", "chargeCycle", "sortID", "公摊", "precision"
                     ' With IndSetting = 1, linked rows whose own IndSetting is not 0 keep their
