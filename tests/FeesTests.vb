@@ -54,6 +54,8 @@ Public Class FeesTests
                     Assert.Equal({"水费", "元/立方", "用量计费", "水表"}, {r("freeName"), r("Unit"), r("freeType"), r("ybName")})
                     Assert.Equal({2.0, 1.0, 1.0}, {CDbl(r("precision")), CDbl(r("Rate")), CDbl(r("chargeCycle"))})
                 Next
+                Master.Current("freeType") = "--------"
+                Assert.Equal("用量计费", Master.Current("freeType"))
                 Master.Current("freeName") = "押金"
                 Assert.Equal({"元", "押金", "0"}, {Master.Current("Unit"), Master.Current("freeType"), CStr(Master.Current("chargeCycle"))})
                 Master.Current("freeName") = "物业费"
@@ -103,7 +105,13 @@ Public Class FeesTests
     Public Sub PricesPerRoomTypeAndTierPricesIntoTheFormula()
         Run(Sub()
                 Dim rooms() As Integer = BuildingWithAFeeItem()
+                ' Without a fee switched on, prices per type are refused; a 新增费用 answered No adds nothing.
                 Master.Current("freeName") = "租金"
+                OO_00oOO.Forms("基础设置").Controls("按房型设置单价").PerformClick()
+                Assert.Equal("请先设置整体的费用!", Messages.Last())
+                Answer(DialogResult.No)
+                OO_00oOO.Forms("基础设置").Controls("新增费用").PerformClick()
+                Assert.Equal(4, Fees.Select("").Count)
                 Master.Current("OKfree") = True
                 OO_00oOO.Forms("基础设置").Controls("按房型设置单价").PerformClick()
                 Dim f As WinForm.Form = OO_00oOO.Forms("按房型设置单价")
