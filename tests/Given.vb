@@ -57,16 +57,10 @@ Public Module Given
         Return ids.ToArray()
     End Function
 
-    ''' <summary>
-    ''' Checks a tenant into a free room through 入住登记 (opened from 房间管理's room menu), as a user does;
-    ''' returns the contract's ID. The room is selected in fangwuTable and a blank contract and tenant are
-    ''' added to RentManagement and customerInfo, as the room view leaves them for a free room.
-    ''' </summary>
+    ''' <summary>Checks a tenant into a free room through 入住登记 (opened from 房间管理's room menu), as a
+    ''' user does; returns the contract's ID.</summary>
     Public Function Tenant(room As Integer, name As String, Optional tell As String = "13800000000", Optional months As Integer = 12) As Integer
-        Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
-        rooms.Position = rooms.FindRow("ID = " & room)
-        OO_00oOO.Tables("RentManagement").AddNew()
-        OO_00oOO.Tables("customerInfo").AddNew()
+        BlankContract(room)
         OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").PerformClick()
         Dim f As WinForm.Form = OO_00oOO.Forms("入住登记")
         f.Controls("customerName").Value = name
@@ -77,6 +71,19 @@ Public Module Given
         f.Controls("Btn_Save").PerformClick()
         Return CInt(OO_00oOO.Tables("RentManagement").Current("ID"))
     End Function
+
+    ''' <summary>
+    ''' Selects the room in the main table fangwuTable and adds a blank contract and tenant (the host's
+    ''' 增加行 on RentManagement and customerInfo): the current rows 入住登记 fills in.
+    ''' </summary>
+    Public Sub BlankContract(room As Integer)
+        Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
+        rooms.Position = rooms.FindRow("ID = " & room)
+        For Each t As String In {"RentManagement", "customerInfo"}
+            OO_00oOO.MainTable = OO_00oOO.Tables(t)
+            DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
+        Next
+    End Sub
 
     ''' <summary>Selects the building's or floor's node in 基础设置's tree, as a click on it does.</summary>
     Public Sub SelectNode(id As Integer)

@@ -23,10 +23,7 @@ Public Class LeasingTests
         Run(Sub()
                 OpenProject()
                 Dim room As Integer = FreeRoom()
-                Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
-                rooms.Position = rooms.FindRow("ID = " & room)
-                OO_00oOO.Tables("RentManagement").AddNew()
-                OO_00oOO.Tables("customerInfo").AddNew()
+                Given.BlankContract(room)
                 OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").PerformClick()
                 Assert.True(OO_00oOO.Forms("入住登记").Opened)
 
@@ -178,10 +175,7 @@ Public Class LeasingTests
                 Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("IsBook")))
                 Assert.Equal(0, OO_00oOO.DataTables("RentManagement").DataRows.Count)
 
-                Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
-                rooms.Position = rooms.FindRow("ID = " & room)
-                OO_00oOO.Tables("RentManagement").AddNew()
-                OO_00oOO.Tables("customerInfo").AddNew()
+                Given.BlankContract(room)
                 OO_00oOO.Forms("入住登记").Open()
                 Control("入住登记", "outDay").Value = Date.Today.AddMonths(12)
                 Control("入住登记", "Btn_Save").PerformClick()
