@@ -187,4 +187,41 @@ Public Class LeasingTests
                 CloseProject()
             End Sub)
     End Sub
+    <Fact>
+    Public Sub ARoomsPastTenantsArePickedFromTheDropDownAndTheRentedTreeNamesItsTenant()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = FreeRoom()
+                Dim first As Integer = Given.Tenant(room, "张三")
+                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("退房管理").PerformClick()
+                Control("退房登记", "DateTimePicker1").Value = Date.Today
+                Answer(DialogResult.Yes)
+                Control("退房登记", "确认").PerformClick()
+                Dim second As Integer = Given.Tenant(room, "李四")
+
+                OO_00oOO.Forms("选租客房间").Open()
+                Dim node As WinForm.TreeNode = Control("选租客房间", "TreeView1").Nodes(0).Nodes(0).Nodes(0)
+                Assert.Equal("101 |李四", node.Text)
+                Assert.Equal(room & "|" & second & "|" & OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("louID"), node.Name)
+
+                OO_00oOO.Forms("费用查询").Open()
+                Dim box As WinForm.DropDownBox = Control("费用查询", "DropDownBox")
+                box.OpenDropDown()
+                Dim history As Table = OO_00oOO.Tables("房间历史租客_Table1")
+                Assert.Equal(2, history.Rows.Count)
+                history.Position = history.FindRow("合同ID = " & first)
+                Assert.Equal("退房", history.Current("状态"))
+                box.CloseDropdown()
+                Assert.Equal("张三", box.Value)
+                Assert.Equal(first, CInt(OO_00oOO.Tables("RentManagement").Current("ID")))
+                Assert.Equal("张三", OO_00oOO.Tables("customerInfo").Current("customerName"))
+                Assert.Contains("rentID = " & first, OO_00oOO.Tables("费用查询_freeTable").Filter)
+
+                box.OpenDropDown()
+                Control("房间历史租客", "当前租客").PerformClick()
+                Assert.Equal("李四", box.Value)
+                Assert.Equal(second, CInt(OO_00oOO.Tables("RentManagement").Current("ID")))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
