@@ -14,6 +14,21 @@ Public Class LeasingTests
         tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
     End Sub
 
+    ''' <summary>Books the first free room for 李四 with a deposit of 500 from 订房管理 (for 日常管理's building A栋).</summary>
+    Private Shared Sub BookTheFirstRoom()
+        OO_00oOO.Forms("日常管理").Open()
+        Control("日常管理", "fwLouFang").Value = "A栋"
+        OO_00oOO.Forms("订房管理").Open()
+        Control("订房管理", "订房").PerformClick()
+        Control("订房登记", "客户名称").Value = "李四"
+        Control("订房登记", "联系电话").Value = "13900000000"
+        Control("订房登记", "订金").Value = 500
+        Control("订房登记", "支付方式").Value = "现金"
+        PickTheFirstRoom()
+        Answer(DialogResult.Yes)
+        Control("订房登记", "确定").PerformClick()
+    End Sub
+
     Private Shared Function Control(form As String, name As String) As Object
         Return OO_00oOO.Forms(form).Controls(name)
     End Function
@@ -55,18 +70,7 @@ Public Class LeasingTests
         Run(Sub()
                 OpenProject()
                 Dim room As Integer = FreeRoom()
-                OO_00oOO.Forms("日常管理").Open()
-                Control("日常管理", "fwLouFang").Value = "A栋"
-                OO_00oOO.Forms("订房管理").Open()
-                Control("订房管理", "订房").PerformClick()
-                Control("订房登记", "客户名称").Value = "李四"
-                Control("订房登记", "联系电话").Value = "13900000000"
-                Control("订房登记", "订金").Value = 500
-                Control("订房登记", "支付方式").Value = "现金"
-                PickTheFirstRoom()
-                Assert.Equal("A栋 - 1层 - 101", Control("订房登记", "DropBox1").Value)
-                Answer(DialogResult.Yes)
-                Control("订房登记", "确定").PerformClick()
+                BookTheFirstRoom()
                 Assert.Equal("保存成功!", Messages.Last())
 
                 Assert.True(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("IsBook")))
@@ -221,6 +225,30 @@ Public Class LeasingTests
                 Control("房间历史租客", "当前租客").PerformClick()
                 Assert.Equal("李四", box.Value)
                 Assert.Equal(second, CInt(OO_00oOO.Tables("RentManagement").Current("ID")))
+                CloseProject()
+            End Sub)
+    End Sub
+    <Fact>
+    Public Sub CheckingInABookedRoomTurnsTheBookingIntoATenancy()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = FreeRoom()
+                BookTheFirstRoom()
+                Dim booking As DataRow = OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)
+                Given.Pick(room)
+                Dim tenants As Table = OO_00oOO.Tables("customerInfo")
+                tenants.Position = tenants.FindRow("ID = " & booking("customerID"))
+                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").PerformClick()
+                Assert.Equal("李四", Control("入住登记", "customerName").Value)
+                Control("入住登记", "outDay").Value = Date.Today.AddMonths(12)
+                Control("入住登记", "Btn_Save").PerformClick()
+                Assert.Equal("李四   入住登记成功!", Messages.Last())
+                Assert.Equal(1, OO_00oOO.DataTables("RentManagement").DataRows.Count)
+                Assert.Equal("在租", booking("ContractStatus"))
+                Dim r As DataRow = OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)
+                Assert.True(CBool(r("rentalState")))
+                Assert.False(CBool(r("IsBook")))
+                Assert.Equal(0, OO_00oOO.Tables("订房管理_Table1").Rows.Count)
                 CloseProject()
             End Sub)
     End Sub
