@@ -129,6 +129,14 @@ Namespace Foxtable
             MyBase.New("table", Function(t) t.Name)
         End Sub
 
+        ''' <summary>A data table by name; a form's own table (Tables(form &amp; "_" &amp; control)) by its name too.</summary>
+        Default Public Shadows ReadOnly Property Item(name As Object) As DataTable
+            Get
+                If Not Contains(CStr(name)) AndAlso OO_00oOO.Tables.Contains(CStr(name)) Then Return OO_00oOO.Tables(name).DataTable
+                Return MyBase.Item(name)
+            End Get
+        End Property
+
         ''' <summary>Loads a table that stands in a data source but was not loaded yet.</summary>
         Public Sub Load(name As String)
             If Contains(name) Then Exit Sub

@@ -92,7 +92,13 @@ Namespace Foxtable.WinForm
 
         ''' <summary>Calls the handler the definition names for the event; returns the args it got.</summary>
         Friend Function Raise(evt As String, ParamArray values() As Object) As Object
-            Return Fire(Def.Attribute(evt)?.Value, Owner, Me, values)
+            Dim e As Object = Fire(Def.Attribute(evt)?.Value, Owner, Me, values)
+            If evt = "Click" AndAlso Owner IsNot Nothing Then
+                For Each t As Table In Owner.Items.Values.OfType(Of Table)().Where(Function(x) x.Def.@Refill = Def.@Name).ToList()
+                    t.Refill()
+                Next
+            End If
+            Return e
         End Function
 
         ''' <summary>After a change of value: writes it to the bound column and raises ValueChanged.</summary>
@@ -1009,32 +1015,44 @@ Namespace Foxtable.WinForm
             Return _Table.Grid
         End Function
 
+        ''' <summary>Makes the form's own table anew (a click on the control its Refill names does so).</summary>
+        Friend Sub Refill()
+            Dim f As String = _Table.Filter
+            _Table.DataSource = LocalTable()
+            _Table.Filter = f
+        End Sub
+
         ''' <summary>
-        ''' The form's own table (Columns="name:Type=default|name:Type=(expression)|.."), made anew at each opening: the rows of
-        ''' Query (a data table) that Where picks, {table.col} standing for a grid table's current
-        ''' value, or Rows empty rows. Its data events go to the control's Part, with this form.
+        ''' The form's own table (Columns="name:Type=default|name:Type=(expression)|name:Type=@Table.col[filter]|.."), made
+        ''' anew at each opening: the rows of Query (a data table) that Where picks, {table.col} standing for a grid table's
+        ''' current value, {control} for this form's control's value, {control.col} for its selected row's column; or Rows
+        ''' empty rows. "@Table.col[filter]" takes col of Table's last row (by ID) that the filter picks, {col} standing for
+        ''' the row's own value. Its data events go to the control's Part, with this form.
         ''' </summary>
         Private Function LocalTable() As Foxtable.DataTable
             Dim t As New SD.DataTable(Owner.Name & "_" & Def.@Name)
             If Def.@Query IsNot Nothing Then
-                Dim where As String = System.Text.RegularExpressions.Regex.Replace(If(Def.@Where, ""), "\{(\w+)\.(\w+)\}",
-                    Function(m)
-                        Dim cur As Foxtable.Row = OO_00oOO.Tables(m.Groups(1).Value).Current
-                        Dim v As Object = If(cur Is Nothing, Nothing, cur(m.Groups(2).Value))
-                        Return If(v Is Nothing, "Null", "'" & CStr(v).Replace("'", "''") & "'")
-                    End Function)
                 Dim source As SD.DataTable = OO_00oOO.DataTables(Def.@Query).Base
                 t = source.Clone()
                 t.TableName = Owner.Name & "_" & Def.@Name
-                For Each r As SD.DataRow In source.Select(where, If(Def.@Sort, ""))
+                For Each r As SD.DataRow In source.Select("", If(Def.@Sort, ""))
                     t.ImportRow(r)
                 Next
             End If
             For Each spec As String In If(Def.@Columns, "").Split({"|"c}, StringSplitOptions.RemoveEmptyEntries)
-                Dim p() As String = spec.Split(":"c, "="c)
+                Dim i As Integer = spec.IndexOf(":"c), j As Integer = spec.IndexOf("="c, i)
+                Dim p() As String = If(j < 0, {spec.Substring(0, i), spec.Substring(i + 1)}, {spec.Substring(0, i), spec.Substring(i + 1, j - i - 1), spec.Substring(j + 1)})
                 Dim c As SD.DataColumn = If(t.Columns.Contains(p(0)), t.Columns(p(0)), t.Columns.Add(p(0), Type.GetType("System." & p(1))))
                 If p.Length > 2 AndAlso p(2).StartsWith("(") Then
                     c.Expression = p(2)
+                ElseIf p.Length > 2 AndAlso p(2).StartsWith("@") Then
+                    Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(p(2), "^@(\w+)\.(\w+)\[(.*)\]$")
+                    For Each r As SD.DataRow In t.Rows
+                        Dim row As SD.DataRow = r
+                        Dim filter As String = System.Text.RegularExpressions.Regex.Replace(m.Groups(3).Value, "\{(\w+)\}", Function(x) Quote(row(x.Groups(1).Value)))
+                        Dim found As DataRow = OO_00oOO.DataTables(m.Groups(1).Value).Find(filter, "ID DESC")
+                        r(c) = If(found Is Nothing, DBNull.Value, found.Base(m.Groups(2).Value))
+                    Next
                 ElseIf p.Length > 2 Then
                     c.DefaultValue = Convert.ChangeType(p(2), c.DataType)
                     For Each r As SD.DataRow In t.Rows
@@ -1042,11 +1060,33 @@ Namespace Foxtable.WinForm
                     Next
                 End If
             Next
+            If Def.@Query IsNot Nothing Then
+                Dim where As String = System.Text.RegularExpressions.Regex.Replace(If(Def.@Where, ""), "\{(\w+)(?:\.(\w+))?\}",
+                    Function(m)
+                        If Owner.Items.ContainsKey(m.Groups(1).Value) Then
+                            Dim ctl As Object = Owner.Items(m.Groups(1).Value)
+                            If Not m.Groups(2).Success Then Return Quote(If(ctl.Value, ""))
+                            Dim picked As DataRow = ctl.SelectedItem
+                            Return Quote(If(picked Is Nothing, Nothing, picked(m.Groups(2).Value)))
+                        End If
+                        Dim cur As Foxtable.Row = OO_00oOO.Tables(m.Groups(1).Value).Current
+                        Return Quote(If(cur Is Nothing, Nothing, cur(m.Groups(2).Value)))
+                    End Function)
+                Dim picks As SD.DataRow() = t.Select(where, If(Def.@Sort, ""))
+                t = t.Clone()
+                For Each r As SD.DataRow In picks
+                    t.ImportRow(r)
+                Next
+            End If
             For i As Integer = 1 To CInt(If(Def.@Rows, "0"))
                 t.Rows.Add(t.NewRow())
             Next
             t.AcceptChanges()
             Return New Foxtable.DataTable(t, Nothing) With {.ServingPart = Def.@Part, .ServedForm = Owner}
+        End Function
+
+        Private Shared Function Quote(v As Object) As String
+            Return If(v Is Nothing OrElse IsDBNull(v), "Null", "'" & CStr(v).Replace("'", "''") & "'")
         End Function
     End Class
 
