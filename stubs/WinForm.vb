@@ -134,7 +134,14 @@ Namespace Foxtable.WinForm
                 window.Activate()
                 Exit Sub
             End If
+            Dim built As Boolean = window IsNot Nothing
             Build()
+            ' A form made before (its controls read while closed) makes its own query tables anew too.
+            If built Then
+                For Each t As Table In Items.Values.OfType(Of Table)().Where(Function(c) c.Def.@Query IsNot Nothing).ToList()
+                    t.Refill()
+                Next
+            End If
             If x = Integer.MaxValue OrElse y = Integer.MaxValue Then
                 window.StartPosition = SWF.FormStartPosition.CenterScreen
             Else

@@ -11,6 +11,45 @@ Public Class DailyTests
         Return lvw.Rows.Select(Function(r) r.Text & ":" & r.ImageKey).ToArray()
     End Function
 
+    ''' <summary>A fee of the room (按月计费, chosen): no form of the code sets one room's fees here, so a user
+    ''' adds it as a row of the main table CostSetting with the main window's 增加行.</summary>
+    Private Shared Sub Fee(room As Integer, name As String, price As Double)
+        OO_00oOO.MainTable = OO_00oOO.Tables("CostSetting")
+        DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
+        Dim r As Row = OO_00oOO.Tables("CostSetting").Current
+        r("roomID") = room
+        r("freeName") = name
+        r("freeType") = "按月计费"
+        r("Price") = price
+        r("chargeCycle") = 1
+        r("OKfree") = True
+        r("selected") = True
+        OO_00oOO.DataTables("CostSetting").Save()
+    End Sub
+
+    ''' <summary>A1栋's rooms 101 (let to 张三, fees 租金 1000 and 物业费 50, 租金 charged) and 102 (free).</summary>
+    Private Shared Function RentedAndFreeRoom() As Integer()
+        Dim a As Integer = Given.Building("A栋", 1)
+        Dim rooms As Integer() = Given.Rooms(a, CInt(OO_00oOO.DataTables("fangwuTable").Find("fuID = " & a)("ID")), 20, "单间", "101", "102")
+        Given.Tenant(rooms(0), "张三")
+        Fee(rooms(0), "租金", 1000)
+        Fee(rooms(0), "物业费", 50)
+        Given.Charge(rooms(0), "0000001", "租金", 1)
+        Return rooms
+    End Function
+
+    ''' <summary>Right-clicks 房间管理 for its room menu and clicks the item.</summary>
+    Private Shared Sub Menu(ParamArray path() As String)
+        Dim strip As WinForm.Strip = OO_00oOO.Forms("房间管理").Strips("房间管理菜单")
+        Control("房间管理", "SplitContainer1").ShowContextStrip(0, 0, strip)
+        Dim item As WinForm.StripItem = strip.Items(path(0))
+        For i As Integer = 1 To path.Length - 1
+            item = item.Items(path(i))
+        Next
+        item.PerformClick()
+        strip.Close()
+    End Sub
+
     <Fact>
     Public Sub RoomListShowsTheChosenBuildingAndFloorWithStatusesAndSearches()
         Run(Sub()
@@ -38,6 +77,49 @@ Public Class DailyTests
                 Control("日常管理", "TextBox1").Text = "C9"
                 Assert.Empty(Listed())
                 Assert.Equal("C9找到 【0】 间房屋", Control("日常管理", "选择说明").Text)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RoomManagementShowsTheRoomsChargesAndReceivablesAndItsMenuFitsTheRoom()
+        Run(Sub()
+                OpenProject()
+                Dim rooms As Integer() = RentedAndFreeRoom()
+                Given.Pick(rooms(0))
+                OO_00oOO.Forms("房间管理").Open()
+                Control("房间管理", "统计").Value = "合计所有"
+                Assert.Equal({"0000001"}, OO_00oOO.Tables("房间管理_freeTable").Rows.Select(Function(r) CStr(r("Serial"))).ToArray())
+                Dim due As Table = OO_00oOO.Tables("房间管理_Table_应收")
+                Assert.Equal({"租金", "物业费"}, due.Rows.Select(Function(r) CStr(r("freeName"))).ToArray())
+                Given.ClickCell(due, 0, "操作")
+                Assert.True(OO_00oOO.Forms("记账-收费").Opened)
+                OO_00oOO.Forms("记账-收费").Close()
+
+                Menu("出租管理", "入住登记")
+                Assert.Equal("合同管理", OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").Text)
+                Assert.True(OO_00oOO.Forms("合同管理").Opened)
+                OO_00oOO.Forms("合同管理").Close()
+                Menu("押金管理")
+                Assert.True(OO_00oOO.Forms("押金管理").Opened)
+                OO_00oOO.Forms("押金管理").Close()
+
+                Given.Pick(rooms(1))
+                Menu("押金管理")
+                Assert.Equal("请先出租,再收取租户的押金", Messages.Last())
+                Assert.False(OO_00oOO.Forms("押金管理").Opened)
+                Menu("出租管理", "入住登记")
+                Assert.True(OO_00oOO.Forms("入住登记").Opened)
+                OO_00oOO.Forms("入住登记").Close()
+
+                Menu("视图", "预收视图")
+                Dim split As WinForm.SplitContainer = Control("房间管理", "SplitContainer1")
+                Assert.True(split.Panel2.Collapsed)
+                Assert.False(split.Panel1.Collapsed)
+                Assert.Equal("预收视图", OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("视图").Text)
+                Menu("视图", "已收视图")
+                Assert.True(split.Panel1.Collapsed)
+                Assert.False(split.Panel2.Collapsed)
                 CloseProject()
             End Sub)
     End Sub
