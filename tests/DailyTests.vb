@@ -123,4 +123,42 @@ Public Class DailyTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub StatusCheckSetsEachRoomsFlagsFromContractsAndCharges()
+        Run(Sub()
+                OpenProject()
+                Dim rooms As Integer() = RentedAndFreeRoom()
+                Dim a As Integer = CInt(OO_00oOO.DataTables("fangwuTable").Find("ID = " & rooms(0))("louID"))
+                Dim more As Integer() = Given.Rooms(a, CInt(OO_00oOO.DataTables("fangwuTable").Find("ID = " & rooms(0))("fuID")), 20, "单间", "103")
+                ' 103 let two months ago for one month: its contract has run out.
+                Given.Pick(more(0))
+                OO_00oOO.Tables("RentManagement").AddNew()
+                OO_00oOO.Tables("customerInfo").AddNew()
+                Menu("出租管理", "入住登记")
+                Control("入住登记", "customerName").Value = "李四"
+                Control("入住登记", "Tell").Value = "13700000000"
+                Control("入住登记", "CheckInDate").Value = Date.Today.AddMonths(-2)
+                Control("入住登记", "Term").Value = 1
+                Control("入住登记", "outDay").Value = Date.Today.AddMonths(-1)
+                Control("入住登记", "Btn_Save").PerformClick()
+                ' 102 marked through 标记备注.
+                Given.Pick(rooms(1))
+                Menu("标记备注")
+                Control("标记备注", "标记状态").PerformClick()
+                Assert.Equal("取消标记", Control("标记备注", "标记状态").Text)
+
+                OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+                Dim flags As Func(Of Integer, String) = Function(id)
+                                                            Dim r As DataRow = OO_00oOO.DataTables("fangwuTable").Find("ID = " & id)
+                                                            Return String.Join(",", {"rentalState", "chargeState", "IsHouston", "contractStatus", "flagState"}.Where(Function(c) CBool(If(r(c), False))))
+                                                        End Function
+                ' 101: 物业费 never charged, 租金's charge not posted yet.
+                Assert.Equal("rentalState,chargeState,IsHouston", flags(rooms(0)))
+                Assert.Equal("flagState", flags(rooms(1)))
+                Assert.Equal("rentalState,contractStatus", flags(more(0)))
+                Assert.Equal({"101:Houston", "102:wz_bj", "103:dq"}, Listed())
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
