@@ -145,6 +145,7 @@ Namespace Foxtable
             End Get
             Set(value As Object)
                 dataTableValue = DirectCast(value, DataTable)
+                shown = Nothing
                 Binding.DataSource = New SD.DataView(dataTableValue.Base)
                 ' The grid makes the new source's columns only when bound again (Mono keeps the old ones).
                 Grid.DataSource = Nothing
@@ -155,18 +156,20 @@ Namespace Foxtable
 
         Public Property Filter As String
             Get
-                Return Binding.Filter
+                Return If(shown Is Nothing, Binding.Filter, keptFilter)
             End Get
             Set(value As String)
+                ClearSubtotal()
                 Binding.Filter = value
             End Set
         End Property
 
         Public Property Sort As String
             Get
-                Return Binding.Sort
+                Return If(shown Is Nothing, Binding.Sort, keptSort)
             End Get
             Set(value As String)
+                ClearSubtotal()
                 Binding.Sort = value
             End Set
         End Property
@@ -195,7 +198,7 @@ Namespace Foxtable
             Dim dr As DataRow = If(TypeOf target Is DataRow, DirectCast(target, DataRow), dataTableValue.Find(CStr(target)))
             If dr Is Nothing Then Return -1
             For i As Integer = 0 To Binding.Count - 1
-                If DirectCast(Binding(i), SD.DataRowView).Row Is dr.Base Then Return i
+                If RowAt(i) Is dr.Base Then Return i
             Next
             Return -1
         End Function
@@ -238,10 +241,123 @@ Namespace Foxtable
         End Sub
         Public Sub ResumeRedraw()
         End Sub
+        ' Subtotals: the grid shows a table of copies of the rows shown, with a group row after (or,
+        ' GroupAboveData, before) each group's rows; the data rows stay as they are.
+        Private shown As SD.DataTable
+        Private ReadOnly shownRows As New Dictionary(Of SD.DataRow, SD.DataRow)
+        Private dataView As Object
+        Private keptFilter, keptSort As String
+
+        ''' <summary>The data row shown at the index, or the group row there.</summary>
+        Friend Function RowAt(index As Integer) As SD.DataRow
+            Dim r As SD.DataRow = DirectCast(Binding(index), SD.DataRowView).Row
+            Dim data As SD.DataRow = Nothing
+            If shown IsNot Nothing AndAlso shownRows.TryGetValue(r, data) Then Return data
+            Return r
+        End Function
+
+        Friend Function IsGroupRow(r As SD.DataRow) As Boolean
+            Return shown IsNot Nothing AndAlso r.Table Is shown
+        End Function
+
+        ''' <summary>Shows the rows again without group rows, with the filter and sort they had.</summary>
         Public Sub ClearSubtotal()
+            If shown Is Nothing Then Exit Sub
+            shown = Nothing
+            shownRows.Clear()
+            Binding.DataSource = dataView
+            Binding.Filter = keptFilter
+            Binding.Sort = keptSort
         End Sub
+
+        ''' <summary>
+        ''' Adds a group row per run of equal values of each SubtotalGroup (the code adds the innermost
+        ''' group first, "*" being all rows), holding the sums of its TotalOn columns and its Caption
+        ''' ({0} the group's value) in the GroupOn column (for "*" the first of its columns shown). The rows are
+        ''' ordered by the groups' values first. A date column groups by its DateGroup, by month where
+        ''' it has none (the code's captions for such groups read "{0}月 小计").
+        ''' </summary>
         Public Sub Subtotal(Optional above As Boolean = False)
+            ClearSubtotal()
+            If SubtotalGroups.Count = 0 OrElse dataTableValue Is Nothing Then Exit Sub
+            Dim groups As List(Of SubtotalGroup) = SubtotalGroups.AsEnumerable().Reverse().ToList()
+            Dim rows As IEnumerable(Of SD.DataRow) = Enumerable.Range(0, Binding.Count).Select(Function(i) RowAt(i)).ToList()
+            Dim ordered As IOrderedEnumerable(Of SD.DataRow) = rows.OrderBy(Function(r) 0)
+            For Each g As SubtotalGroup In groups
+                Dim gg As SubtotalGroup = g
+                ordered = ordered.ThenBy(Function(r) GroupKey(gg, r).Item1, New KeyComparer)
+            Next
+            Dim result As New SD.DataTable(dataTableValue.Name)
+            For Each c As SD.DataColumn In dataTableValue.Base.Columns
+                result.Columns.Add(c.ColumnName, GetType(Object))
+            Next
+            Dim firstCol As String = result.Columns.Cast(Of SD.DataColumn)().Select(Function(c) c.ColumnName).FirstOrDefault(Function(n) Grid.Columns(n) Is Nothing OrElse Grid.Columns(n).Visible)
+            dataView = Binding.DataSource
+            keptFilter = Binding.Filter
+            keptSort = Binding.Sort
+            AddGroups(result, groups, 0, ordered.ToList(), firstCol)
+            Binding.Filter = Nothing
+            Binding.Sort = Nothing
+            shown = result
+            Binding.DataSource = New SD.DataView(result)
         End Sub
+
+        Private Sub AddGroups(result As SD.DataTable, groups As List(Of SubtotalGroup), level As Integer, rows As List(Of SD.DataRow), firstCol As String)
+            If level = groups.Count Then
+                For Each r As SD.DataRow In rows
+                    Dim copy As SD.DataRow = result.Rows.Add(r.ItemArray)
+                    shownRows(copy) = r
+                Next
+                Exit Sub
+            End If
+            Dim g As SubtotalGroup = groups(level)
+            Dim i As Integer = 0
+            While i < rows.Count
+                Dim key As Tuple(Of Object, Object) = GroupKey(g, rows(i))
+                Dim run As New List(Of SD.DataRow)
+                While i < rows.Count AndAlso Object.Equals(GroupKey(g, rows(i)).Item1, key.Item1)
+                    run.Add(rows(i))
+                    i += 1
+                End While
+                Dim total As SD.DataRow = result.NewRow()
+                For Each name As String In If(g.TotalOn, "").Split(","c).Select(Function(n) n.Trim()).Distinct()
+                    If name = "" OrElse Not result.Columns.Contains(name) Then Continue For
+                    total(name) = run.Where(Function(r) Not IsDBNull(r(name))).Sum(Function(r) CDbl(r(name)))
+                Next
+                Dim captionCol As String = If(g.GroupOn <> "*" AndAlso result.Columns.Contains(g.GroupOn), g.GroupOn, firstCol)
+                total(captionCol) = String.Format(If(g.Caption, "{0}"), key.Item2)
+                If GroupAboveData Then result.Rows.Add(total)
+                AddGroups(result, groups, level + 1, run, firstCol)
+                If Not GroupAboveData Then result.Rows.Add(total)
+            End While
+        End Sub
+
+        ''' <summary>A row's group: the value it is grouped by and the value its caption shows.</summary>
+        Private Shared Function GroupKey(g As SubtotalGroup, r As SD.DataRow) As Tuple(Of Object, Object)
+            If g.GroupOn = "*" Then Return Tuple.Create(Of Object, Object)("", "")
+            Dim v As Object = r(g.GroupOn)
+            If Not TypeOf v Is Date Then Return Tuple.Create(v, v)
+            Dim d As Date = CDate(v)
+            Select Case g.DateGroup
+                Case DateGroupEnum.Year : Return Tuple.Create(Of Object, Object)(d.Year, d.Year)
+                Case DateGroupEnum.Quarter : Return Tuple.Create(Of Object, Object)(d.Year * 10 + (d.Month - 1) \ 3 + 1, (d.Month - 1) \ 3 + 1)
+                Case DateGroupEnum.Week
+                    Dim w As Integer = Globalization.CultureInfo.InvariantCulture.Calendar.GetWeekOfYear(d, Globalization.CalendarWeekRule.FirstDay, DayOfWeek.Monday)
+                    Return Tuple.Create(Of Object, Object)(d.Year * 100 + w, w)
+                Case Else : Return Tuple.Create(Of Object, Object)(d.Year * 100 + d.Month, d.Month)
+            End Select
+        End Function
+
+        ''' <summary>Orders group values: empty ones first, like values by their own order, others by text.</summary>
+        Private Class KeyComparer
+            Implements IComparer(Of Object)
+            Public Function Compare(x As Object, y As Object) As Integer Implements IComparer(Of Object).Compare
+                Dim nx As Boolean = x Is Nothing OrElse IsDBNull(x), ny As Boolean = y Is Nothing OrElse IsDBNull(y)
+                If nx OrElse ny Then Return If(nx, 0, 1) - If(ny, 0, 1)
+                If x.GetType() Is y.GetType() Then Return Comparer.Default.Compare(x, y)
+                Return String.CompareOrdinal(x.ToString(), y.ToString())
+            End Function
+        End Class
 
         Public Sub StartEditing()
             Grid.BeginEdit(True)
@@ -328,7 +444,7 @@ Namespace Foxtable
 
         Default Public ReadOnly Property Item(index As Integer) As Row
             Get
-                Return New Row(table, DirectCast(table.Binding(index), SD.DataRowView).Row)
+                Return New Row(table, table.RowAt(index))
             End Get
         End Property
 
@@ -404,7 +520,7 @@ Namespace Foxtable
 
         Public ReadOnly Property IsGroup As Boolean
             Get
-                Return False
+                Return Table.IsGroupRow(Base)
             End Get
         End Property
 
@@ -505,7 +621,8 @@ Namespace Foxtable
 
         Public ReadOnly Property IsNumeric As Boolean
             Get
-                Dim t As Type = Column.ValueType
+                Dim data As SD.DataColumnCollection = Table.DataTable?.Base.Columns
+                Dim t As Type = If(data IsNot Nothing AndAlso data.Contains(Name), data(Name).DataType, Column.ValueType)
                 Return t Is GetType(Integer) OrElse t Is GetType(Double) OrElse t Is GetType(Decimal) OrElse t Is GetType(Single) OrElse t Is GetType(Long) OrElse t Is GetType(Short)
             End Get
         End Property
