@@ -265,6 +265,7 @@ Namespace Foxtable
             If shown Is Nothing Then Exit Sub
             shown = Nothing
             shownRows.Clear()
+            Binding.Position = 0
             Binding.DataSource = dataView
             Binding.Filter = keptFilter
             Binding.Sort = keptSort
@@ -299,6 +300,7 @@ Namespace Foxtable
             Binding.Filter = Nothing
             Binding.Sort = Nothing
             shown = result
+            Binding.Position = 0
             Binding.DataSource = New SD.DataView(result)
         End Sub
 

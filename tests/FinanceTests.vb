@@ -76,4 +76,38 @@ Public Class FinanceTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub MonthPeriodAndRoomReportsGiveEachRoomsReceiptsWithSubtotals()
+        Run(Sub()
+                Dim rooms() As Integer = Charged()
+                Control("TabControl1").SelectedIndex = 1
+                Assert.Equal({"所在楼层=1层 房间名称=101 当前住户=张三 房租=1000 水费=30 合计=1030",
+                              "所在楼层=1层 房间名称=102 当前住户=李四 房租=800 水费=0 合计=800",
+                              "+所在楼层=1层 小计 房间名称= 当前住户= 房租=1800 水费=30 合计=1830",
+                              "+所在楼层=总计 房间名称= 当前住户= 房租=1800 水费=30 合计=1830"},
+                             Shown(Grid("本月情况"), "所在楼层", "房间名称", "当前住户", "房租", "水费", "合计"))
+
+                Control("TabControl1").SelectedIndex = 4
+                Assert.Equal({"楼房名称=A座 所在楼层=1层 房间名称=101 合计=1030", "楼房名称=A座 所在楼层=1层 房间名称=102 合计=800",
+                              "+楼房名称= 所在楼层=1层 小计 房间名称= 合计=1830", "+楼房名称=A座 小计 所在楼层= 房间名称= 合计=1830",
+                              "+楼房名称= 所在楼层=总计 房间名称= 合计=1830"},
+                             Shown(Grid("时段"), "楼房名称", "所在楼层", "房间名称", "合计"))
+                Control("Check_时段筛选").Checked = True
+                Control("时段开始").Value = Date.Today.AddYears(-1).AddDays(-7)
+                Control("时段结束").Value = Date.Today.AddYears(-1)
+                Assert.Equal(0, Grid("时段").Rows.Count)
+
+                Control("TabControl1").SelectedIndex = 6
+                Dim m As String = Date.Today.Month & "月 小计"
+                Assert.Equal({"收费日期=" & Date.Today & " 流水号=1001 合计=1030", "收费日期=" & Date.Today & " 流水号=1002 合计=800",
+                              "+收费日期=" & m & " 流水号= 合计=1830", "+收费日期=总计 流水号= 合计=1830"},
+                             Shown(Grid("房间流水"), "收费日期", "流水号", "合计"))
+                Dim tree As WinForm.TreeView = Control("TreeView_房间流水")
+                tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(1)
+                Assert.Equal({"收费日期=" & Date.Today & " 流水号=1002 合计=800", "+收费日期=" & m & " 流水号= 合计=800", "+收费日期=总计 流水号= 合计=800"},
+                             Shown(Grid("房间流水"), "收费日期", "流水号", "合计"))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
