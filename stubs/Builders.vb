@@ -53,14 +53,20 @@ Namespace Foxtable
 
         Protected MustOverride Function Make() As SD.DataTable
 
+        ''' <summary>The subtotal groups a grid shows the built table with (none here).</summary>
+        Protected Overridable Function Groups() As List(Of SubtotalGroup)
+            Return Nothing
+        End Function
+
         ''' <summary>Makes the table and registers it in DataTables under the builder's name.</summary>
         Public Sub Build(Optional replace As Boolean = False)
             built = Register(Make())
+            built.SubtotalGroups = Groups()
         End Sub
 
         ''' <summary>The built table (made now, unregistered, when Build was not called).</summary>
         Public Function BuildDataSource() As DataTable
-            If built Is Nothing Then built = New DataTable(Make(), Nothing)
+            If built Is Nothing Then built = New DataTable(Make(), Nothing) With {.SubtotalGroups = Groups()}
             Return built
         End Function
     End Class
@@ -171,6 +177,18 @@ Namespace Foxtable
 
         Private Shared Function KeyText(key() As Object) As String
             Return String.Join(ChrW(1), key.Select(Function(v) If(IsDBNull(v), "", v.ToString())))
+        End Function
+
+        ''' <summary>With Subtotal: a group per horizontal group but the last ("{0} 小计"), and 总计, over the sums.</summary>
+        Protected Overrides Function Groups() As List(Of SubtotalGroup)
+            If Not Subtotal Then Return Nothing
+            Dim result As New List(Of SubtotalGroup)
+            Dim sums As String = String.Join(",", Make().Columns.Cast(Of SD.DataColumn)().Skip(HGroups.List.Count).Select(Function(c) c.ColumnName))
+            For i As Integer = HGroups.List.Count - 2 To 0 Step -1
+                result.Add(New SubtotalGroup With {.GroupOn = HGroups.List(i).Caption, .TotalOn = sums, .Caption = "{0} 小计"})
+            Next
+            result.Add(New SubtotalGroup With {.GroupOn = "*", .TotalOn = sums, .Caption = "总计"})
+            Return result
         End Function
 
         Protected Overrides Function Make() As SD.DataTable

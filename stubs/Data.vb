@@ -150,6 +150,8 @@ Namespace Foxtable
         ''' <summary>For a form's own table: the part serving its data events, and the form they name.</summary>
         Friend ServingPart As String
         Friend ServedForm As WinForm.Form
+        ''' <summary>For a cross table built with Subtotal: the groups a grid shows it with.</summary>
+        Friend SubtotalGroups As List(Of SubtotalGroup)
 
         Friend Sub New(base As SD.DataTable, db As DatabaseFile)
             Me.Base = base

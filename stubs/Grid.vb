@@ -151,6 +151,11 @@ Namespace Foxtable
                 Grid.DataSource = Nothing
                 Grid.DataSource = Binding
                 If Registered Then Raise("AfterLoadTableSetting", New TableEventArgs With {.Table = Me})
+                If dataTableValue.SubtotalGroups IsNot Nothing Then
+                    SubtotalGroups.Clear()
+                    SubtotalGroups.AddRange(dataTableValue.SubtotalGroups)
+                    Subtotal()
+                End If
             End Set
         End Property
 

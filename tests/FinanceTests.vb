@@ -110,4 +110,18 @@ Public Class FinanceTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub YearlyTableSumsTheYearsPostedChargesByMonthAndFee()
+        Run(Sub()
+                Charged()
+                Control("TabControl1").SelectedIndex = 2
+                Dim y As Integer = Date.Today.Year, m As Integer = Date.Today.Month
+                Assert.Equal({"年份=" & y & " 月份=" & m & " 收费_房租=1800 收费_水费=30 合计=1830",
+                              "+年份=" & y & " 小计 月份= 收费_房租=1800 收费_水费=30 合计=1830",
+                              "+年份=总计 月份= 收费_房租=1800 收费_水费=30 合计=1830"},
+                             Shown(Grid("annian"), "年份", "月份", "收费_房租", "收费_水费", "合计"))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
