@@ -124,4 +124,20 @@ Public Class FinanceTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ChargeStatisticsShowTodaysMonthsAndYearsPostedAndUnpostedSums()
+        Run(Sub()
+                Charged()
+                OO_00oOO.Forms("Top").Controls("Btn_收费统计").PerformClick()
+                Dim f As WinForm.Form = OO_00oOO.Forms("收费统计")
+                Assert.Equal(Format(Date.Today, "yyyy 年 MM 月 dd日") & "  收费统计", f.Text)
+                Dim bar As WinForm.TopicBar = f.Controls("TopicBar1")
+                For Each page As String In {"今日收费统计", "本月收费统计", "本年收费统计"}
+                    Assert.Equal({"已进账收入总计 : 1830 元", "未进账收入总计 : 800 元", "已进账支出总计 : 0 元", "未进账支出总计 : 0 元", "未进账利润总计 : 800 元", "已进账利润总计 : 1830 元"},
+                                 bar.Pages(page).Links.Select(Function(l) l.Text))
+                Next
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
