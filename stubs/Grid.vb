@@ -111,7 +111,7 @@ Namespace Foxtable
             Return e
         End Function
 
-        Private Function RaiseCell(eventName As String, row As Integer, col As Integer) As RowColEventArgs
+        Friend Function RaiseCell(eventName As String, row As Integer, col As Integer) As RowColEventArgs
             If row < 0 OrElse row >= Binding.Count Then Return New RowColEventArgs
             Return Raise(eventName, New RowColEventArgs With {.Table = Me, .Row = Rows(row), .Col = Cols(col)})
         End Function
@@ -495,7 +495,8 @@ Namespace Foxtable
         Public Property ComboList As String
             Get
                 Dim s As String = Nothing
-                comboLists.TryGetValue(Column, s)
+                ' Unset, it is the list the project gives the main table's column (<Table><Col ComboList>).
+                If Not comboLists.TryGetValue(Column, s) Then s = Host.Definition.Elements("Table").Where(Function(t) t.@Name = Table.Name).Elements("Col").FirstOrDefault(Function(c) c.@Name = Name)?.@ComboList
                 Return s
             End Get
             Set(value As String)

@@ -10,6 +10,7 @@
 '              BindingField="table.column" Width=".." Height=".." Enabled="False" Visible="False"
 '              Click=".." ValueChanged=".." .. />
 '     <Control Name="Table1" Type="Table" DataTable="Login" Part="016_My" Filter=".." />
+'     <Control Name="Table1" Type="Table" MainTable="shebei" />  (the main table itself, shown in the form)
 '     <Control Name="Panel1" Type="Panel"><Control .. /></Control>
 '     <Control Name="SplitContainer1" Type="SplitContainer"><Panel1><Control/></Panel1><Panel2/></Control>
 '     <Control Name="TabControl1" Type="TabControl"><Page Name="p1" Text=".."><Control/></Page></Control>
@@ -20,7 +21,7 @@
 '       <Item Name="a" Text=".." Click=".." Type="Separator"><Item .. /></Item>
 '     </Strip>
 '   </Form>
-' Type is the WinForm class name (Button, TextBox, Label, CheckBox, ComboBox, ListBox,
+' Type is the WinForm class name (Button, TextBox, Label, CheckBox, RadioButton, ComboBox, ListBox,
 ' DateTimePicker, NumericComboBox, DropDownBox, FontPicker, PictureBox, ProgressBar, WebBrowser,
 ' Panel, SplitContainer, TabControl, TreeView, ListView, Chart, TopicBar, RecordGrid, Table).
 ' An event attribute holds a handler "part:Method" (bare "Method" = part 001); the handler gets the

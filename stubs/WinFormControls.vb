@@ -454,6 +454,25 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
+    ''' <summary>One of the choices of its container: checking it clears the others.</summary>
+    Public Class RadioButton
+        Inherits ControlBase
+        Friend Overrides Function MakeBase() As SWF.Control
+            Dim c As New SWF.RadioButton With {.AutoSize = True}
+            AddHandler c.CheckedChanged, Sub() Raise("CheckedChanged")
+            Return c
+        End Function
+
+        Public Property Checked As Boolean
+            Get
+                Return DirectCast(Base, SWF.RadioButton).Checked
+            End Get
+            Set(value As Boolean)
+                DirectCast(Base, SWF.RadioButton).Checked = value
+            End Set
+        End Property
+    End Class
+
     ''' <summary>The rows a list's items come from: DataTable, DisplayField, Filter and Sort of the definition.</summary>
     Friend Class RowSource
         Private ReadOnly table As String, field As String, filter As String, sort As String
@@ -999,6 +1018,13 @@ Namespace Foxtable.WinForm
         Public ReadOnly Property Table As Foxtable.Table
 
         Friend Overrides Function MakeBase() As SWF.Control
+            If Def.@MainTable IsNot Nothing Then
+                ' A main table shown in the form: a second grid over its rows, filter and current row, whose cell clicks are the table's.
+                _Table = OO_00oOO.Tables(Def.@MainTable)
+                Dim g As New SWF.DataGridView With {.DataSource = _Table.Binding, .AllowUserToAddRows = False, .Width = 700, .Height = 260}
+                AddHandler g.CellClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then _Table.RaiseCell("Click", e.RowIndex, e.ColumnIndex)
+                Return g
+            End If
             Dim dt As Foxtable.DataTable = If(Def.@DataTable Is Nothing, Nothing, OO_00oOO.DataTables(Def.@DataTable))
             If Def.@Columns IsNot Nothing OrElse Def.@Query IsNot Nothing Then dt = LocalTable()
             _Table = New Foxtable.Table(Owner.Name & "_" & Def.@Name, dt)

@@ -1,0 +1,175 @@
+Imports System.Reflection
+
+''' <summary>Keys, equipment and furniture, SMS templates: driven through their forms from the Top bar.</summary>
+Public Class KeysTests
+
+    ''' <summary>Room 101 on floor 1层 of building A栋, made through 基础设置; its ID.</summary>
+    Private Shared Function Room() As Integer
+        Dim building As Integer = Given.Building("A栋", 0)
+        Return Given.Rooms(building, Given.Floor(building, "1层"), 20, "单间", "101")(0)
+    End Function
+
+    Private Shared Function Control(form As String, name As String) As Object
+        Return OO_00oOO.Forms(form).Controls(name)
+    End Function
+
+    ''' <summary>The grid window control of a form's control (a Table control's own grid).</summary>
+    Private Shared Function GridOf(form As String, name As String) As DataGridView
+        Return DirectCast(OO_00oOO.Forms(form).BaseForm.Controls.Find(name, True).Single(), DataGridView)
+    End Function
+
+    ''' <summary>A user's action on a grid: the grid's protected On.. method with its event args.</summary>
+    Private Shared Sub Act(grid As DataGridView, method As String, e As EventArgs)
+        Dim m As MethodInfo = GetType(DataGridView).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing)
+        m.Invoke(grid, {e})
+    End Sub
+
+    <Fact>
+    Public Sub KeysOfTwoKindsAreIssuedToTheTenantPickedInTheDropDown()
+        Run(Sub()
+                OpenProject()
+                Dim r As Integer = Room()
+                Dim contract As Integer = Given.Tenant(r, "张三")
+                OO_00oOO.Forms("Top").Controls("Btn_门匙管理").PerformClick()
+                Control("门匙管理", "发放门匙").PerformClick()
+                Dim lines As Table = OO_00oOO.Tables("发放门匙_Table1")
+
+                ' No tenant picked yet: refused.
+                Control("发放门匙", "btn_cf").PerformClick()
+                Assert.Equal("请选择客户!", Messages.Last())
+                Control("发放门匙", "确定").PerformClick()
+                Assert.Equal("没有数据!", Messages.Last())
+
+                Control("发放门匙", "DropBox1").OpenDropDown()
+                Dim tree As WinForm.TreeView = Control("选租客房间", "TreeView1")
+                tree.SelectedNode = tree.Nodes(0).Nodes(0)
+                Control("发放门匙", "电子钥匙").PerformClick()
+                Assert.Equal("请选择客户!", Messages.Last())
+                tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
+                Assert.Equal("A栋 - 1层 - 101 |张三", Control("发放门匙", "DropBox1").Value)
+                Control("发放门匙", "btn_cf").PerformClick()
+                Control("发放门匙", "门禁IC卡").PerformClick()
+                Assert.Equal(2, lines.Rows.Count)
+                Assert.Equal(30.0, lines.Rows(1)("价格"))
+
+                ' Answered No, nothing is issued and the form stays.
+                Answer(DialogResult.No)
+                Control("发放门匙", "确定").PerformClick()
+                Assert.Equal(0, OO_00oOO.DataTables("门匙管理").DataRows.Count)
+                Answer(DialogResult.Yes)
+                Control("发放门匙", "确定").PerformClick()
+                Assert.Equal("发放成功!", Messages.Last())
+                Assert.False(OO_00oOO.Forms("发放门匙").Opened)
+
+                Dim keys As DataTable = OO_00oOO.DataTables("门匙管理")
+                Assert.Equal(2, keys.DataRows.Count)
+                Dim door As DataRow = keys.Find("门匙类型 = '门禁IC卡'")
+                Assert.Equal(r, CInt(door("房间ID")))
+                Assert.Equal(contract, CInt(door("合同ID")))
+                Assert.Equal("正常", door("门匙状态"))
+                Assert.Equal(20.0, keys.Find("门匙类型 = '传统钥匙'")("价格"))
+                Assert.False(keys.HasChanges)
+                ' The open 门匙管理 is set to the tenant.
+                Assert.Equal("张三", Control("门匙管理", "TextBox1").Value)
+                Assert.Equal("房间名称 Like '%张三%' or 租客名称 Like '%张三%'", OO_00oOO.Tables("门匙管理_Table1").Filter)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EquipmentAddedToARoomTakesItsPriceAndTotalAndIsDeletedOnlyWhenConfirmed()
+        Run(Sub()
+                OpenProject()
+                Dim r As Integer = Room()
+
+                ' A type: a row added in the main window, edited in 编辑参数 (double-click in 设备参数).
+                OO_00oOO.MainTable = OO_00oOO.Tables("设备参数")
+                DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
+                Dim types As Table = OO_00oOO.Tables("设备参数")
+                Given.EditCell(types, 0, "类型", "家具")
+                OO_00oOO.Forms("Top").Controls("Btn_设备参数").PerformClick()
+                Act(GridOf("设备参数", "Table1"), "OnDoubleClick", EventArgs.Empty)
+                Dim kind As WinForm.ComboBox = Control("编辑参数", "ComboBox1")
+                Assert.Equal("家具", kind.Value)
+                Control("编辑参数", "保存").PerformClick()
+                Assert.Equal("请选择类型", Messages.Last())
+                kind.OpenDropDown()
+                Assert.Equal("家具|家电", kind.ComboList)
+                Control("编辑参数", "TextBox2").Value = "衣柜"
+                Control("编辑参数", "价格").Value = 800
+                Control("编辑参数", "保存").PerformClick()
+                Assert.False(OO_00oOO.Forms("编辑参数").Opened)
+                Assert.Equal("衣柜", types.Current("名称"))
+                Assert.False(OO_00oOO.DataTables("设备参数").HasChanges)
+                ' The tree shows one type's rows in the form's grid.
+                Dim tree As WinForm.TreeView = Control("设备参数", "TreeView1")
+                tree.SelectedNode = tree.Nodes(1)
+                Assert.Equal(0, GridOf("设备参数", "Table1").Rows.Count)
+                tree.SelectedNode = tree.Nodes(0)
+                Assert.Equal(1, GridOf("设备参数", "Table1").Rows.Count)
+
+                ' The room's equipment: 新增 on 家具管理 (room menu), the name brings the price, the quantity the total.
+                Given.Pick(r)
+                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("家具管理").PerformClick()
+                Control("家具管理", "新增").PerformClick()
+                Dim items As Table = OO_00oOO.Tables("shebei")
+                Dim line As Row = items.Current
+                Assert.Equal(r, CInt(line("roomID")))
+                Given.EditCell(items, 0, "shebeiType", "家具")
+                Given.EditCell(items, 0, "shebeiName", "衣柜")
+                Assert.Equal(800.0, line("price"))
+                Assert.Equal(800.0, line("zongjia"))
+                Given.EditCell(items, 0, "shuliang", 3)
+                Assert.Equal(2400.0, line("zongjia"))
+                Control("家具管理", "保存").PerformClick()
+                Assert.Equal("保存成功!", Messages.Last())
+
+                ' 删除 in the form's grid asks first.
+                Dim grid As DataGridView = GridOf("家具管理", "Table1")
+                Dim delete As New DataGridViewCellEventArgs(grid.Columns("删除").Index, 0)
+                Answer(DialogResult.No)
+                Act(grid, "OnCellClick", delete)
+                Assert.Equal(1, OO_00oOO.DataTables("shebei").DataRows.Count)
+                Answer(DialogResult.Yes)
+                Act(grid, "OnCellClick", delete)
+                Assert.Equal("删除成功!", Messages.Last())
+                Assert.Equal(0, OO_00oOO.DataTables("shebei").DataRows.Count)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ATemplatePickedFromTheDropDownFillsTheSmsTextAndTheChargeRemark()
+        Run(Sub()
+                OpenProject()
+                Dim r As Integer = Room()
+                Given.Tenant(r, "张三", "13800000001")
+                OO_00oOO.Forms("Top").Controls("Btn_短信管理").PerformClick()
+                Dim tenants As Table = OO_00oOO.Tables("短信管理_Table_租户列表")
+                Assert.Equal(1, tenants.Rows.Count)
+                Assert.Equal("13800000001", tenants.Rows(0)("租户电话"))
+
+                Control("短信管理", "短信模板").OpenDropDown()
+                Dim templates As Table = OO_00oOO.Tables("短信模板_Table1")
+                Assert.Equal(1, templates.Rows.Count)
+                ' The default flag toggles with a click.
+                Given.ClickCell(templates, 0, "moren")
+                Assert.False(CBool(templates.Rows(0)("moren")))
+                Given.ClickCell(templates, 0, "moren")
+                Assert.True(CBool(templates.Rows(0)("moren")))
+                Act(templates.Grid, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 0))
+                Assert.False(OO_00oOO.Forms("短信模板").Opened)
+                Assert.Equal("收租提醒", Control("短信管理", "短信模板").Value)
+                Dim text As String = CStr(templates.DataTable.Find("paraName = '收租提醒'")("paraValue"))
+                Assert.Equal(text, Control("短信管理", "Txt_短信内容").Value)
+
+                ' On 记账-收费 the template is taken with Enter.
+                Given.Pick(r)
+                OO_00oOO.Forms("记账-收费").Open()
+                Control("记账-收费", "短信模板").OpenDropDown()
+                Act(OO_00oOO.Tables("短信模板_Table1").Grid, "OnKeyDown", New Windows.Forms.KeyEventArgs(Keys.Enter))
+                Assert.Equal(text, Control("记账-收费", "Text_sfbz").Value)
+                CloseProject()
+            End Sub)
+    End Sub
+End Class
