@@ -172,4 +172,52 @@ Public Class KeysTests
                 CloseProject()
             End Sub)
     End Sub
+    ''' <summary>A line of equipment for the room through 家具管理 (room menu): 新增, then type, name and quantity typed.</summary>
+    Private Shared Sub Equip(room As Integer, type As String, name As String, quantity As Integer)
+        Given.Pick(room)
+        OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("家具管理").PerformClick()
+        Control("家具管理", "新增").PerformClick()
+        Dim items As Table = OO_00oOO.Tables("shebei")
+        Given.EditCell(items, items.Position, "shebeiType", type)
+        Given.EditCell(items, items.Position, "shebeiName", name)
+        Given.EditCell(items, items.Position, "shuliang", quantity)
+    End Sub
+
+    <Fact>
+    Public Sub FurnitureStatisticsListAChosenBuildingsEquipmentWithItsTotals()
+        Run(Sub()
+                OpenProject()
+                Dim a As Integer = Given.Building("A栋", 0)
+                Dim rooms() As Integer = Given.Rooms(a, Given.Floor(a, "1层"), 20, "单间", "101", "102")
+                Dim b As Integer = Given.Building("B栋", 0)
+                Dim other As Integer = Given.Rooms(b, Given.Floor(b, "1层"), 20, "单间", "201")(0)
+                OO_00oOO.MainTable = OO_00oOO.Tables("设备参数")
+                Dim types As Table = OO_00oOO.Tables("设备参数")
+                For Each t As String() In {New String() {"家具", "衣柜", "800"}, New String() {"家电", "空调", "2000"}}
+                    DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
+                    Given.EditCell(types, types.Position, "类型", t(0))
+                    Given.EditCell(types, types.Position, "名称", t(1))
+                    Given.EditCell(types, types.Position, "价格", t(2))
+                Next
+                Equip(rooms(0), "家具", "衣柜", 2)
+                Equip(rooms(1), "家具", "衣柜", 1)
+                Equip(rooms(1), "家电", "空调", 1)
+                Equip(other, "家具", "衣柜", 5)
+
+                OO_00oOO.Forms("Top").Controls("Btn_家具统计").PerformClick()
+                Dim building As WinForm.ComboBox = Control("家具统计", "Com_lf")
+                Assert.Equal("全部楼房|A栋|B栋", building.ComboList)
+                Control("家具统计", "rad_按房间统计").Checked = True
+                building.Value = "A栋"
+                Dim stats As Table = OO_00oOO.Tables("家具统计_Table1")
+                Assert.Equal(3, stats.DataTable.DataRows.Count)
+                Assert.Equal(4.0, stats.DataTable.Compute("Sum(shuliang)"))
+                Assert.Equal(4400.0, stats.DataTable.Compute("Sum(zongjia)"))
+                Assert.Equal(2, stats.DataTable.Select("roomN = '102' And lc = '1层'").Count)
+                building.Value = "全部楼房"
+                Assert.Equal(4, stats.DataTable.DataRows.Count)
+                Assert.Equal(8400.0, stats.DataTable.Compute("Sum(zongjia)"))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
