@@ -107,6 +107,12 @@ Public Class KeysTests
                 Assert.Equal(0, GridOf("设备参数", "Table1").Rows.Count)
                 tree.SelectedNode = tree.Nodes(0)
                 Assert.Equal(1, GridOf("设备参数", "Table1").Rows.Count)
+                ' Closed without 保存, 编辑参数 drops its edits.
+                Act(GridOf("设备参数", "Table1"), "OnDoubleClick", EventArgs.Empty)
+                Control("编辑参数", "价格").Value = 900
+                Assert.Equal(900.0, types.Current("价格"))
+                OO_00oOO.Forms("编辑参数").Close()
+                Assert.Equal(800.0, types.Current("价格"))
 
                 ' The room's equipment: 新增 on 家具管理 (room menu), the name brings the price, the quantity the total.
                 Given.Pick(r)
