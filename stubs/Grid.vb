@@ -287,7 +287,8 @@ Namespace Foxtable
         Public Sub Subtotal(Optional above As Boolean = False)
             ClearSubtotal()
             If SubtotalGroups.Count = 0 OrElse dataTableValue Is Nothing Then Exit Sub
-            Dim groups As List(Of SubtotalGroup) = SubtotalGroups.AsEnumerable().Reverse().ToList()
+            ' A group with nothing to group on (the code's 合计所有 choice) groups nothing.
+            Dim groups As List(Of SubtotalGroup) = SubtotalGroups.Where(Function(g) Not String.IsNullOrEmpty(g.GroupOn)).Reverse().ToList()
             Dim rows As IEnumerable(Of SD.DataRow) = Enumerable.Range(0, Binding.Count).Select(Function(i) RowAt(i)).ToList()
             Dim ordered As IOrderedEnumerable(Of SD.DataRow) = rows.OrderBy(Function(r) 0)
             For Each g As SubtotalGroup In groups

@@ -1,0 +1,257 @@
+Imports System.Windows.Forms
+
+''' <summary>Charging, refunds, deposits, voiding and receipts, driven through their forms.</summary>
+Public Class ChargesTests
+
+    Private Shared Function Control(form As String, name As String) As Object
+        Return OO_00oOO.Forms(form).Controls(name)
+    End Function
+
+    ''' <summary>Room 101 (50 ㎡) of building A栋 let to 张三; the building's fees, set on 基础设置's fee
+    ''' page as a user does: 租金 (1000 a month), 物业费 (2 a ㎡) and 押金 (500).</summary>
+    Private Shared Function RentedRoom() As Integer
+        Dim building As Integer = Given.Building("A栋", 0)
+        Dim room As Integer = Given.Rooms(building, Given.Floor(building, "1层"), 50, "住宅", "101")(0)
+        Dim f As WinForm.Form = OO_00oOO.Forms("基础设置")
+        f.Controls("TabControl1").SelectedIndex = f.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
+        Dim master As Table = OO_00oOO.Tables("基础设置_FreeTable")
+        For Each fee As Object() In {New Object() {"租金", 1000}, New Object() {"物业费", 2}, New Object() {"押金", 500}}
+            Answer(DialogResult.Yes)
+            f.Controls("新增费用").PerformClick()
+            master.Position = master.FindRow("lfID = 0 And freeName Is Null")
+            master.Current("freeName") = fee(0)
+            master.Current("Price") = fee(1)
+            master.Current("OKfree") = True
+        Next
+        Given.Tenant(room, "张三")
+        Return room
+    End Function
+
+    ''' <summary>A fresh project with the rented room charged one month's 租金 (serial 0000001), picked again.</summary>
+    Private Shared Sub OpenCharged()
+        OpenProject()
+        Dim room As Integer = RentedRoom()
+        Given.Charge(room, "0000001", "租金", 1)
+        Given.Pick(room)
+    End Sub
+
+    ''' <summary>The charges a grid shows, its subtotal rows left out.</summary>
+    Private Shared Function Shown(t As Table) As Integer
+        Return t.Rows.Where(Function(r) Not r.IsGroup).Count()
+    End Function
+
+    Private Shared Function Lines(serial As String) As List(Of DataRow)
+        Return OO_00oOO.DataTables("ChargeDetails").Select("Serial = '" & serial & "'", "ID")
+    End Function
+
+    <Fact>
+    Public Sub ChargingARoomWritesOneHeaderAndALinePerPickedFeeUnderOneSerial()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = RentedRoom()
+                Given.Pick(room)
+                OO_00oOO.Forms("记账-收费").Open()
+                Dim fees As Table = OO_00oOO.Tables("记账-收费_ChTable")
+                Assert.Equal({"租金", "物业费"}, fees.Rows.Select(Function(r) CStr(r("freeName"))))
+                Control("记账-收费", "确认").PerformClick()
+                Assert.Equal("没有可收取的费用!", Messages.Last())
+                Control("记账-收费", "DropBox1").OpenDropDown()
+                OO_00oOO.Tables("收费备注_Table1").Position = 0
+                Control("记账-收费", "DropBox1").CloseDropdown()
+                Assert.Equal("默认备注", Control("记账-收费", "DropBox1").Text)
+                Control("记账-收费", "收费免审").Checked = True
+                Assert.Equal("确认收费", Control("记账-收费", "确认").Text)
+                Control("记账-收费", "收费免审").Checked = False
+                Given.ClickCell(fees, 0, "select")
+                Control("记账-收费", "流水号").Value = "0000001"
+                Control("记账-收费", "确认").PerformClick()
+                Assert.Equal("有数量为零的费用,请检查更正!", Messages.Last())
+                Assert.Equal(0, OO_00oOO.DataTables("Waterfee").DataRows.Count)
+
+                Given.EditCell(fees, 0, "shuliang", 2)
+                Given.ClickCell(fees, 1, "select")
+                Given.EditCell(fees, 1, "shuliang", 3)
+                Assert.Equal(300.0, fees.Rows(1)("xiaoji"))
+                Assert.Equal("2 X 50 ㎡ X 3 个月的物业费", fees.Rows(1)("beizhu"))
+                Assert.Equal(2300.0, Control("记账-收费", "应收金额").Value)
+                Control("记账-收费", "本次余额").Value = 100
+                Assert.Equal(2200.0, Control("记账-收费", "实收金额").Value)
+                Control("记账-收费", "dtp_收费日期").Value = Date.Today
+                Control("记账-收费", "确认").PerformClick()
+                Assert.Equal("记账成功!", Messages.Last())
+
+                Dim header As DataRow = OO_00oOO.DataTables("Waterfee").Find("Serial = '0000001'")
+                Assert.Equal(1, OO_00oOO.DataTables("Waterfee").DataRows.Count)
+                Assert.Equal({2300.0, 2200.0, 100.0}, {header("Receivable"), header("paid"), header("Arrears")})
+                Assert.Equal(room, header("roomID"))
+                Assert.Equal({"租金:2000", "物业费:300", "欠款:100"}, Lines("0000001").Select(Function(r) r("freeName") & ":" & r("xiaoji")))
+                Assert.False(OO_00oOO.DataTables("ChargeDetails").HasChanges)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ARefundWritesANegativeHeaderAndLinesTotalledFromTheRefundLines()
+        Run(Sub()
+                OpenCharged()
+                OO_00oOO.Forms("记账-退费").Open()
+                Dim refund As Table = OO_00oOO.Tables("记账-退费_tfTable")
+                Control("记账-退费", "增加").PerformClick()
+                Given.EditCell(refund, 0, "freeName", "租金")
+                Given.EditCell(refund, 0, "xiaoji", 200)
+                Control("记账-退费", "增加").PerformClick()
+                Given.EditCell(refund, 1, "freeName", "物业费")
+                Given.EditCell(refund, 1, "xiaoji", 50)
+                Given.EditCell(refund, 1, "beizhu", "多收")
+                Dim total As Row = OO_00oOO.Tables("记账-退费_tfzongjiTab").Current
+                Assert.Equal({250.0, 250.0}, {total("Receivable"), total("paid")})
+                Assert.Equal("0000002", total("Serial"))
+                Control("记账-退费", "退费").PerformClick()
+                Assert.Equal("退费成功!", Messages.Last())
+
+                Dim header As DataRow = OO_00oOO.DataTables("Waterfee").Find("Serial = '0000002'")
+                Assert.Equal({-250.0, -250.0}, {header("Receivable"), header("paid")})
+                Assert.Equal("退费", header("opType"))
+                Assert.Equal({"租金:-200", "物业费:-50"}, Lines("0000002").Select(Function(r) r("freeName") & ":" & r("xiaoji")))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ADepositIsTakenForARentedRoomOnlyAndRefundedIntoReversedRows()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = RentedRoom()
+                Dim building As Integer = CInt(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("louID"))
+                Dim free As Integer = Given.Rooms(building, CInt(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("fuID")), 30, "住宅", "102")(0)
+                OO_00oOO.Tables("fangwuTable").Position = OO_00oOO.Tables("fangwuTable").FindRow("ID = " & free)
+                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("押金管理").PerformClick()
+                Assert.Equal("请先出租,再收取租户的押金", Messages.Last())
+                Assert.False(OO_00oOO.Forms("押金管理").Opened)
+
+                Given.Pick(room)
+                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("押金管理").PerformClick()
+                Dim deposit As Table = OO_00oOO.Tables("押金管理_Table1")
+                Given.EditCell(deposit, 0, "Serial", "0000001")
+                Control("押金管理", "收取").PerformClick()
+                Assert.Equal("收取押金成功!", Messages.Last())
+                Assert.Equal("已收押金", OO_00oOO.Tables("RentManagement").Current("yajin"))
+                Answer(DialogResult.Yes)
+                Control("押金管理", "退押金").PerformClick()
+                Assert.Equal("退还押金成功!", Messages.Last())
+
+                Dim rows As List(Of DataRow) = OO_00oOO.DataTables("Waterfee").Select("ChargeType = '押金'", "ID")
+                Assert.Equal({"收费:500", "退费:-500"}, rows.Select(Function(r) r("opType") & ":" & r("paid")))
+                Assert.Equal({"500", "-500"}, OO_00oOO.DataTables("ChargeDetails").Select("freeType = '押金'", "ID").Select(Function(r) CStr(r("xiaoji"))))
+                Assert.Equal("已退押金", OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)("yajin"))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AVoidedChargeIsRestoredAndOnceDeletedLeavesTheRecycleView()
+        Run(Sub()
+                OpenCharged()
+                OO_00oOO.Forms("费用查询").Open()
+                Dim charges As Table = OO_00oOO.Tables("费用查询_freeTable")
+                Control("费用查询", "统计").Value = "合计所有"
+                Assert.Equal(1, Shown(charges))
+                OO_00oOO.Tables("Waterfee").Position = OO_00oOO.Tables("Waterfee").FindRow("Serial = '0000001'")
+                Control("费用查询", "收费详情").PerformClick()
+                Answer(DialogResult.Yes)
+                Control("收费详情", "作废").PerformClick()
+                Assert.Equal("恢复费用", Control("收费详情", "作废").Text)
+                Assert.Equal({"作废"}, Lines("0000001").Select(Function(r) CStr(r("State"))).Distinct())
+
+                Control("费用查询", "统计").Value = "回收站"
+                Assert.Equal(1, Shown(charges))
+                Assert.True(Control("费用查询", "删除作废").Visible)
+                Answer(DialogResult.Yes)
+                Control("收费详情", "作废").PerformClick()
+                Assert.Equal("正常", OO_00oOO.DataTables("Waterfee").Find("Serial = '0000001'")("State"))
+                Control("费用查询", "统计").Value = "合计所有"
+                Control("费用查询", "统计").Value = "回收站"
+                Assert.Equal(0, Shown(charges))
+
+                Answer(DialogResult.Yes)
+                Control("收费详情", "作废").PerformClick()
+                Control("费用查询", "统计").Value = "合计所有"
+                Control("费用查询", "统计").Value = "回收站"
+                charges.Position = 0
+                Answer(DialogResult.Yes)
+                Control("费用查询", "删除作废").PerformClick()
+                Control("费用查询", "统计").Value = "合计所有"
+                Control("费用查询", "统计").Value = "回收站"
+                Assert.Equal(0, Shown(charges))
+                Assert.Null(OO_00oOO.DataTables("Waterfee").Find("Serial = '0000001'"))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub APrintedReceiptHoldsTheChargesSerialRoomLinesAndTotal()
+        Run(Sub()
+                Dim folder As String = OpenProject()
+                Dim room As Integer = RentedRoom()
+                Given.Charge(room, "0000001", "租金", 2, "物业费", 3)
+                OO_00oOO.Forms("普通票据").Open()
+                Control("普通票据", "打印").PerformClick()
+                Dim printed As String = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(folder, "Print")).Single())
+                Assert.Contains("流水号: 0000001", printed)
+                Assert.Contains("房间名称: 101", printed)
+                Assert.Matches("租金\t1000\t2\t2000", printed)
+                Assert.Matches("物业费\t2\t3\t300", printed)
+                Assert.Contains("应收金额: 2300", printed)
+                CloseProject()
+            End Sub)
+    End Sub
+    <Fact>
+    Public Sub AnUnpostedChargeIsPostedWithItsLinesFromItsDetails()
+        Run(Sub()
+                OpenCharged()
+                Assert.False(CBool(OO_00oOO.DataTables("Waterfee").Find("Serial = '0000001'")("Houston")))
+                ' 收费详情 posts the charge and its lines after asking, and locks the payment fields.
+                OO_00oOO.Forms("费用查询").Open()
+                Control("费用查询", "收费详情").PerformClick()
+                Answer(DialogResult.Yes)
+                Control("收费详情", "进账").PerformClick()
+                Assert.Equal("您确认该收费进账吗?" & vbCrLf & "确认进账后,该费用将不可修改!", Messages.Last())
+                Assert.True(CBool(OO_00oOO.DataTables("Waterfee").Find("Serial = '0000001'")("Houston")))
+                Assert.All(Lines("0000001"), Sub(r) Assert.True(CBool(r("Houston"))))
+                Assert.False(Control("收费详情", "实收金额").Enabled)
+                Assert.Equal("已进账", Control("收费详情", "进账").Text)
+                CloseProject()
+            End Sub)
+    End Sub
+    <Fact>
+    Public Sub TheRentSheetListsRentedRoomsNotChargedThisMonthAndTheReviewTicksTheUnpostedCharges()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = RentedRoom()
+                OO_00oOO.Forms("批量收房租").Open()
+                Control("批量收房租", "Comb_lf").Value = "A栋"
+                Dim sheet As Table = OO_00oOO.Tables("批量收房租_Table1")
+                Assert.Equal(1, sheet.Rows.Count)
+                Assert.Equal({"101", "张三"}, {sheet.Rows(0)("房间名称"), sheet.Rows(0)("租户名称")})
+                Dim rent As String = CStr(OO_00oOO.DataTables("CostSetting").Find("freeName = '租金' And lfID = 0")("senID"))
+                Assert.Equal(1000.0, sheet.Rows(0)(rent))
+                Control("批量收房租", "收费确认").Checked = True
+                Assert.True(CBool(sheet.Rows(0)("收费确认")))
+                Assert.True(OO_00oOO.Forms("批量记账确认").Opened)
+
+                Given.Charge(room, "0000001", "租金", 1)
+                Control("批量收房租", "btn_本月查询").PerformClick()
+                Assert.Equal(0, sheet.Rows.Count)
+
+                OO_00oOO.Forms("批量审查打单").Open()
+                Dim review As Table = OO_00oOO.Tables("批量审查打单_Table_shenhe")
+                Assert.Equal({"0000001"}, review.Rows.Select(Function(r) CStr(r("Serial"))))
+                Answer(DialogResult.Yes)
+                Control("批量审查打单", "进账").PerformClick()
+                Assert.True(CBool(review.Rows(0)("确认进账")))
+                Control("批量审查打单", "进账").PerformClick()
+                Assert.Equal("没有需要审核的费用", Messages.Last())
+                CloseProject()
+            End Sub)
+    End Sub
+End Class
