@@ -279,7 +279,7 @@ Namespace Foxtable
 
         ''' <summary>
         ''' Adds a group row per run of equal values of each SubtotalGroup (the code adds the innermost
-        ''' group first, "*" being all rows), holding the sums of its TotalOn columns and its Caption
+        ''' group first, "*" being all rows; a group with no GroupOn adds none), holding the sums of its TotalOn columns and its Caption
         ''' ({0} the group's value) in the GroupOn column (for "*" the first of its columns shown). The rows are
         ''' ordered by the groups' values first. A date column groups by its DateGroup, by month where
         ''' it has none (the code's captions for such groups read "{0}月 小计").
@@ -287,7 +287,7 @@ Namespace Foxtable
         Public Sub Subtotal(Optional above As Boolean = False)
             ClearSubtotal()
             If SubtotalGroups.Count = 0 OrElse dataTableValue Is Nothing Then Exit Sub
-            Dim groups As List(Of SubtotalGroup) = SubtotalGroups.AsEnumerable().Reverse().ToList()
+            Dim groups As List(Of SubtotalGroup) = SubtotalGroups.Where(Function(g) Not String.IsNullOrEmpty(g.GroupOn)).Reverse().ToList()
             Dim rows As IEnumerable(Of SD.DataRow) = Enumerable.Range(0, Binding.Count).Select(Function(i) RowAt(i)).ToList()
             Dim ordered As IOrderedEnumerable(Of SD.DataRow) = rows.OrderBy(Function(r) 0)
             For Each g As SubtotalGroup In groups

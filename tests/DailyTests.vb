@@ -89,7 +89,7 @@ Public Class DailyTests
                 Given.Pick(rooms(0))
                 OO_00oOO.Forms("房间管理").Open()
                 Control("房间管理", "统计").Value = "合计所有"
-                Assert.Equal({"0000001"}, OO_00oOO.Tables("房间管理_freeTable").Rows.Select(Function(r) CStr(r("Serial"))).ToArray())
+                Assert.Equal({"0000001"}, OO_00oOO.Tables("房间管理_freeTable").Rows.Where(Function(r) Not r.IsGroup).Select(Function(r) CStr(r("Serial"))).ToArray())
                 Dim due As Table = OO_00oOO.Tables("房间管理_Table_应收")
                 Assert.Equal({"租金", "物业费"}, due.Rows.Select(Function(r) CStr(r("freeName"))).ToArray())
                 Given.ClickCell(due, 0, "操作")
