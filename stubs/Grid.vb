@@ -102,7 +102,8 @@ Namespace Foxtable
         Friend Function Raise(Of T)(eventName As String, e As T) As T
             If definition Is Nothing Then Return e
             Dim reference As String = definition.Attribute(eventName)?.Value
-            If reference Is Nothing AndAlso part IsNot Nothing Then reference = part & ":" & eventName
+            ' Part may name several parts ("006_My 002_part"): the first that has the handler serves it.
+            If reference Is Nothing AndAlso part IsNot Nothing Then reference = part.Split(" "c).Select(Function(p) p & ":" & eventName).FirstOrDefault(Function(r) Host.FindHandler(r) IsNot Nothing)
             Dim m = Host.FindHandler(reference)
             If m Is Nothing Then Return e
             Dim formArg = GetType(T).GetProperty("Form")
@@ -352,6 +353,10 @@ Namespace Foxtable
         Default Public ReadOnly Property Item(name As Object) As Col
             Get
                 Dim c As DataGridViewColumn = If(TypeOf name Is String, table.Grid.Columns(CStr(name)), table.Grid.Columns(CInt(name)))
+                If c Is Nothing AndAlso TypeOf name Is String AndAlso table.DataTable IsNot Nothing AndAlso table.DataTable.Base.Columns.Contains(CStr(name)) Then
+                    ' A column added to the DataTable since the grid was bound: the grid takes it up.
+                    c = table.Grid.Columns(table.Grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = CStr(name), .DataPropertyName = CStr(name), .HeaderText = CStr(name)}))
+                End If
                 If c Is Nothing Then Throw New ArgumentException("No column named " & CStr(name))
                 Return New Col(table, c)
             End Get
