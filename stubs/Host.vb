@@ -77,9 +77,9 @@ Namespace Foxtable
             OO_00oOO.Forms.Load(Definition)
             MainWindow = New MainWindow()
             RaiseProjectEvent("AfterOpenProject", Nothing)
-            ' Forms marked AutoOpen (the Top bar) open with the project.
+            ' Forms marked AutoOpen (the Top bar) open with the project, at the top of the screen.
             For Each f As XElement In Definition.Elements("Form").Where(Function(x) x.@AutoOpen = "True")
-                OO_00oOO.Forms(f.@Name).Open()
+                OO_00oOO.Forms(f.@Name).Open(0, 0)
             Next
             idleTimer = New Timer With {.Interval = 1000}
             AddHandler idleTimer.Tick, Sub() RaiseProjectEvent("SystemIdle", Nothing)
@@ -237,6 +237,8 @@ Namespace Foxtable
             Text = IO.Path.GetFileName(OO_00oOO.ProjectPath.TrimEnd("\"c))
             Width = 1000
             Height = 700
+            StartPosition = FormStartPosition.Manual
+            Location = New Point(0, 130)
             Dim m As XElement = Host.Definition.Element("Menu")
             If m IsNot Nothing Then
                 For Each g As XElement In m.Elements()
@@ -255,7 +257,9 @@ Namespace Foxtable
             AddHandler Tabs.SelectedIndexChanged, Sub() Host.MainTable = OO_00oOO.Tables(Tabs.SelectedTab.Name)
             AddHandler AddRow.Click, Sub() Host.MainTable.AddNew()
             Controls.Add(Tabs)
-            Controls.Add(New ToolStrip(New ToolStripItem() {AddRow}))
+            Dim bar As New ToolStrip
+            bar.Items.Add(AddRow)
+            Controls.Add(bar)
             Controls.Add(menuBar)
             MainMenuStrip = menuBar
         End Sub
