@@ -252,4 +252,52 @@ Public Class LeasingTests
                 CloseProject()
             End Sub)
     End Sub
+    <Fact>
+    Public Sub ANormalCheckOutWaitsUntilTheDepositIsChargedPostedAndRefunded()
+        Run(Sub()
+                OpenProject()
+                Dim building As Integer = Given.Building("A栋", 0)
+                Dim room As Integer = Given.Rooms(building, Given.Floor(building, "1层"), 20, "单间", "101")(0)
+                Dim settings As WinForm.Form = OO_00oOO.Forms("基础设置")
+                settings.Controls("TabControl1").SelectedIndex = settings.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
+                Answer(DialogResult.Yes)
+                settings.Controls("新增费用").PerformClick()
+                Dim fee As Row = OO_00oOO.Tables("基础设置_FreeTable").Current
+                fee("freeName") = "押金"
+                fee("Price") = 1000
+                fee("OKfree") = True
+                Dim contract As Integer = Given.Tenant(room, "张三")
+                OO_00oOO.Forms("日常管理").Open()
+                Control("日常管理", "fwLouFang").Value = "A栋"
+                Dim menu As WinForm.StripItems = OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items
+                menu("出租管理").Items("退房管理").PerformClick()
+                Control("退房登记", "DateTimePicker1").Value = Date.Today
+                Control("退房登记", "退房方式").Checked = True
+                Assert.StartsWith("您还有费用未记账,请先记账!", CStr(Control("退房登记", "记账情况").Text))
+                Control("退房登记", "确认").PerformClick()
+                Assert.Equal("您还有费用未收取", Messages.Last())
+
+                menu("押金管理").PerformClick()
+                OO_00oOO.Tables("押金管理_Table1").Current("Serial") = "0000009"
+                Control("押金管理", "收取").PerformClick()
+                Assert.Equal("收取押金成功!", Messages.Last())
+                Control("退房登记", "确认").PerformClick()
+                Assert.Equal("您还有费用未进账", Messages.Last())
+                Control("押金管理", "进账").Checked = True
+                Control("退房登记", "确认").PerformClick()
+                Assert.Equal("您还没退还押金 !", Messages.Last())
+                Answer(DialogResult.Yes)
+                Control("押金管理", "退押金").PerformClick()
+                Assert.Equal("退还押金成功!", Messages.Last())
+                Assert.Contains("押金已退还!", CStr(Control("退房登记", "记账情况").Text))
+
+                Answer(DialogResult.Yes)
+                Control("退房登记", "确认").PerformClick()
+                Assert.Equal("退房成功!", Messages.Last())
+                Dim rent As DataRow = OO_00oOO.DataTables("RentManagement").Find("ID = " & contract)
+                Assert.Equal({"退房", "已退押金"}, {rent("ContractStatus"), rent("yajin")})
+                Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("rentalState")))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
