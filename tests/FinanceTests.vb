@@ -9,20 +9,18 @@ Public Class FinanceTests
         Return OO_00oOO.Tables("财务中心_Table_" & name)
     End Function
 
-    ''' <summary>A room's fee setting, picked for charging: no form of main makes one, so it is a row the
-    ''' user adds to the main table CostSetting with the host's 增加行, as rooms are.</summary>
-    Private Shared Sub Fee(room As Integer, name As String, price As Double)
-        OO_00oOO.MainTable = OO_00oOO.Tables("CostSetting")
-        DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
-        Dim r As Row = OO_00oOO.Tables("CostSetting").Current
-        r("roomID") = room
-        r("freeName") = name
-        r("freeType") = "固定计费"
-        r("Price") = price
-        r("precision") = 2
-        r("selected") = True
-        r("OKfree") = True
-        OO_00oOO.DataTables("CostSetting").Save()
+    ''' <summary>A fee item of the building shown on 基础设置's 费用管理 page (新增费用), named, switched on
+    ''' and priced on its master row, which passes them to every room.</summary>
+    Private Shared Sub Fee(name As String, price As Double)
+        Dim f As WinForm.Form = OO_00oOO.Forms("基础设置")
+        f.Controls("TabControl1").SelectedIndex = f.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
+        Answer(DialogResult.Yes)
+        f.Controls("新增费用").PerformClick()
+        Dim master As Table = OO_00oOO.Tables("基础设置_FreeTable")
+        master.Position = master.Rows.Count - 1
+        master.Current("freeName") = name
+        master.Current("OKfree") = True
+        master.Current("Price") = price
     End Sub
 
     ''' <summary>A charge through 记账-收费; posted ones have 收费免审 ticked.</summary>
@@ -34,8 +32,8 @@ Public Class FinanceTests
     End Sub
 
     ''' <summary>
-    ''' Building A座, floor 1层, rooms 101 (张三: 房租 1000, 水费 3) and 102 (李四: 房租 800), each rented;
-    ''' posted charges 1001 (101: 房租 1, 水费 10 = 1030) and 1002 (102: 房租 1 = 800), and 1003 (102: 房租 1)
+    ''' Building A座, floor 1层, rooms 101 (张三) and 102 (李四), fees 租金 1000 and 水费 3;
+    ''' posted charges 1001 (101: 租金 1, 水费 10 = 1030) and 1002 (102: 租金 1 = 1000), and 1003 (102: 租金 1)
     ''' not posted. 财务中心 is opened from Top.
     ''' </summary>
     Private Shared Function Charged() As Integer()
@@ -44,12 +42,11 @@ Public Class FinanceTests
         Dim rooms() As Integer = Given.Rooms(b, Given.Floor(b, "1层"), 20, "单间", "101", "102")
         Given.Tenant(rooms(0), "张三")
         Given.Tenant(rooms(1), "李四")
-        Fee(rooms(0), "房租", 1000)
-        Fee(rooms(0), "水费", 3)
-        Fee(rooms(1), "房租", 800)
-        Charge(rooms(0), "1001", True, "房租", 1, "水费", 10)
-        Charge(rooms(1), "1002", True, "房租", 1)
-        Charge(rooms(1), "1003", False, "房租", 1)
+        Fee("租金", 1000)
+        Fee("水费", 3)
+        Charge(rooms(0), "1001", True, "租金", 1, "水费", 10)
+        Charge(rooms(1), "1002", True, "租金", 1)
+        Charge(rooms(1), "1003", False, "租金", 1)
         OO_00oOO.Forms("Top").Controls("Btn_财务中心").PerformClick()
         Return rooms
     End Function
@@ -65,11 +62,11 @@ Public Class FinanceTests
                 Charged()
                 Control("TabControl1").SelectedIndex = 5
                 Dim m As String = Date.Today.Month & "月 小计"
-                Assert.Equal({"流水号=1001 房间名称=101 付款人=张三 房租=1000 水费=30 合计=1030",
-                              "流水号=1002 房间名称=102 付款人=李四 房租=800 水费=0 合计=800",
-                              "+流水号= 房间名称= 付款人= 房租=1800 水费=30 合计=1830",
-                              "+流水号= 房间名称= 付款人= 房租=1800 水费=30 合计=1830"},
-                             Shown(Grid("按流水"), "流水号", "房间名称", "付款人", "房租", "水费", "合计"))
+                Assert.Equal({"流水号=1001 房间名称=101 付款人=张三 租金=1000 水费=30 合计=1030",
+                              "流水号=1002 房间名称=102 付款人=李四 租金=1000 水费=0 合计=1000",
+                              "+流水号= 房间名称= 付款人= 租金=2000 水费=30 合计=2030",
+                              "+流水号= 房间名称= 付款人= 租金=2000 水费=30 合计=2030"},
+                             Shown(Grid("按流水"), "流水号", "房间名称", "付款人", "租金", "水费", "合计"))
                 Assert.Equal({m, "总计"}, {Grid("按流水").Rows(2)("收费日期"), Grid("按流水").Rows(3)("收费日期")})
                 Control("流水时段结束").Value = Date.Today.AddYears(-1)
                 Assert.Equal(0, Grid("按流水").Rows.Count)
@@ -82,16 +79,16 @@ Public Class FinanceTests
         Run(Sub()
                 Dim rooms() As Integer = Charged()
                 Control("TabControl1").SelectedIndex = 1
-                Assert.Equal({"所在楼层=1层 房间名称=101 当前住户=张三 房租=1000 水费=30 合计=1030",
-                              "所在楼层=1层 房间名称=102 当前住户=李四 房租=800 水费=0 合计=800",
-                              "+所在楼层=1层 小计 房间名称= 当前住户= 房租=1800 水费=30 合计=1830",
-                              "+所在楼层=总计 房间名称= 当前住户= 房租=1800 水费=30 合计=1830"},
-                             Shown(Grid("本月情况"), "所在楼层", "房间名称", "当前住户", "房租", "水费", "合计"))
+                Assert.Equal({"所在楼层=1层 房间名称=101 当前住户=张三 租金=1000 水费=30 合计=1030",
+                              "所在楼层=1层 房间名称=102 当前住户=李四 租金=1000 水费=0 合计=1000",
+                              "+所在楼层=1层 小计 房间名称= 当前住户= 租金=2000 水费=30 合计=2030",
+                              "+所在楼层=总计 房间名称= 当前住户= 租金=2000 水费=30 合计=2030"},
+                             Shown(Grid("本月情况"), "所在楼层", "房间名称", "当前住户", "租金", "水费", "合计"))
 
                 Control("TabControl1").SelectedIndex = 4
-                Assert.Equal({"楼房名称=A座 所在楼层=1层 房间名称=101 合计=1030", "楼房名称=A座 所在楼层=1层 房间名称=102 合计=800",
-                              "+楼房名称= 所在楼层=1层 小计 房间名称= 合计=1830", "+楼房名称=A座 小计 所在楼层= 房间名称= 合计=1830",
-                              "+楼房名称= 所在楼层=总计 房间名称= 合计=1830"},
+                Assert.Equal({"楼房名称=A座 所在楼层=1层 房间名称=101 合计=1030", "楼房名称=A座 所在楼层=1层 房间名称=102 合计=1000",
+                              "+楼房名称= 所在楼层=1层 小计 房间名称= 合计=2030", "+楼房名称=A座 小计 所在楼层= 房间名称= 合计=2030",
+                              "+楼房名称= 所在楼层=总计 房间名称= 合计=2030"},
                              Shown(Grid("时段"), "楼房名称", "所在楼层", "房间名称", "合计"))
                 Control("Check_时段筛选").Checked = True
                 Control("时段开始").Value = Date.Today.AddYears(-1).AddDays(-7)
@@ -100,12 +97,12 @@ Public Class FinanceTests
 
                 Control("TabControl1").SelectedIndex = 6
                 Dim m As String = Date.Today.Month & "月 小计"
-                Assert.Equal({"收费日期=" & Date.Today & " 流水号=1001 合计=1030", "收费日期=" & Date.Today & " 流水号=1002 合计=800",
-                              "+收费日期=" & m & " 流水号= 合计=1830", "+收费日期=总计 流水号= 合计=1830"},
+                Assert.Equal({"收费日期=" & Date.Today & " 流水号=1001 合计=1030", "收费日期=" & Date.Today & " 流水号=1002 合计=1000",
+                              "+收费日期=" & m & " 流水号= 合计=2030", "+收费日期=总计 流水号= 合计=2030"},
                              Shown(Grid("房间流水"), "收费日期", "流水号", "合计"))
                 Dim tree As WinForm.TreeView = Control("TreeView_房间流水")
                 tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(1)
-                Assert.Equal({"收费日期=" & Date.Today & " 流水号=1002 合计=800", "+收费日期=" & m & " 流水号= 合计=800", "+收费日期=总计 流水号= 合计=800"},
+                Assert.Equal({"收费日期=" & Date.Today & " 流水号=1002 合计=1000", "+收费日期=" & m & " 流水号= 合计=1000", "+收费日期=总计 流水号= 合计=1000"},
                              Shown(Grid("房间流水"), "收费日期", "流水号", "合计"))
                 CloseProject()
             End Sub)
@@ -117,10 +114,10 @@ Public Class FinanceTests
                 Charged()
                 Control("TabControl1").SelectedIndex = 2
                 Dim y As Integer = Date.Today.Year, m As Integer = Date.Today.Month
-                Assert.Equal({"年份=" & y & " 月份=" & m & " 收费_房租=1800 收费_水费=30 合计=1830",
-                              "+年份=" & y & " 小计 月份= 收费_房租=1800 收费_水费=30 合计=1830",
-                              "+年份=总计 月份= 收费_房租=1800 收费_水费=30 合计=1830"},
-                             Shown(Grid("annian"), "年份", "月份", "收费_房租", "收费_水费", "合计"))
+                Assert.Equal({"年份=" & y & " 月份=" & m & " 收费_租金=2000 收费_水费=30 合计=2030",
+                              "+年份=" & y & " 小计 月份= 收费_租金=2000 收费_水费=30 合计=2030",
+                              "+年份=总计 月份= 收费_租金=2000 收费_水费=30 合计=2030"},
+                             Shown(Grid("annian"), "年份", "月份", "收费_租金", "收费_水费", "合计"))
                 CloseProject()
             End Sub)
     End Sub
@@ -134,7 +131,7 @@ Public Class FinanceTests
                 Assert.Equal(Format(Date.Today, "yyyy 年 MM 月 dd日") & "  收费统计", f.Text)
                 Dim bar As WinForm.TopicBar = f.Controls("TopicBar1")
                 For Each page As String In {"今日收费统计", "本月收费统计", "本年收费统计"}
-                    Assert.Equal({"已进账收入总计 : 1830 元", "未进账收入总计 : 800 元", "已进账支出总计 : 0 元", "未进账支出总计 : 0 元", "未进账利润总计 : 800 元", "已进账利润总计 : 1830 元"},
+                    Assert.Equal({"已进账收入总计 : 2030 元", "未进账收入总计 : 1000 元", "已进账支出总计 : 0 元", "未进账支出总计 : 0 元", "未进账利润总计 : 1000 元", "已进账利润总计 : 2030 元"},
                                  bar.Pages(page).Links.Select(Function(l) l.Text))
                 Next
                 CloseProject()
