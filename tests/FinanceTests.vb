@@ -68,6 +68,14 @@ Public Class FinanceTests
                               "+流水号= 房间名称= 付款人= 租金=2000 水费=30 合计=2030"},
                              Shown(Grid("按流水"), "流水号", "房间名称", "付款人", "租金", "水费", "合计"))
                 Assert.Equal({m, "总计"}, {Grid("按流水").Rows(2)("收费日期"), Grid("按流水").Rows(3)("收费日期")})
+                ' Subtotals above their rows; only refunds (支出): none.
+                Control("IsAbove_按流水").Checked = True
+                Control("btn_流水时段查询").PerformClick()
+                Assert.Equal({"总计", m, "1001", "1002"}, Grid("按流水").Rows.Select(Function(r) CStr(If(r.IsGroup, r("收费日期"), r("流水号")))))
+                Control("Comb_jzlx").Value = "支出"
+                Control("btn_流水时段查询").PerformClick()
+                Assert.Equal(0, Grid("按流水").Rows.Count)
+                Control("Comb_jzlx").Value = "全部"
                 Control("流水时段结束").Value = Date.Today.AddYears(-1)
                 Assert.Equal(0, Grid("按流水").Rows.Count)
                 CloseProject()
