@@ -11,6 +11,7 @@
 '              Click=".." ValueChanged=".." .. />
 '     <Control Name="Table1" Type="Table" DataTable="Login" Part="016_My" Filter=".." />
 '       (Part="006_My 002_part": each grid event goes to the first of these parts that has its handler)
+'     <Control Name="Table1" Type="Table" MainTable="shebei" />  (the main table itself, shown in the form)
 '     <Control Name="Panel1" Type="Panel"><Control .. /></Control>
 '     <Control Name="SplitContainer1" Type="SplitContainer"><Panel1><Control/></Panel1><Panel2/></Control>
 '     <Control Name="TabControl1" Type="TabControl"><Page Name="p1" Text=".."><Control/></Page></Control>
@@ -21,7 +22,7 @@
 '       <Item Name="a" Text=".." Click=".." Type="Separator"><Item .. /></Item>
 '     </Strip>
 '   </Form>
-' Type is the WinForm class name (Button, TextBox, Label, CheckBox, ComboBox, ListBox,
+' Type is the WinForm class name (Button, TextBox, Label, CheckBox, RadioButton, ComboBox, ListBox,
 ' DateTimePicker, NumericComboBox, DropDownBox, FontPicker, PictureBox, ProgressBar, WebBrowser,
 ' Panel, SplitContainer, TabControl, TreeView, ListView, Chart, TopicBar, RecordGrid, Table).
 ' An event attribute holds a handler "part:Method" (bare "Method" = part 001); the handler gets the
@@ -135,7 +136,14 @@ Namespace Foxtable.WinForm
                 window.Activate()
                 Exit Sub
             End If
+            Dim built As Boolean = window IsNot Nothing
             Build()
+            ' A form made before (its controls read while closed) makes its own query tables anew too.
+            If built Then
+                For Each t As Table In Items.Values.OfType(Of Table)().Where(Function(c) c.Def.@Query IsNot Nothing).ToList()
+                    t.Refill()
+                Next
+            End If
             If x = Integer.MaxValue OrElse y = Integer.MaxValue Then
                 window.StartPosition = SWF.FormStartPosition.CenterScreen
             Else
