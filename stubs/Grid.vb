@@ -62,7 +62,7 @@ Namespace Foxtable
             AddHandler Binding.CurrentChanged, Sub() Raise("CurrentChanged", New TableEventArgs With {.Table = Me})
             AddHandler Grid.CellClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("Click", e.RowIndex, e.ColumnIndex)
             AddHandler Grid.CellDoubleClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("DoubleClick", e.RowIndex, e.ColumnIndex)
-            AddHandler Grid.CellBeginEdit, Sub(s, e) e.Cancel = RaiseCell("PrepareEdit", e.RowIndex, e.ColumnIndex).Cancel OrElse Rows(e.RowIndex).Locked
+            AddHandler Grid.CellBeginEdit, Sub(s, e) e.Cancel = RaiseCell("PrepareEdit", e.RowIndex, e.ColumnIndex).Cancel OrElse ShownRow(e.RowIndex).Locked
             AddHandler Grid.CellEndEdit, Sub(s, e) RaiseCell("AfterEdit", e.RowIndex, e.ColumnIndex)
             AddHandler Grid.KeyDown, Sub(s, e) Raise("KeyDown", New KeyEventArgs With {.Table = Me, .KeyCode = e.KeyCode})
             AddHandler Grid.CellPainting, AddressOf PaintCell
@@ -114,13 +114,13 @@ Namespace Foxtable
 
         Friend Function RaiseCell(eventName As String, row As Integer, col As Integer) As RowColEventArgs
             If row < 0 OrElse row >= Binding.Count Then Return New RowColEventArgs
-            Return Raise(eventName, New RowColEventArgs With {.Table = Me, .Row = Rows(row), .Col = Cols(col)})
+            Return Raise(eventName, New RowColEventArgs With {.Table = Me, .Row = ShownRow(row), .Col = Cols(col)})
         End Function
 
         Private Sub PaintCell(sender As Object, e As DataGridViewCellPaintingEventArgs)
             If e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse e.RowIndex >= Binding.Count Then Exit Sub
             If definition Is Nothing Then Exit Sub
-            Dim args As New DrawCellEventArgs With {.Table = Me, .Row = Rows(e.RowIndex), .Col = Cols(e.ColumnIndex), .Graphics = e.Graphics,
+            Dim args As New DrawCellEventArgs With {.Table = Me, .Row = ShownRow(e.RowIndex), .Col = Cols(e.ColumnIndex), .Graphics = e.Graphics,
                 .X = e.CellBounds.X, .Y = e.CellBounds.Y, .Width = e.CellBounds.Width, .Height = e.CellBounds.Height, .Text = CStr(If(e.FormattedValue, ""))}
             ' The handler paints over the cell's background; the text (its own, if it set one) goes on top.
             e.PaintBackground(e.CellBounds, True)
@@ -192,7 +192,7 @@ Namespace Foxtable
         Public ReadOnly Property Current As Row
             Get
                 If Binding.Position < 0 OrElse Binding.Position >= Binding.Count Then Return Nothing
-                Return Rows(Binding.Position)
+                Return ShownRow(Binding.Position)
             End Get
         End Property
 
@@ -214,7 +214,7 @@ Namespace Foxtable
             Dim i As Integer = FindRow(dr)
             If i < 0 Then Return New Row(Me, dr.Base)
             Position = i
-            Return Rows(i)
+            Return ShownRow(i)
         End Function
 
         ''' <summary>Computes over the rows the table shows.</summary>
@@ -248,7 +248,8 @@ Namespace Foxtable
         Public Sub ResumeRedraw()
         End Sub
         ' Subtotals: the grid shows a table of copies of the rows shown, with a group row after (or,
-        ' GroupAboveData, before) each group's rows; the data rows stay as they are.
+        ' GroupAboveData, before) each group's rows; the data rows stay as they are. Rows leaves the
+        ' group rows out; Current and the grid's events give them, with IsGroup.
         Private shown As SD.DataTable
         Private ReadOnly shownRows As New Dictionary(Of SD.DataRow, SD.DataRow)
         Private dataView As Object
@@ -260,6 +261,16 @@ Namespace Foxtable
             Dim data As SD.DataRow = Nothing
             If shown IsNot Nothing AndAlso shownRows.TryGetValue(r, data) Then Return data
             Return r
+        End Function
+
+        ''' <summary>The row shown at the grid's index: a data row, or a group row.</summary>
+        Friend Function ShownRow(index As Integer) As Row
+            Return New Row(Me, RowAt(index))
+        End Function
+
+        ''' <summary>The grid's indexes of the data rows (Rows leaves the group rows out).</summary>
+        Friend Function DataIndexes() As List(Of Integer)
+            Return Enumerable.Range(0, Binding.Count).Where(Function(i) Not IsGroupRow(RowAt(i))).ToList()
         End Function
 
         Friend Function IsGroupRow(r As SD.DataRow) As Boolean
@@ -279,15 +290,15 @@ Namespace Foxtable
 
         ''' <summary>
         ''' Adds a group row per run of equal values of each SubtotalGroup (the code adds the innermost
-        ''' group first, "*" being all rows), holding the sums of its TotalOn columns and its Caption
+        ''' group first, "*" being all rows; one without GroupOn groups nothing), holding the sums of its TotalOn columns and its Caption
         ''' ({0} the group's value) in the GroupOn column (for "*" the first of its columns shown). The rows are
         ''' ordered by the groups' values first. A date column groups by its DateGroup, by month where
         ''' it has none (the code's captions for such groups read "{0}月 小计").
         ''' </summary>
         Public Sub Subtotal(Optional above As Boolean = False)
             ClearSubtotal()
-            If SubtotalGroups.Count = 0 OrElse dataTableValue Is Nothing Then Exit Sub
-            Dim groups As List(Of SubtotalGroup) = SubtotalGroups.AsEnumerable().Reverse().ToList()
+            If dataTableValue Is Nothing Then Exit Sub
+            Dim groups As List(Of SubtotalGroup) = SubtotalGroups.Where(Function(g) Not String.IsNullOrEmpty(g.GroupOn)).Reverse().ToList()
             Dim rows As IEnumerable(Of SD.DataRow) = Enumerable.Range(0, Binding.Count).Select(Function(i) RowAt(i)).ToList()
             Dim ordered As IOrderedEnumerable(Of SD.DataRow) = rows.OrderBy(Function(r) 0)
             For Each g As SubtotalGroup In groups
@@ -302,6 +313,7 @@ Namespace Foxtable
             dataView = Binding.DataSource
             keptFilter = Binding.Filter
             keptSort = Binding.Sort
+            If groups.Count = 0 Then Exit Sub
             AddGroups(result, groups, 0, ordered.ToList(), firstCol)
             Binding.Filter = Nothing
             Binding.Sort = Nothing
@@ -395,7 +407,7 @@ Namespace Foxtable
 
         ''' <summary>A click on a row's header ticks it (unless BeforeCheckRow cancels) or clears its tick.</summary>
         Private Sub ToggleCheck(rowIndex As Integer)
-            Dim r As Row = Rows(rowIndex)
+            Dim r As Row = ShownRow(rowIndex)
             If checkedRows.Remove(r.Base) Then
                 Grid.Rows(rowIndex).HeaderCell.Value = Nothing
             ElseIf Not Raise("BeforeCheckRow", New RowColEventArgs With {.Table = Me, .Row = r}).Cancel Then
@@ -446,13 +458,13 @@ Namespace Foxtable
 
         Public ReadOnly Property Count As Integer
             Get
-                Return table.Binding.Count
+                Return table.DataIndexes().Count
             End Get
         End Property
 
         Default Public ReadOnly Property Item(index As Integer) As Row
             Get
-                Return New Row(table, table.RowAt(index))
+                Return table.ShownRow(table.DataIndexes()(index))
             End Get
         End Property
 

@@ -51,9 +51,9 @@ Public Class FinanceTests
         Return rooms
     End Function
 
-    ''' <summary>The rows shown, each as "col=value" of the named columns (a group row starts with "+").</summary>
+    ''' <summary>The grid's rows as shown, subtotal rows among them, each as "col=value" of the named columns.</summary>
     Private Shared Function Shown(t As Table, ParamArray cols() As String) As String()
-        Return t.Rows.Select(Function(r) If(r.IsGroup, "+", "") & String.Join(" ", cols.Select(Function(c) c & "=" & CStr(If(r(c), ""))))).ToArray()
+        Return t.Grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join(" ", cols.Select(Function(c) c & "=" & Convert.ToString(r.Cells(c).Value)))).ToArray()
     End Function
 
     <Fact>
@@ -64,20 +64,22 @@ Public Class FinanceTests
                 Dim m As String = Date.Today.Month & "月 小计"
                 Assert.Equal({"流水号=1001 房间名称=101 付款人=张三 租金=1000 水费=30 合计=1030",
                               "流水号=1002 房间名称=102 付款人=李四 租金=1000 水费=0 合计=1000",
-                              "+流水号= 房间名称= 付款人= 租金=2000 水费=30 合计=2030",
-                              "+流水号= 房间名称= 付款人= 租金=2000 水费=30 合计=2030"},
+                              "流水号= 房间名称= 付款人= 租金=2000 水费=30 合计=2030",
+                              "流水号= 房间名称= 付款人= 租金=2000 水费=30 合计=2030"},
                              Shown(Grid("按流水"), "流水号", "房间名称", "付款人", "租金", "水费", "合计"))
-                Assert.Equal({m, "总计"}, {Grid("按流水").Rows(2)("收费日期"), Grid("按流水").Rows(3)("收费日期")})
+                Assert.Equal({"收费日期=" & m, "收费日期=总计"}, Shown(Grid("按流水"), "收费日期").Skip(2))
+                Assert.Equal(2, Grid("按流水").Rows.Count)
                 ' Subtotals above their rows; only refunds (支出): none.
                 Control("IsAbove_按流水").Checked = True
                 Control("btn_流水时段查询").PerformClick()
-                Assert.Equal({"总计", m, "1001", "1002"}, Grid("按流水").Rows.Select(Function(r) CStr(If(r.IsGroup, r("收费日期"), r("流水号")))))
+                Assert.Equal({"流水号=", "流水号=", "流水号=1001", "流水号=1002"}, Shown(Grid("按流水"), "流水号"))
+                Assert.Equal({"收费日期=总计", "收费日期=" & m}, Shown(Grid("按流水"), "收费日期").Take(2))
                 Control("Comb_jzlx").Value = "支出"
                 Control("btn_流水时段查询").PerformClick()
-                Assert.Equal(0, Grid("按流水").Rows.Count)
+                Assert.Empty(Shown(Grid("按流水"), "流水号"))
                 Control("Comb_jzlx").Value = "全部"
                 Control("流水时段结束").Value = Date.Today.AddYears(-1)
-                Assert.Equal(0, Grid("按流水").Rows.Count)
+                Assert.Empty(Shown(Grid("按流水"), "流水号"))
                 CloseProject()
             End Sub)
     End Sub
@@ -89,28 +91,28 @@ Public Class FinanceTests
                 Control("TabControl1").SelectedIndex = 1
                 Assert.Equal({"所在楼层=1层 房间名称=101 当前住户=张三 租金=1000 水费=30 合计=1030",
                               "所在楼层=1层 房间名称=102 当前住户=李四 租金=1000 水费=0 合计=1000",
-                              "+所在楼层=1层 小计 房间名称= 当前住户= 租金=2000 水费=30 合计=2030",
-                              "+所在楼层=总计 房间名称= 当前住户= 租金=2000 水费=30 合计=2030"},
+                              "所在楼层=1层 小计 房间名称= 当前住户= 租金=2000 水费=30 合计=2030",
+                              "所在楼层=总计 房间名称= 当前住户= 租金=2000 水费=30 合计=2030"},
                              Shown(Grid("本月情况"), "所在楼层", "房间名称", "当前住户", "租金", "水费", "合计"))
 
                 Control("TabControl1").SelectedIndex = 4
                 Assert.Equal({"楼房名称=A座 所在楼层=1层 房间名称=101 合计=1030", "楼房名称=A座 所在楼层=1层 房间名称=102 合计=1000",
-                              "+楼房名称= 所在楼层=1层 小计 房间名称= 合计=2030", "+楼房名称=A座 小计 所在楼层= 房间名称= 合计=2030",
-                              "+楼房名称= 所在楼层=总计 房间名称= 合计=2030"},
+                              "楼房名称= 所在楼层=1层 小计 房间名称= 合计=2030", "楼房名称=A座 小计 所在楼层= 房间名称= 合计=2030",
+                              "楼房名称= 所在楼层=总计 房间名称= 合计=2030"},
                              Shown(Grid("时段"), "楼房名称", "所在楼层", "房间名称", "合计"))
                 Control("Check_时段筛选").Checked = True
                 Control("时段开始").Value = Date.Today.AddYears(-1).AddDays(-7)
                 Control("时段结束").Value = Date.Today.AddYears(-1)
-                Assert.Equal(0, Grid("时段").Rows.Count)
+                Assert.Empty(Shown(Grid("时段"), "房间名称"))
 
                 Control("TabControl1").SelectedIndex = 6
                 Dim m As String = Date.Today.Month & "月 小计"
-                Assert.Equal({"收费日期=" & Date.Today & " 流水号=1001 合计=1030", "收费日期=" & Date.Today & " 流水号=1002 合计=1000",
-                              "+收费日期=" & m & " 流水号= 合计=2030", "+收费日期=总计 流水号= 合计=2030"},
+                Assert.Equal({"收费日期=" & Convert.ToString(Date.Today) & " 流水号=1001 合计=1030", "收费日期=" & Convert.ToString(Date.Today) & " 流水号=1002 合计=1000",
+                              "收费日期=" & m & " 流水号= 合计=2030", "收费日期=总计 流水号= 合计=2030"},
                              Shown(Grid("房间流水"), "收费日期", "流水号", "合计"))
                 Dim tree As WinForm.TreeView = Control("TreeView_房间流水")
                 tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(1)
-                Assert.Equal({"收费日期=" & Date.Today & " 流水号=1002 合计=1000", "+收费日期=" & m & " 流水号= 合计=1000", "+收费日期=总计 流水号= 合计=1000"},
+                Assert.Equal({"收费日期=" & Convert.ToString(Date.Today) & " 流水号=1002 合计=1000", "收费日期=" & m & " 流水号= 合计=1000", "收费日期=总计 流水号= 合计=1000"},
                              Shown(Grid("房间流水"), "收费日期", "流水号", "合计"))
                 CloseProject()
             End Sub)
@@ -123,8 +125,8 @@ Public Class FinanceTests
                 Control("TabControl1").SelectedIndex = 2
                 Dim y As Integer = Date.Today.Year, m As Integer = Date.Today.Month
                 Assert.Equal({"年份=" & y & " 月份=" & m & " 收费_租金=2000 收费_水费=30 合计=2030",
-                              "+年份=" & y & " 小计 月份= 收费_租金=2000 收费_水费=30 合计=2030",
-                              "+年份=总计 月份= 收费_租金=2000 收费_水费=30 合计=2030"},
+                              "年份=" & y & " 小计 月份= 收费_租金=2000 收费_水费=30 合计=2030",
+                              "年份=总计 月份= 收费_租金=2000 收费_水费=30 合计=2030"},
                              Shown(Grid("annian"), "年份", "月份", "收费_租金", "收费_水费", "合计"))
                 CloseProject()
             End Sub)
