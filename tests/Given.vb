@@ -104,14 +104,14 @@ Public Module Given
         Return CInt(OO_00oOO.DataTables("fangwuTable").Select("fuID = " & parent & " and usingState = 1").First(Function(r) CStr(r("fwName")) = name)("ID"))
     End Function
     ''' <summary>
-    ''' Charges the room under its latest contract through 记账-收费, as a user does: the room and
-    ''' contract picked, each named fee ticked with its quantity (name, quantity, name, quantity ..),
+    ''' Charges the room under its latest contract through 记账-收费 (from 房间管理's menu), as a user does:
+    ''' the room and contract picked, each named fee ticked with its quantity (name, quantity, name, quantity ..),
     ''' dated today, the serial typed, 确认 clicked. Returns the serial.
     ''' </summary>
     Public Function Charge(room As Integer, serial As String, ParamArray feeQuantities() As Object) As String
         Pick(room)
+        OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("收费记账").PerformClick()
         Dim f As WinForm.Form = OO_00oOO.Forms("记账-收费")
-        f.Open()
         Dim lines As Table = OO_00oOO.Tables("记账-收费_ChTable")
         For i As Integer = 0 To feeQuantities.Length - 1 Step 2
             Dim row As Integer = lines.FindRow("freeName = '" & CStr(feeQuantities(i)) & "'")
