@@ -230,12 +230,13 @@ Namespace Foxtable
             For Each c As DataGridViewColumn In Grid.Columns
                 c.Visible = False
             Next
-            For i As Integer = 0 To p.Length - 2 Step 2
+            ' Each goes to the front, the last first (Mono misplaces columns given ascending DisplayIndex values).
+            For i As Integer = (p.Length \ 2) * 2 - 2 To 0 Step -2
                 Dim c As DataGridViewColumn = Grid.Columns(p(i))
                 If c Is Nothing Then Continue For
                 c.Visible = True
                 c.Width = CInt(p(i + 1))
-                c.DisplayIndex = i \ 2
+                c.DisplayIndex = 0
             Next
         End Sub
 

@@ -1047,8 +1047,11 @@ Namespace Foxtable.WinForm
         ''' <summary>Makes the form's own table anew (a click on the control its Refill names does so).</summary>
         Friend Sub Refill()
             Dim f As String = _Table.Filter
+            ' Its columns stay shown as they were (SetColVisibleWidth); a column the grid had not is hidden.
+            Dim shown = _Table.Grid.Columns.Cast(Of SWF.DataGridViewColumn)().Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).Select(Function(c) {c.Name, CStr(c.Width)}).ToList()
             _Table.DataSource = LocalTable()
             _Table.Filter = f
+            If shown.Count > 0 Then _Table.SetColVisibleWidth(String.Join("|", shown.SelectMany(Function(c) c)))
         End Sub
 
         ''' <summary>

@@ -71,7 +71,32 @@ Public Class KeysTests
                 Assert.False(keys.HasChanges)
                 ' The open 门匙管理 is set to the tenant.
                 Assert.Equal("张三", Control("门匙管理", "TextBox1").Value)
-                Assert.Equal("房间名称 Like '%张三%' or 租客名称 Like '%张三%'", OO_00oOO.Tables("门匙管理_Table1").Filter)
+                Dim grid As Table = OO_00oOO.Tables("门匙管理_Table1")
+                Assert.Equal("房间名称 Like '%张三%' or 租客名称 Like '%张三%'", grid.Filter)
+
+                ' 门匙管理 lists them (btn_sx refills its grid) with room, tenant and state; the filter picks by room or tenant.
+                Assert.Equal(2, grid.Rows.Count)
+                Assert.All(grid.Rows.Cast(Of Row), Sub(k) Assert.Equal({"101", "张三", "正常", "回挂"}, {k("房间名称"), k("租客名称"), k("状态"), k("回挂")}))
+                Control("门匙管理", "TextBox1").Value = "102"
+                Assert.Equal(0, grid.Rows.Count)
+                Control("门匙管理", "TextBox1").Value = "101"
+                Assert.Equal(2, grid.Rows.Count)
+                Act(grid.Grid, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 0))
+                Assert.Equal("张三", Control("门匙管理", "TextBox1").Value)
+
+                ' Marked lost through 回挂管理 (the 回挂 cell opens it): the row turns to 挂失 and 回挂 no longer opens.
+                grid.Position = grid.FindRow("门匙类型 = '门禁IC卡'")
+                Given.ClickCell(grid, grid.Position, "回挂")
+                Assert.True(OO_00oOO.Forms("回挂管理").Opened)
+                Answer(DialogResult.Yes)
+                Control("回挂管理", "挂失").PerformClick()
+                Assert.False(OO_00oOO.Forms("回挂管理").Opened)
+                Assert.Equal("挂失", door("门匙状态"))
+                Dim lost As Integer = grid.FindRow("门匙类型 = '门禁IC卡'")
+                Assert.Equal("挂失", grid.Rows(lost)("状态"))
+                Assert.Equal("正常", grid.Rows(1 - lost)("状态"))
+                Given.ClickCell(grid, lost, "回挂")
+                Assert.False(OO_00oOO.Forms("回挂管理").Opened)
                 CloseProject()
             End Sub)
     End Sub
