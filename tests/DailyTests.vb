@@ -1,3 +1,5 @@
+Imports System.Windows.Forms
+
 ''' <summary>Daily management: 日常管理's room list, the status check, 房间管理, 待办提醒, driven through their forms.</summary>
 Public Class DailyTests
 
@@ -158,6 +160,33 @@ Public Class DailyTests
                 Assert.Equal("flagState", flags(rooms(1)))
                 Assert.Equal("rentalState,contractStatus", flags(more(0)))
                 Assert.Equal({"101:Houston", "102:wz_bj", "103:dq"}, Listed())
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EditingAChargeHeaderUpdatesItsLinesAndArrears()
+        Run(Sub()
+                OpenProject()
+                Dim rooms As Integer() = RentedAndFreeRoom()
+                Given.Pick(rooms(0))
+                OO_00oOO.Forms("房间管理").Open()
+                Control("房间管理", "统计").Value = "合计所有"
+                Dim charges As Table = OO_00oOO.Tables("Waterfee")
+                charges.Position = charges.FindRow("Serial = '0000001'")
+                Control("房间管理", "收费详情").PerformClick()
+                Dim lines As Func(Of String, Object()) = Function(col) OO_00oOO.DataTables("ChargeDetails").Select("Serial = '0000001'").Select(Function(r) r(col)).ToArray()
+
+                Control("收费详情", "实收金额").Value = 800
+                Assert.Equal(200.0, CDbl(charges.Current("Arrears")))
+                Control("收费详情", "收费日期").Value = Date.Today.AddDays(-1)
+                Assert.Equal({CObj(Date.Today.AddDays(-1))}, lines("addDate"))
+                Answer(DialogResult.Yes)
+                Control("收费详情", "进账").PerformClick()
+                Assert.Equal({CObj(True)}, lines("Houston"))
+                Answer(DialogResult.Yes)
+                Control("收费详情", "作废").PerformClick()
+                Assert.Equal({CObj("作废")}, lines("State"))
                 CloseProject()
             End Sub)
     End Sub
