@@ -240,8 +240,32 @@ Namespace Foxtable
         End Sub
         Public Sub ClearSubtotal()
         End Sub
+        ''' <summary>The subtotal lines of the last Subtotal, group by group: "caption|col=sum|col=sum".</summary>
+        Public ReadOnly Property SubtotalLines As New List(Of String)
+
+        ''' <summary>Sums each group's TotalOn columns over the rows shown, for each SubtotalGroup in turn ("*" or none: all rows).</summary>
         Public Sub Subtotal(Optional above As Boolean = False)
+            SubtotalLines.Clear()
+            For Each g As SubtotalGroup In SubtotalGroups
+                Dim all As Boolean = String.IsNullOrEmpty(g.GroupOn) OrElse g.GroupOn = "*"
+                For Each grp In Rows.GroupBy(Function(r) If(all, "", GroupKey(r(g.GroupOn), g.DateGroup)))
+                    Dim sums As IEnumerable(Of String) = g.TotalOn.Split(","c).Select(Function(c) c & "=" & grp.Sum(Function(r) If(r(c) Is Nothing OrElse IsDBNull(r(c)), 0.0, CDbl(r(c)))))
+                    SubtotalLines.Add(String.Format(If(g.Caption, "{0}"), grp.Key) & "|" & String.Join("|", sums))
+                Next
+            Next
         End Sub
+
+        Private Shared Function GroupKey(v As Object, dg As DateGroupEnum) As String
+            If v Is Nothing OrElse IsDBNull(v) Then Return ""
+            If dg = DateGroupEnum.None OrElse Not TypeOf v Is Date Then Return CStr(v)
+            Dim d As Date = CDate(v)
+            Select Case dg
+                Case DateGroupEnum.Year : Return CStr(d.Year)
+                Case DateGroupEnum.Quarter : Return d.Year & "-" & ((d.Month - 1) \ 3 + 1)
+                Case DateGroupEnum.Month : Return d.ToString("yyyy-MM")
+                Case Else : Return d.Year & "-" & Globalization.CultureInfo.InvariantCulture.Calendar.GetWeekOfYear(d, Globalization.CalendarWeekRule.FirstDay, DayOfWeek.Sunday)
+            End Select
+        End Function
 
         Public Sub StartEditing()
             Grid.BeginEdit(True)

@@ -15,13 +15,13 @@ Public Class DailyTests
 
     ''' <summary>A fee of the room (按月计费, chosen): no form of the code sets one room's fees here, so a user
     ''' adds it as a row of the main table CostSetting with the main window's 增加行.</summary>
-    Private Shared Sub Fee(room As Integer, name As String, price As Double)
+    Private Shared Sub Fee(room As Integer, name As String, price As Double, Optional type As String = "按月计费")
         OO_00oOO.MainTable = OO_00oOO.Tables("CostSetting")
         DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
         Dim r As Row = OO_00oOO.Tables("CostSetting").Current
         r("roomID") = room
         r("freeName") = name
-        r("freeType") = "按月计费"
+        r("freeType") = type
         r("Price") = price
         r("chargeCycle") = 1
         r("OKfree") = True
@@ -187,6 +187,41 @@ Public Class DailyTests
                 Answer(DialogResult.Yes)
                 Control("收费详情", "作废").PerformClick()
                 Assert.Equal({CObj("作废")}, lines("State"))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ToDoShowsTheRoomCountsAndEachPeriodsIncomeWithSubtotals()
+        Run(Sub()
+                OpenProject()
+                Dim rooms As Integer() = RentedAndFreeRoom()
+                Fee(rooms(0), "押金", 500, "押金")
+                Given.Pick(rooms(0))
+                Menu("押金管理")
+                Given.EditCell(OO_00oOO.Tables("押金管理_Table1"), 0, "Serial", "0000002")
+                Control("押金管理", "收取").PerformClick()
+                OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+
+                OO_00oOO.Forms("Top").Controls("Btn_待办提醒").PerformClick()
+                Dim counts As Table = OO_00oOO.Tables("待办提醒_Tab_待办提醒")
+                Dim count As Func(Of String, Double) = Function(item) CDbl(counts.Rows.First(Function(r) CStr(r("提醒项目")) = item)("数量"))
+                Assert.Equal(2.0, count("所有的房间数量 :"))
+                Assert.Equal(1.0, count("已出租房间数量 :"))
+                Assert.Equal(1.0, count("待进账房间数量 :"))
+                Assert.Equal(0.0, count("已标记房间数量 :"))
+
+                Dim income As Table = OO_00oOO.Tables("待办提醒_Tab_收支统计")
+                Dim expected As String() = {"押金/订金费用 小计|金额=500", "房屋租金等费用 小计|金额=1000", "总计|金额=1500"}
+                Assert.Equal(expected, income.SubtotalLines)
+                Assert.Equal({"押金/订金费用:押金:收费:500", "房屋租金等费用:租金:收费:1000"}, income.Rows.Select(Function(r) r("类型") & ":" & r("项目") & ":" & r("操作") & ":" & r("金额")).ToArray())
+                For Each period As String In {"今天", "最近7天", "最近30天"}
+                    Control("待办提醒", period).PerformClick()
+                    Assert.Equal(expected, income.SubtotalLines)
+                Next
+                Control("待办提醒", "昨天").PerformClick()
+                Assert.Empty(income.Rows)
+                Assert.Empty(income.SubtotalLines)
                 CloseProject()
             End Sub)
     End Sub
