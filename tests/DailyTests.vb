@@ -79,6 +79,13 @@ Public Class DailyTests
                 Control("日常管理", "TextBox1").Text = "C9"
                 Assert.Empty(Listed())
                 Assert.Equal("C9找到 【0】 间房屋", Control("日常管理", "选择说明").Text)
+
+                Control("日常管理", "TextBox1").Text = ""
+                OO_00oOO.Tables("日常管理_房屋情况表").Position = 0
+                OO_00oOO.Forms("日常管理").Strips("房屋查询").Items("记录窗口").PerformClick()
+                ' Its tree lists the free rooms by building and floor.
+                Dim tree As WinForm.TreeView = Control("记录窗口", "TreeView1")
+                Assert.Equal({"102", "201"}, tree.Nodes(0).Nodes.Cast(Of WinForm.TreeNode).SelectMany(Function(f) f.Nodes.Cast(Of WinForm.TreeNode)).Select(Function(n) n.Text).ToArray())
                 CloseProject()
             End Sub)
     End Sub
