@@ -158,6 +158,8 @@ Namespace Foxtable
         ''' <summary>For a form's own table: the part serving its data events, and the form they name.</summary>
         Friend ServingPart As String
         Friend ServedForm As WinForm.Form
+        ''' <summary>For a cross table built with Subtotal: the groups a grid shows it with.</summary>
+        Friend SubtotalGroups As List(Of SubtotalGroup)
 
         Friend Sub New(base As SD.DataTable, db As DatabaseFile)
             Me.Base = base
@@ -304,6 +306,8 @@ Namespace Foxtable
             Dim old As Object = oldValues.Pop()
             Dim row As DataRow = Wrap(e.Row)
             If e.Row.RowState = SD.DataRowState.Detached OrElse Equals(old, row(e.Column.ColumnName)) Then Exit Sub
+            ' The change is committed first, as the host's is: the handler's filters and finds see the new value.
+            If e.Row.HasVersion(SD.DataRowVersion.Proposed) Then e.Row.EndEdit()
             Host.RaiseDataEvent(Me, "DataColChanged", New DataColEventArgs(Me, row, New DataCol(e.Column, Me), e.ProposedValue) With {.OldValue = old})
         End Sub
     End Class

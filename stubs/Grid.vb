@@ -102,7 +102,8 @@ Namespace Foxtable
         Friend Function Raise(Of T)(eventName As String, e As T) As T
             If definition Is Nothing Then Return e
             Dim reference As String = definition.Attribute(eventName)?.Value
-            If reference Is Nothing AndAlso part IsNot Nothing Then reference = part & ":" & eventName
+            ' Part may name several parts ("006_My 002_part"): the first that has the handler serves it.
+            If reference Is Nothing AndAlso part IsNot Nothing Then reference = part.Split(" "c).Select(Function(p) p & ":" & eventName).FirstOrDefault(Function(r) Host.FindHandler(r) IsNot Nothing)
             Dim m = Host.FindHandler(reference)
             If m Is Nothing Then Return e
             Dim formArg = GetType(T).GetProperty("Form")
@@ -111,7 +112,7 @@ Namespace Foxtable
             Return e
         End Function
 
-        Private Function RaiseCell(eventName As String, row As Integer, col As Integer) As RowColEventArgs
+        Friend Function RaiseCell(eventName As String, row As Integer, col As Integer) As RowColEventArgs
             If row < 0 OrElse row >= Binding.Count Then Return New RowColEventArgs
             Return Raise(eventName, New RowColEventArgs With {.Table = Me, .Row = Rows(row), .Col = Cols(col)})
         End Function
@@ -145,28 +146,36 @@ Namespace Foxtable
             End Get
             Set(value As Object)
                 dataTableValue = DirectCast(value, DataTable)
+                shown = Nothing
                 Binding.DataSource = New SD.DataView(dataTableValue.Base)
                 ' The grid makes the new source's columns only when bound again (Mono keeps the old ones).
                 Grid.DataSource = Nothing
                 Grid.DataSource = Binding
                 If Registered Then Raise("AfterLoadTableSetting", New TableEventArgs With {.Table = Me})
+                If dataTableValue.SubtotalGroups IsNot Nothing Then
+                    SubtotalGroups.Clear()
+                    SubtotalGroups.AddRange(dataTableValue.SubtotalGroups)
+                    Subtotal()
+                End If
             End Set
         End Property
 
         Public Property Filter As String
             Get
-                Return Binding.Filter
+                Return If(shown Is Nothing, Binding.Filter, keptFilter)
             End Get
             Set(value As String)
+                ClearSubtotal()
                 Binding.Filter = value
             End Set
         End Property
 
         Public Property Sort As String
             Get
-                Return Binding.Sort
+                Return If(shown Is Nothing, Binding.Sort, keptSort)
             End Get
             Set(value As String)
+                ClearSubtotal()
                 Binding.Sort = value
             End Set
         End Property
@@ -195,7 +204,7 @@ Namespace Foxtable
             Dim dr As DataRow = If(TypeOf target Is DataRow, DirectCast(target, DataRow), dataTableValue.Find(CStr(target)))
             If dr Is Nothing Then Return -1
             For i As Integer = 0 To Binding.Count - 1
-                If DirectCast(Binding(i), SD.DataRowView).Row Is dr.Base Then Return i
+                If RowAt(i) Is dr.Base Then Return i
             Next
             Return -1
         End Function
@@ -238,34 +247,125 @@ Namespace Foxtable
         End Sub
         Public Sub ResumeRedraw()
         End Sub
+        ' Subtotals: the grid shows a table of copies of the rows shown, with a group row after (or,
+        ' GroupAboveData, before) each group's rows; the data rows stay as they are.
+        Private shown As SD.DataTable
+        Private ReadOnly shownRows As New Dictionary(Of SD.DataRow, SD.DataRow)
+        Private dataView As Object
+        Private keptFilter, keptSort As String
+
+        ''' <summary>The data row shown at the index, or the group row there.</summary>
+        Friend Function RowAt(index As Integer) As SD.DataRow
+            Dim r As SD.DataRow = DirectCast(Binding(index), SD.DataRowView).Row
+            Dim data As SD.DataRow = Nothing
+            If shown IsNot Nothing AndAlso shownRows.TryGetValue(r, data) Then Return data
+            Return r
+        End Function
+
+        Friend Function IsGroupRow(r As SD.DataRow) As Boolean
+            Return shown IsNot Nothing AndAlso r.Table Is shown
+        End Function
+
+        ''' <summary>Shows the rows again without group rows, with the filter and sort they had.</summary>
         Public Sub ClearSubtotal()
+            If shown Is Nothing Then Exit Sub
+            shown = Nothing
+            shownRows.Clear()
+            Binding.Position = 0
+            Binding.DataSource = dataView
+            Binding.Filter = keptFilter
+            Binding.Sort = keptSort
         End Sub
-        ''' <summary>The subtotal lines of the last Subtotal, group by group: "caption|col=sum|col=sum".</summary>
-        Public ReadOnly Property SubtotalLines As New List(Of String)
 
-        ''' <summary>Sums each group's TotalOn columns over the rows shown, for each SubtotalGroup in turn ("*" or none: all rows).</summary>
+        ''' <summary>
+        ''' Adds a group row per run of equal values of each SubtotalGroup (the code adds the innermost
+        ''' group first, "*" being all rows), holding the sums of its TotalOn columns and its Caption
+        ''' ({0} the group's value) in the GroupOn column (for "*" the first of its columns shown). The rows are
+        ''' ordered by the groups' values first. A date column groups by its DateGroup, by month where
+        ''' it has none (the code's captions for such groups read "{0}月 小计").
+        ''' </summary>
         Public Sub Subtotal(Optional above As Boolean = False)
-            SubtotalLines.Clear()
-            For Each g As SubtotalGroup In SubtotalGroups
-                Dim all As Boolean = String.IsNullOrEmpty(g.GroupOn) OrElse g.GroupOn = "*"
-                For Each grp In Rows.GroupBy(Function(r) If(all, "", GroupKey(r(g.GroupOn), g.DateGroup)))
-                    Dim sums As IEnumerable(Of String) = g.TotalOn.Split(","c).Select(Function(c) c & "=" & grp.Sum(Function(r) If(r(c) Is Nothing OrElse IsDBNull(r(c)), 0.0, CDbl(r(c)))))
-                    SubtotalLines.Add(String.Format(If(g.Caption, "{0}"), grp.Key) & "|" & String.Join("|", sums))
-                Next
+            ClearSubtotal()
+            If SubtotalGroups.Count = 0 OrElse dataTableValue Is Nothing Then Exit Sub
+            Dim groups As List(Of SubtotalGroup) = SubtotalGroups.AsEnumerable().Reverse().ToList()
+            Dim rows As IEnumerable(Of SD.DataRow) = Enumerable.Range(0, Binding.Count).Select(Function(i) RowAt(i)).ToList()
+            Dim ordered As IOrderedEnumerable(Of SD.DataRow) = rows.OrderBy(Function(r) 0)
+            For Each g As SubtotalGroup In groups
+                Dim gg As SubtotalGroup = g
+                ordered = ordered.ThenBy(Function(r) GroupKey(gg, r).Item1, New KeyComparer)
             Next
+            Dim result As New SD.DataTable(dataTableValue.Name)
+            For Each c As SD.DataColumn In dataTableValue.Base.Columns
+                result.Columns.Add(c.ColumnName, GetType(Object))
+            Next
+            Dim firstCol As String = result.Columns.Cast(Of SD.DataColumn)().Select(Function(c) c.ColumnName).FirstOrDefault(Function(n) Grid.Columns(n) Is Nothing OrElse Grid.Columns(n).Visible)
+            dataView = Binding.DataSource
+            keptFilter = Binding.Filter
+            keptSort = Binding.Sort
+            AddGroups(result, groups, 0, ordered.ToList(), firstCol)
+            Binding.Filter = Nothing
+            Binding.Sort = Nothing
+            shown = result
+            Binding.Position = 0
+            Binding.DataSource = New SD.DataView(result)
         End Sub
 
-        Private Shared Function GroupKey(v As Object, dg As DateGroupEnum) As String
-            If v Is Nothing OrElse IsDBNull(v) Then Return ""
-            If dg = DateGroupEnum.None OrElse Not TypeOf v Is Date Then Return CStr(v)
+        Private Sub AddGroups(result As SD.DataTable, groups As List(Of SubtotalGroup), level As Integer, rows As List(Of SD.DataRow), firstCol As String)
+            If level = groups.Count Then
+                For Each r As SD.DataRow In rows
+                    Dim copy As SD.DataRow = result.Rows.Add(r.ItemArray)
+                    shownRows(copy) = r
+                Next
+                Exit Sub
+            End If
+            Dim g As SubtotalGroup = groups(level)
+            Dim i As Integer = 0
+            While i < rows.Count
+                Dim key As Tuple(Of Object, Object) = GroupKey(g, rows(i))
+                Dim run As New List(Of SD.DataRow)
+                While i < rows.Count AndAlso Object.Equals(GroupKey(g, rows(i)).Item1, key.Item1)
+                    run.Add(rows(i))
+                    i += 1
+                End While
+                Dim total As SD.DataRow = result.NewRow()
+                For Each name As String In If(g.TotalOn, "").Split(","c).Select(Function(n) n.Trim()).Distinct()
+                    If name = "" OrElse Not result.Columns.Contains(name) Then Continue For
+                    total(name) = run.Where(Function(r) Not IsDBNull(r(name))).Sum(Function(r) CDbl(r(name)))
+                Next
+                Dim captionCol As String = If(g.GroupOn <> "" AndAlso g.GroupOn <> "*" AndAlso result.Columns.Contains(g.GroupOn), g.GroupOn, firstCol)
+                total(captionCol) = String.Format(If(g.Caption, "{0}"), key.Item2)
+                If GroupAboveData Then result.Rows.Add(total)
+                AddGroups(result, groups, level + 1, run, firstCol)
+                If Not GroupAboveData Then result.Rows.Add(total)
+            End While
+        End Sub
+
+        ''' <summary>A row's group: the value it is grouped by and the value its caption shows.</summary>
+        Private Shared Function GroupKey(g As SubtotalGroup, r As SD.DataRow) As Tuple(Of Object, Object)
+            If String.IsNullOrEmpty(g.GroupOn) OrElse g.GroupOn = "*" Then Return Tuple.Create(Of Object, Object)("", "")
+            Dim v As Object = r(g.GroupOn)
+            If Not TypeOf v Is Date Then Return Tuple.Create(v, v)
             Dim d As Date = CDate(v)
-            Select Case dg
-                Case DateGroupEnum.Year : Return CStr(d.Year)
-                Case DateGroupEnum.Quarter : Return d.Year & "-" & ((d.Month - 1) \ 3 + 1)
-                Case DateGroupEnum.Month : Return d.ToString("yyyy-MM")
-                Case Else : Return d.Year & "-" & Globalization.CultureInfo.InvariantCulture.Calendar.GetWeekOfYear(d, Globalization.CalendarWeekRule.FirstDay, DayOfWeek.Sunday)
+            Select Case g.DateGroup
+                Case DateGroupEnum.Year : Return Tuple.Create(Of Object, Object)(d.Year, d.Year)
+                Case DateGroupEnum.Quarter : Return Tuple.Create(Of Object, Object)(d.Year * 10 + (d.Month - 1) \ 3 + 1, (d.Month - 1) \ 3 + 1)
+                Case DateGroupEnum.Week
+                    Dim w As Integer = Globalization.CultureInfo.InvariantCulture.Calendar.GetWeekOfYear(d, Globalization.CalendarWeekRule.FirstDay, DayOfWeek.Monday)
+                    Return Tuple.Create(Of Object, Object)(d.Year * 100 + w, w)
+                Case Else : Return Tuple.Create(Of Object, Object)(d.Year * 100 + d.Month, d.Month)
             End Select
         End Function
+
+        ''' <summary>Orders group values: empty ones first, like values by their own order, others by text.</summary>
+        Private Class KeyComparer
+            Implements IComparer(Of Object)
+            Public Function Compare(x As Object, y As Object) As Integer Implements IComparer(Of Object).Compare
+                Dim nx As Boolean = x Is Nothing OrElse IsDBNull(x), ny As Boolean = y Is Nothing OrElse IsDBNull(y)
+                If nx OrElse ny Then Return If(nx, 0, 1) - If(ny, 0, 1)
+                If x.GetType() Is y.GetType() Then Return Comparer.Default.Compare(x, y)
+                Return String.CompareOrdinal(x.ToString(), y.ToString())
+            End Function
+        End Class
 
         Public Sub StartEditing()
             Grid.BeginEdit(True)
@@ -352,7 +452,7 @@ Namespace Foxtable
 
         Default Public ReadOnly Property Item(index As Integer) As Row
             Get
-                Return New Row(table, DirectCast(table.Binding(index), SD.DataRowView).Row)
+                Return New Row(table, table.RowAt(index))
             End Get
         End Property
 
@@ -376,6 +476,10 @@ Namespace Foxtable
         Default Public ReadOnly Property Item(name As Object) As Col
             Get
                 Dim c As DataGridViewColumn = If(TypeOf name Is String, table.Grid.Columns(CStr(name)), table.Grid.Columns(CInt(name)))
+                If c Is Nothing AndAlso TypeOf name Is String AndAlso table.DataTable IsNot Nothing AndAlso table.DataTable.Base.Columns.Contains(CStr(name)) Then
+                    ' A column added to the DataTable since the grid was bound: the grid takes it up.
+                    c = table.Grid.Columns(table.Grid.Columns.Add(New DataGridViewTextBoxColumn With {.Name = CStr(name), .DataPropertyName = CStr(name), .HeaderText = CStr(name)}))
+                End If
                 If c Is Nothing Then Throw New ArgumentException("No column named " & CStr(name))
                 Return New Col(table, c)
             End Get
@@ -428,7 +532,7 @@ Namespace Foxtable
 
         Public ReadOnly Property IsGroup As Boolean
             Get
-                Return False
+                Return Table.IsGroupRow(Base)
             End Get
         End Property
 
@@ -519,7 +623,8 @@ Namespace Foxtable
         Public Property ComboList As String
             Get
                 Dim s As String = Nothing
-                comboLists.TryGetValue(Column, s)
+                ' Unset, it is the list the project gives the main table's column (<Table><Col ComboList>).
+                If Not comboLists.TryGetValue(Column, s) Then s = Host.Definition.Elements("Table").Where(Function(t) t.@Name = Table.Name).Elements("Col").FirstOrDefault(Function(c) c.@Name = Name)?.@ComboList
                 Return s
             End Get
             Set(value As String)
@@ -529,7 +634,8 @@ Namespace Foxtable
 
         Public ReadOnly Property IsNumeric As Boolean
             Get
-                Dim t As Type = Column.ValueType
+                Dim data As SD.DataColumnCollection = Table.DataTable?.Base.Columns
+                Dim t As Type = If(data IsNot Nothing AndAlso data.Contains(Name), data(Name).DataType, Column.ValueType)
                 Return t Is GetType(Integer) OrElse t Is GetType(Double) OrElse t Is GetType(Decimal) OrElse t Is GetType(Single) OrElse t Is GetType(Long) OrElse t Is GetType(Short)
             End Get
         End Property

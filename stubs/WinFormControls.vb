@@ -138,7 +138,8 @@ Namespace Foxtable.WinForm
         End Sub
 
         Private Sub ShowFormatted(raw As Object)
-            Dim e As Object = Fire(Def.@Formatting, Owner, Me, "Value", raw, "Text", CStr(If(raw, "")))
+            ' Formatting runs whenever the value is shown, also while the form is made (no form passed, so it is not held back).
+            Dim e As Object = Fire(Def.@Formatting, Nothing, Me, "Form", Owner, "Value", raw, "Text", CStr(If(raw, "")))
             Text = CStr(If(GetArg(e, "Text"), If(raw, "")))
         End Sub
 
@@ -460,6 +461,25 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
+    ''' <summary>One of the choices of its container: checking it clears the others.</summary>
+    Public Class RadioButton
+        Inherits ControlBase
+        Friend Overrides Function MakeBase() As SWF.Control
+            Dim c As New SWF.RadioButton With {.AutoSize = True}
+            AddHandler c.CheckedChanged, Sub() Raise("CheckedChanged")
+            Return c
+        End Function
+
+        Public Property Checked As Boolean
+            Get
+                Return DirectCast(Base, SWF.RadioButton).Checked
+            End Get
+            Set(value As Boolean)
+                DirectCast(Base, SWF.RadioButton).Checked = value
+            End Set
+        End Property
+    End Class
+
     ''' <summary>The rows a list's items come from: DataTable, DisplayField, Filter and Sort of the definition.</summary>
     Friend Class RowSource
         Private ReadOnly table As String, field As String, filter As String, sort As String
@@ -544,6 +564,8 @@ Namespace Foxtable.WinForm
                 Return DirectCast(Base, SWF.ListControl).SelectedIndex
             End Get
             Set(value As Integer)
+                ' A list over a table's rows shows them as they are now (rows added since it was made).
+                If source IsNot Nothing AndAlso Items.Count <> source.Rows().Count Then Items.Clear() : Fill()
                 DirectCast(Base, SWF.ListControl).SelectedIndex = value
             End Set
         End Property
@@ -1005,6 +1027,13 @@ Namespace Foxtable.WinForm
         Public ReadOnly Property Table As Foxtable.Table
 
         Friend Overrides Function MakeBase() As SWF.Control
+            If Def.@MainTable IsNot Nothing Then
+                ' A main table shown in the form: a second grid over its rows, filter and current row, whose cell clicks are the table's.
+                _Table = OO_00oOO.Tables(Def.@MainTable)
+                Dim g As New SWF.DataGridView With {.DataSource = _Table.Binding, .AllowUserToAddRows = False, .Width = 700, .Height = 260}
+                AddHandler g.CellClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then _Table.RaiseCell("Click", e.RowIndex, e.ColumnIndex)
+                Return g
+            End If
             Dim dt As Foxtable.DataTable = If(Def.@DataTable Is Nothing, Nothing, OO_00oOO.DataTables(Def.@DataTable))
             If Def.@Columns IsNot Nothing OrElse Def.@Query IsNot Nothing Then dt = LocalTable()
             _Table = New Foxtable.Table(Owner.Name & "_" & Def.@Name, dt)

@@ -98,7 +98,7 @@ Public Class DailyTests
                 Given.Pick(rooms(0))
                 OO_00oOO.Forms("房间管理").Open()
                 Control("房间管理", "统计").Value = "合计所有"
-                Assert.Equal({"0000001"}, OO_00oOO.Tables("房间管理_freeTable").Rows.Select(Function(r) CStr(r("Serial"))).ToArray())
+                Assert.Equal({"0000001"}, OO_00oOO.Tables("房间管理_freeTable").Rows.Where(Function(r) Not r.IsGroup).Select(Function(r) CStr(r("Serial"))).ToArray())
                 Dim due As Table = OO_00oOO.Tables("房间管理_Table_应收")
                 Assert.Equal({"租金", "物业费"}, due.Rows.Select(Function(r) CStr(r("freeName"))).ToArray())
                 Given.ClickCell(due, 0, "操作")
@@ -218,17 +218,17 @@ Public Class DailyTests
                 Assert.Equal(1.0, count("待进账房间数量 :"))
                 Assert.Equal(0.0, count("已标记房间数量 :"))
 
+                ' Each type's items and its subtotal row (+), then the grand total row.
                 Dim income As Table = OO_00oOO.Tables("待办提醒_Tab_收支统计")
-                Dim expected As String() = {"押金/订金费用 小计|金额=500", "房屋租金等费用 小计|金额=1000", "总计|金额=1500"}
-                Assert.Equal(expected, income.SubtotalLines)
-                Assert.Equal({"押金/订金费用:押金:收费:500", "房屋租金等费用:租金:收费:1000"}, income.Rows.Select(Function(r) r("类型") & ":" & r("项目") & ":" & r("操作") & ":" & r("金额")).ToArray())
+                Dim shown As Func(Of String()) = Function() income.Rows.Select(Function(r) If(r.IsGroup, "+", "") & String.Join(":", {"类型", "项目", "操作", "金额"}.Select(Function(c) CStr(If(r(c), ""))))).ToArray()
+                Dim expected As String() = {"房屋租金等费用:租金:收费:1000", "+房屋租金等费用 小计:::1000", "押金/订金费用:押金:收费:500", "+押金/订金费用 小计:::500", "+:总计::1500"}
+                Assert.Equal(expected, shown())
                 For Each period As String In {"今天", "最近7天", "最近30天"}
                     Control("待办提醒", period).PerformClick()
-                    Assert.Equal(expected, income.SubtotalLines)
+                    Assert.Equal(expected, shown())
                 Next
                 Control("待办提醒", "昨天").PerformClick()
-                Assert.Empty(income.Rows)
-                Assert.Empty(income.SubtotalLines)
+                Assert.Empty(shown())
                 CloseProject()
             End Sub)
     End Sub
