@@ -52,6 +52,11 @@ Public Class DailyTests
         strip.Close()
     End Sub
 
+    ''' <summary>The serials of the charges 房间管理 lists (its group rows left out).</summary>
+    Private Shared Function Charges() As String()
+        Return OO_00oOO.Tables("房间管理_freeTable").Rows.Where(Function(r) Not r.IsGroup).Select(Function(r) CStr(r("Serial"))).ToArray()
+    End Function
+
     <Fact>
     Public Sub RoomListShowsTheChosenBuildingAndFloorWithStatusesAndSearches()
         Run(Sub()
@@ -98,7 +103,7 @@ Public Class DailyTests
                 Given.Pick(rooms(0))
                 OO_00oOO.Forms("房间管理").Open()
                 Control("房间管理", "统计").Value = "合计所有"
-                Assert.Equal({"0000001"}, OO_00oOO.Tables("房间管理_freeTable").Rows.Where(Function(r) Not r.IsGroup).Select(Function(r) CStr(r("Serial"))).ToArray())
+                Assert.Equal({"0000001"}, Charges())
                 Dim due As Table = OO_00oOO.Tables("房间管理_Table_应收")
                 Assert.Equal({"租金", "物业费"}, due.Rows.Select(Function(r) CStr(r("freeName"))).ToArray())
                 Given.ClickCell(due, 0, "操作")
@@ -229,6 +234,63 @@ Public Class DailyTests
                 Next
                 Control("待办提醒", "昨天").PerformClick()
                 Assert.Empty(shown())
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ARoomTypePickedIsSearchedFor()
+        Run(Sub()
+                OpenProject()
+                Dim a As Integer = Given.Building("A栋", 1)
+                Dim floor As Integer = CInt(OO_00oOO.DataTables("fangwuTable").Find("fuID = " & a)("ID"))
+                Given.Rooms(a, floor, 20, "单间", "101")
+                Given.Rooms(a, floor, 30, "套间", "102", "103")
+                OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+                Dim type As WinForm.ComboBox = Control("日常管理", "类型")
+                type.OpenDropDown()
+                Assert.Equal("单间|套间", type.ComboList)
+                type.Value = "套间"
+                Assert.Equal("套间", Control("日常管理", "TextBox1").Text)
+                Assert.Equal({"102:wz", "103:wz"}, Listed())
+                Assert.Equal("套间找到 【2】 间房屋", Control("日常管理", "选择说明").Text)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RoomManagementRefusesAFreeRoomsDepositAndChargesOutOfOrderAndListsVoidedCharges()
+        Run(Sub()
+                OpenProject()
+                Dim rooms As Integer() = RentedAndFreeRoom()
+                Given.Pick(rooms(1))
+                OO_00oOO.Forms("房间管理").Open()
+                For Each button As String In {"押金管理", "费用查询"}
+                    Control("房间管理", button).PerformClick()
+                    Assert.Equal("该房间还没出租,不可操作", Messages.Last())
+                    Assert.False(OO_00oOO.Forms(button).Opened)
+                Next
+                OO_00oOO.Forms("房间管理").Close()
+
+                Given.Pick(rooms(0))
+                OO_00oOO.Forms("房间管理").Open()
+                Dim due As Table = OO_00oOO.Tables("房间管理_Table_应收")
+                Dim doubleClick As Reflection.MethodInfo = GetType(Windows.Forms.DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                doubleClick.Invoke(due.Grid, {New Windows.Forms.DataGridViewCellEventArgs(0, 1)})
+                Assert.Equal("请按顺序收取费用", Messages.Last())
+                Assert.False(OO_00oOO.Forms("记账-收费").Opened)
+
+                Control("房间管理", "统计").Value = "合计所有"
+                OO_00oOO.Tables("Waterfee").Position = OO_00oOO.Tables("Waterfee").FindRow("Serial = '0000001'")
+                Control("房间管理", "收费详情").PerformClick()
+                Answer(DialogResult.Yes)
+                Control("收费详情", "作废").PerformClick()
+                OO_00oOO.Forms("收费详情").Close()
+                Control("房间管理", "统计").Value = "按类型汇总"
+                Assert.Empty(Charges())
+                Control("房间管理", "统计").Value = "回收站"
+                Assert.Equal({"0000001"}, Charges())
+                Assert.True(Control("房间管理", "删除作废").Visible)
                 CloseProject()
             End Sub)
     End Sub
