@@ -74,7 +74,7 @@ Public Class DailyTests
 
                 Control("日常管理", "fwLouCeng").Value = "2层"
                 Control("日常管理", "Btn_状态检查").PerformClick()
-                Control("日常管理", "展示样式").PerformClick()
+                OO_00oOO.Forms("日常管理").Strips("样式切换").Items("平铺").PerformClick()
                 Assert.Equal({"201:wz"}, Listed())
 
                 Control("日常管理", "fwLouCeng").Value = "全部"
@@ -270,6 +270,8 @@ Public Class DailyTests
                     Assert.Equal("该房间还没出租,不可操作", Messages.Last())
                     Assert.False(OO_00oOO.Forms(button).Opened)
                 Next
+                Control("房间管理", "空置管理").PerformClick()
+                Assert.Equal("该房间已空置了0天", Control("房间管理", "空置管理").Text)
                 OO_00oOO.Forms("房间管理").Close()
 
                 Given.Pick(rooms(0))
@@ -280,6 +282,9 @@ Public Class DailyTests
                 Assert.Equal("请按顺序收取费用", Messages.Last())
                 Assert.False(OO_00oOO.Forms("记账-收费").Opened)
 
+                ' The charges are read-only here (004's PrepareEdit).
+                Given.EditCell(OO_00oOO.Tables("房间管理_freeTable"), 0, "paid", 1)
+                Assert.Equal(1000.0, CDbl(OO_00oOO.DataTables("Waterfee").Find("Serial = '0000001'")("paid")))
                 Control("房间管理", "统计").Value = "合计所有"
                 OO_00oOO.Tables("Waterfee").Position = OO_00oOO.Tables("Waterfee").FindRow("Serial = '0000001'")
                 Control("房间管理", "收费详情").PerformClick()
@@ -291,6 +296,32 @@ Public Class DailyTests
                 Control("房间管理", "统计").Value = "回收站"
                 Assert.Equal({"0000001"}, Charges())
                 Assert.True(Control("房间管理", "删除作废").Visible)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AViewStyleIsShownAndStoredForTheNextOpening()
+        Run(Sub()
+                OpenProject()
+                Dim a As Integer = Given.Building("A栋", 1)
+                Given.Rooms(a, CInt(OO_00oOO.DataTables("fangwuTable").Find("fuID = " & a)("ID")), 20, "单间", "101")
+                OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+                Dim lvw As WinForm.ListView = Control("日常管理", "fwLvw")
+                Dim styles As WinForm.Strip = OO_00oOO.Forms("日常管理").Strips("样式切换")
+                styles.Items("平铺").PerformClick()
+                Assert.Equal(Windows.Forms.View.Tile, lvw.View)
+                styles.Items("列表").PerformClick()
+                Assert.Equal(Windows.Forms.View.Details, lvw.View)
+                Assert.Equal("单间 | 20 ㎡", lvw.Rows(0)("房屋面积"))
+                styles.Items("表格").PerformClick()
+                Assert.Equal(1, Control("日常管理", "TabControl1").SelectedIndex)
+                OO_00oOO.Forms("日常管理").Close()
+                OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+                Assert.Equal("表格", Control("日常管理", "展示样式").Text)
+                Assert.Equal(1, Control("日常管理", "TabControl1").SelectedIndex)
+                styles = OO_00oOO.Forms("日常管理").Strips("样式切换")
+                styles.Items("平铺").PerformClick()
                 CloseProject()
             End Sub)
     End Sub
