@@ -325,4 +325,26 @@ Public Class DailyTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub NavigationPagesSetTheActionButtonResetTheSearchAndOpenTheirForms()
+        Run(Sub()
+                OpenProject()
+                Dim a As Integer = Given.Building("A栋", 1)
+                Given.Rooms(a, CInt(OO_00oOO.DataTables("fangwuTable").Find("fuID = " & a)("ID")), 20, "单间", "101")
+                OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+                Control("日常管理", "TextBox1").Text = "101"
+                Dim tree As WinForm.TreeView = Control("日常管理", "TreeView1")
+                tree.SelectedNode = tree.Nodes(1)
+                Assert.True(Control("日常管理", "操作按钮").Visible)
+                Assert.Equal("订房管理", Control("日常管理", "操作按钮").Text)
+                Assert.Equal("订房管理", Control("日常管理", "选择说明").Text)
+                Assert.Equal("输入房号,租客姓名或电话查找", Control("日常管理", "TextBox1").Text)
+                tree.SelectedNode = tree.Nodes(0)
+                Assert.False(Control("日常管理", "操作按钮").Visible)
+                tree.SelectedNode = tree.Nodes(3)
+                Assert.True(OO_00oOO.Forms("家具统计").Opened)
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
