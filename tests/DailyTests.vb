@@ -57,6 +57,13 @@ Public Class DailyTests
         Return OO_00oOO.Tables("房间管理_freeTable").Rows.Where(Function(r) Not r.IsGroup).Select(Function(r) CStr(r("Serial"))).ToArray()
     End Function
 
+    ''' <summary>Room 101 of A栋's 1层 (20 ㎡, 单间), listed in 日常管理 opened from Top.</summary>
+    Private Shared Sub DailyOnRoom101()
+        Dim a As Integer = Given.Building("A栋", 1)
+        Given.Rooms(a, CInt(OO_00oOO.DataTables("fangwuTable").Find("fuID = " & a)("ID")), 20, "单间", "101")
+        OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+    End Sub
+
     <Fact>
     Public Sub RoomListShowsTheChosenBuildingAndFloorWithStatusesAndSearches()
         Run(Sub()
@@ -304,9 +311,7 @@ Public Class DailyTests
     Public Sub AViewStyleIsShownAndStoredForTheNextOpening()
         Run(Sub()
                 OpenProject()
-                Dim a As Integer = Given.Building("A栋", 1)
-                Given.Rooms(a, CInt(OO_00oOO.DataTables("fangwuTable").Find("fuID = " & a)("ID")), 20, "单间", "101")
-                OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+                DailyOnRoom101()
                 Dim lvw As WinForm.ListView = Control("日常管理", "fwLvw")
                 Dim styles As WinForm.Strip = OO_00oOO.Forms("日常管理").Strips("样式切换")
                 styles.Items("平铺").PerformClick()
@@ -330,9 +335,7 @@ Public Class DailyTests
     Public Sub NavigationPagesSetTheActionButtonResetTheSearchAndOpenTheirForms()
         Run(Sub()
                 OpenProject()
-                Dim a As Integer = Given.Building("A栋", 1)
-                Given.Rooms(a, CInt(OO_00oOO.DataTables("fangwuTable").Find("fuID = " & a)("ID")), 20, "单间", "101")
-                OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+                DailyOnRoom101()
                 Control("日常管理", "TextBox1").Text = "101"
                 Dim tree As WinForm.TreeView = Control("日常管理", "TreeView1")
                 tree.SelectedNode = tree.Nodes(1)
