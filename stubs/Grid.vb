@@ -59,7 +59,7 @@ Namespace Foxtable
             Grid.DataSource = Binding
             If dt IsNot Nothing Then DataSource = dt
             If part Is Nothing AndAlso dt IsNot Nothing Then part = Host.TablePart(dt.Name)
-            AddHandler Binding.CurrentChanged, Sub() Raise("CurrentChanged", New TableEventArgs With {.Table = Me})
+            AddHandler Binding.CurrentChanged, Sub() If redrawStopped Then currentWaits = True Else Raise("CurrentChanged", New TableEventArgs With {.Table = Me})
             AddHandler Grid.CellClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("Click", e.RowIndex, e.ColumnIndex)
             AddHandler Grid.CellDoubleClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("DoubleClick", e.RowIndex, e.ColumnIndex)
             AddHandler Grid.CellBeginEdit, Sub(s, e) e.Cancel = RaiseCell("PrepareEdit", e.RowIndex, e.ColumnIndex).Cancel OrElse Rows(e.RowIndex).Locked
@@ -234,10 +234,16 @@ Namespace Foxtable
             Grid.AutoResizeColumns()
         End Sub
 
+        ''' <summary>While the grid is not redrawn its current row shows no change: CurrentChanged waits for ResumeRedraw.</summary>
         Public Sub StopRedraw()
+            redrawStopped = True
         End Sub
         Public Sub ResumeRedraw()
+            redrawStopped = False
+            If currentWaits Then Raise("CurrentChanged", New TableEventArgs With {.Table = Me})
+            currentWaits = False
         End Sub
+        Private redrawStopped, currentWaits As Boolean
         Public Sub ClearSubtotal()
         End Sub
         Public Sub Subtotal(Optional above As Boolean = False)

@@ -529,7 +529,8 @@ Namespace Foxtable.WinForm
             End Get
             Set(value As String)
                 Items.Clear()
-                If Not String.IsNullOrEmpty(value) Then AddItems(value.Split("|"c))
+                ' An empty entry ("|a|b" as the code builds lists) makes no item.
+                If Not String.IsNullOrEmpty(value) Then AddItems(value.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries))
             End Set
         End Property
 
@@ -1046,7 +1047,11 @@ Namespace Foxtable.WinForm
                 t.Rows.Add(t.NewRow())
             Next
             t.AcceptChanges()
-            Return New Foxtable.DataTable(t, Nothing) With {.ServingPart = Def.@Part, .ServedForm = Owner}
+            ' DataTables knows it by its name too (the one of an earlier opening gives way).
+            Dim made As New Foxtable.DataTable(t, Nothing) With {.ServingPart = Def.@Part, .ServedForm = Owner}
+            OO_00oOO.DataTables.list.RemoveAll(OO_00oOO.DataTables.Named(t.TableName))
+            OO_00oOO.DataTables.Add(made)
+            Return made
         End Function
     End Class
 

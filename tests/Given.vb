@@ -59,10 +59,10 @@ Public Module Given
 
     ''' <summary>
     ''' Checks a tenant into a free room through 入住登记 (opened from 房间管理's room menu), as a user does;
-    ''' returns the contract's ID. The room is selected in fangwuTable and a blank contract and tenant are
+    ''' returns the contract's ID (checked in today unless checkIn is given). The room is selected in fangwuTable and a blank contract and tenant are
     ''' added to RentManagement and customerInfo, as the room view leaves them for a free room.
     ''' </summary>
-    Public Function Tenant(room As Integer, name As String, Optional tell As String = "13800000000", Optional months As Integer = 12) As Integer
+    Public Function Tenant(room As Integer, name As String, Optional tell As String = "13800000000", Optional months As Integer = 12, Optional checkIn As Date = Nothing) As Integer
         Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
         rooms.Position = rooms.FindRow("ID = " & room)
         OO_00oOO.Tables("RentManagement").AddNew()
@@ -71,9 +71,10 @@ Public Module Given
         Dim f As WinForm.Form = OO_00oOO.Forms("入住登记")
         f.Controls("customerName").Value = name
         f.Controls("Tell").Value = tell
-        f.Controls("CheckInDate").Value = Date.Today
+        If checkIn = Nothing Then checkIn = Date.Today
+        f.Controls("CheckInDate").Value = checkIn
         f.Controls("Term").Value = months
-        f.Controls("outDay").Value = Date.Today.AddMonths(months)
+        f.Controls("outDay").Value = checkIn.AddMonths(months)
         f.Controls("Btn_Save").PerformClick()
         Return CInt(OO_00oOO.Tables("RentManagement").Current("ID"))
     End Function

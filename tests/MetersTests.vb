@@ -1,0 +1,130 @@
+''' <summary>Meter readings and shared costs: 水电管理, 批量抄表, the single reading, 临时抄表, 公摊.</summary>
+Public Class MetersTests
+
+    Private Shared Function Form(name As String) As WinForm.Form
+        Return OO_00oOO.Forms(name)
+    End Function
+
+    Private Shared ReadOnly Property Readings As DataTable
+        Get
+            Return OO_00oOO.DataTables("yibiao")
+        End Get
+    End Property
+
+    Private Shared ReadOnly Property Batch As Table
+        Get
+            Return OO_00oOO.Tables("批量抄表_chaobiaoTable")
+        End Get
+    End Property
+
+    ''' <summary>
+    ''' Opens the project; building A座 with rooms 101 and 102 on its floor, the meter fee 水费 at 2 元
+    ''' (新增费用 on 基础设置's fee page, named and switched on in its grid), tenants checked into both
+    ''' rooms two months ago. Returns the rooms' IDs.
+    ''' </summary>
+    Private Shared Function RentedRoomsWithAWaterMeter() As Integer()
+        OpenProject()
+        Dim b As Integer = Given.Building("A座", 0)
+        Dim rooms() As Integer = Given.Rooms(b, Given.Floor(b, "1层"), 20, "单间", "101", "102")
+        Dim f As WinForm.Form = Form("基础设置")
+        f.Controls("TabControl1").SelectedIndex = f.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
+        Answer(DialogResult.Yes)
+        f.Controls("新增费用").PerformClick()
+        Dim fee As Table = OO_00oOO.Tables("基础设置_FreeTable")
+        fee.Current("freeName") = "水费"
+        fee.Current("Price") = 2
+        fee.Current("OKfree") = True
+        f.Close()
+        Given.Tenant(rooms(0), "张三", checkIn:=Date.Today.AddMonths(-2))
+        Given.Tenant(rooms(1), "李四", checkIn:=Date.Today.AddMonths(-2))
+        Return rooms
+    End Function
+
+    ''' <summary>Opens 批量抄表 from 水电管理 (opened from Top) and lists A座's rooms not read this month.</summary>
+    Private Shared Sub OpenBatch()
+        If Not Form("水电管理").Opened Then Form("Top").Controls("Btn_水电管理").PerformClick()
+        Form("水电管理").Controls("批量抄表").PerformClick()
+        Form("批量抄表").Controls("cbloufang").Value = "A座"
+        Form("批量抄表").Controls("btn_sx").PerformClick()
+    End Sub
+
+    ''' <summary>Enters the readings of the listed rooms in 批量抄表, dated on the first row, and saves them.</summary>
+    Private Shared Sub ReadMeters(day As Date, ParamArray values() As Double)
+        OpenBatch()
+        EditCell(Batch, 0, "riqi", day)
+        For i As Integer = 0 To values.Length - 1
+            EditCell(Batch, i, "dushu", values(i))
+        Next
+        Answer(DialogResult.Yes)
+        Form("批量抄表").Controls("btn_save").PerformClick()
+    End Sub
+
+    <Fact>
+    Public Sub MeterManagementShowsEachRoomsReadingsOrUsagePerMonth()
+        Run(Sub()
+                RentedRoomsWithAWaterMeter()
+                ReadMeters(Date.Today.AddMonths(-1), 100, 120)
+                ReadMeters(Date.Today, 130, 165)
+                Form("水电管理").Close()
+                Form("Top").Controls("Btn_水电管理").PerformClick()
+                Dim f As WinForm.Form = Form("水电管理")
+                Assert.Equal("A座", f.Controls("Comb_选楼房").Value)
+                Assert.Equal("全部|1层", f.Controls("Comb_选楼层").ComboList)
+                Assert.Equal("水费 (2 元/立方 )", f.Controls("comb_xyb").Value)
+                f.Controls("comb_xnf").Value = CStr(Date.Today.Year)
+                f.Controls("btn_cx").PerformClick()
+                Dim month As String = CStr(Date.Today.Month)
+                Dim stats As DataTable = OO_00oOO.Tables("水电管理_抄表统计").DataTable
+                Assert.Equal({"101", "102"}, stats.Select("", "fwName").Select(Function(r) CStr(r("fwName"))))
+                Assert.Equal({130.0, 165.0}, stats.Select("", "fwName").Select(Function(r) CDbl(r(month))))
+                f.Controls("comb_xlx").Value = "用量"
+                f.Controls("btn_cx").PerformClick()
+                Assert.Equal({30.0, 45.0}, stats.Select("", "fwName").Select(Function(r) CDbl(r(month))))
+                f.Controls("comb_xlx").Value = "金额"
+                f.Controls("btn_cx").PerformClick()
+                Assert.Equal({60.0, 90.0}, stats.Select("", "fwName").Select(Function(r) CDbl(r(month))))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub BatchReadingAppendsReadingsWithTheirUsageAndRefusesADateBeforeCheckIn()
+        Run(Sub()
+                Dim rooms() As Integer = RentedRoomsWithAWaterMeter()
+                OpenBatch()
+                Assert.Equal(2, Batch.Rows.Count)
+                Assert.Equal({"101", "102"}, Batch.DataTable.Select("", "roomName").Select(Function(r) CStr(r("roomName"))))
+
+                ' A date before the tenant's check-in is refused and the row keeps its date.
+                EditCell(Batch, 0, "riqi", Date.Today.AddMonths(-3))
+                Assert.Equal("该客户的入住日期是 : " & Date.Today.AddMonths(-2) & vbCrLf & "抄表日期不可以小于入住日期!", Messages.Last())
+                Assert.Equal(Date.Today, CDate(Batch.Rows(0)("riqi")))
+
+                ' The base readings, last month; the first row's date goes to every row.
+                Dim lastMonth As Date = Date.Today.AddMonths(-1)
+                EditCell(Batch, 0, "riqi", lastMonth)
+                Assert.All(Batch.DataTable.Select(""), Sub(r) Assert.Equal(lastMonth, CDate(r("riqi"))))
+                EditCell(Batch, 0, "dushu", 100)
+                EditCell(Batch, 1, "dushu", 120)
+                Answer(DialogResult.Yes)
+                Form("批量抄表").Controls("btn_save").PerformClick()
+                Assert.Equal("抄表成功!", Messages.Last())
+                Assert.Equal(2, Readings.Select("").Count)
+
+                ' This month: the list shows the last readings; usage is reading minus the last one.
+                Assert.Equal({100.0, 120.0}, Batch.DataTable.Select("", "roomName").Select(Function(r) CDbl(r("preDushu"))))
+                EditCell(Batch, 0, "dushu", 130)
+                EditCell(Batch, 1, "dushu", 165)
+                Assert.Equal({30.0, 45.0}, Batch.DataTable.Select("", "roomName").Select(Function(r) CDbl(r("yongliang"))))
+                Answer(DialogResult.Yes)
+                Form("批量抄表").Controls("btn_save").PerformClick()
+                Dim saved As List(Of DataRow) = Readings.Select("addDate = #" & Date.Today.ToString("MM/dd/yyyy") & "#", "roomID")
+                Assert.Equal({130.0, 165.0}, saved.Select(Function(r) CDbl(r("dushu"))))
+                Assert.Equal({rooms(0), rooms(1)}, saved.Select(Function(r) CInt(r("roomID"))))
+                Assert.All(saved, Sub(r) Assert.Equal({"水费", "2"}, {CStr(r("freeName")), CStr(r("Price"))}))
+                ' Both rooms are read this month: nothing is left to read.
+                Assert.Equal(0, Batch.Rows.Count)
+                CloseProject()
+            End Sub)
+    End Sub
+End Class
