@@ -127,4 +127,72 @@ Public Class MetersTests
                 CloseProject()
             End Sub)
     End Sub
+
+    ''' <summary>Opens 抄表 on the batch row of the room in the mode that 批量抄表's btn_sx names (no code sets that text: README).</summary>
+    Private Shared Function OneReading(room As String, mode As String) As WinForm.Form
+        Batch.Position = Batch.FindRow("roomName = '" & room & "'")
+        Form("批量抄表").Controls("btn_sx").Text = mode
+        Form("批量抄表").Controls("btn_抄表").PerformClick()
+        Assert.Equal(mode, Form("抄表").Text)
+        Assert.Equal(room, Form("抄表").Controls("房间名称").Value)
+        Return Form("抄表")
+    End Function
+
+    <Fact>
+    Public Sub OneReadingIsEnteredCorrectedDeletedOrStartsANewMeterAndItsKindIsAdjusted()
+        Run(Sub()
+                Dim rooms() As Integer = RentedRoomsWithAWaterMeter()
+                ReadMeters(Date.Today.AddMonths(-1), 100, 120)
+                Dim of101 As Func(Of List(Of DataRow)) = Function() Readings.Select("roomID = " & rooms(0), "addDate, ID")
+
+                ' Entry: a new reading of the room, dated as its batch row.
+                Dim one As WinForm.Form = OneReading("101", "单个录入")
+                one.Controls("dushu").Value = 130
+                one.Controls("btn_save").PerformClick()
+                Assert.Equal("操作成功!", Messages.Last())
+                Assert.False(one.Opened)
+                Assert.Equal({100.0, 130.0}, of101().Select(Function(r) CDbl(r("dushu"))))
+                Assert.Equal(Date.Today, CDate(of101().Last()("addDate")))
+
+                ' Correction of this month's reading, then its deletion (asked first).
+                Form("批量抄表").Controls("抄表状态").Value = "本月已抄表"
+                Form("批量抄表").Controls("btn_sx").PerformClick()
+                one = OneReading("101", "更正")
+                Assert.Equal("130", one.Controls("dushu").Value)
+                one.Controls("dushu").Value = 135
+                one.Controls("btn_save").PerformClick()
+                Assert.Equal({"135", "更正"}, {CStr(of101().Last()("dushu")), CStr(of101().Last()("gl"))})
+                Answer(DialogResult.No)
+                OneReading("101", "删除").Controls("btn_save").PerformClick()
+                Assert.Equal("您确定要删除该条记录吗?删除后将不可恢复!", Messages.Last())
+                Assert.Equal(2, of101().Count)
+                Answer(DialogResult.Yes)
+                Form("抄表").Controls("btn_save").PerformClick()
+                Assert.Equal({100.0}, of101().Select(Function(r) CDbl(r("dushu"))))
+
+                ' A new meter: its first reading must be dated after the old one's.
+                Form("批量抄表").Controls("抄表状态").Value = "本月未抄表"
+                Form("批量抄表").Controls("btn_sx").PerformClick()
+                EditCell(Batch, 0, "riqi", Date.Today.AddDays(-1))
+                one = OneReading("101", "换表")
+                one.Controls("dushu").Value = 5
+                one.Controls("btn_save").PerformClick()
+                Assert.Equal("换表时:新表的录入日期必须大于旧表的日期", Messages.Last())
+                Assert.True(one.Opened)
+                one.Controls("DateTimePicker1").Value = Date.Today
+                one.Controls("btn_save").PerformClick()
+                Assert.Equal({"5", "换表", CStr(Date.Today)}, {CStr(of101().Last()("dushu")), CStr(of101().Last()("gl")), CStr(of101().Last()("addDate"))})
+
+                ' 抄表调整: the kind of the reading picked in its list.
+                Forms("抄表调整").Open()
+                Dim list As Table = OO_00oOO.Tables("抄表调整_Table1")
+                list.Position = list.FindRow("roomID = " & rooms(1))
+                Form("抄表调整").Controls("操作类型").Value = "临时补录"
+                Form("抄表调整").Controls("确定").PerformClick()
+                Assert.Equal("保存成功!", Messages.Last())
+                Assert.Equal("补录", CStr(Readings.Find("roomID = " & rooms(1))("gl")))
+                Assert.False(Readings.HasChanges)
+                CloseProject()
+            End Sub)
+    End Sub
 End Class

@@ -75,8 +75,9 @@ Partial Public Module UserCode
         '获取一表列row
         Dim table_yibiao As Foxtable.Table = Foxtable.Tables("yibiao")
         Dim rowChat As Foxtable.Row = Foxtable.Tables("批量抄表_chaobiaoTable").Current
-        ' The matching meter row is the one whose ID equals cbID of the current batch row.
-        Dim findRow As Foxtable.DataRow = table_yibiao.DataTable.Find("ID = " & rowChat("cbID"))
+        ' The matching meter row is the one whose ID equals cbID of the current batch row (none
+        ' where the row has no cbID, as rows not read this month).
+        Dim findRow As Foxtable.DataRow = table_yibiao.DataTable.Find("ID = " & Val(rowChat("cbID")))
 
         e.Form.Controls("房间名称").BindingField = "批量抄表_chaobiaoTable.roomName"
         e.Form.Controls("仪表名称").BindingField = "批量抄表_chaobiaoTable.ybName"
