@@ -1039,7 +1039,12 @@ Namespace Foxtable.WinForm
             If Def.@Columns IsNot Nothing OrElse Def.@Query IsNot Nothing Then dt = LocalTable()
             _Table = New Foxtable.Table(Owner.Name & "_" & Def.@Name, dt)
             OO_00oOO.Tables.Add(_Table)
-            If Def.@Filter IsNot Nothing Then _Table.Filter = Def.@Filter
+            ' {table.col} in the filter stands for that grid table's current value when the form is made.
+            If Def.@Filter IsNot Nothing Then _Table.Filter = System.Text.RegularExpressions.Regex.Replace(Def.@Filter, "\{(\w+)\.(\w+)\}",
+                Function(m)
+                    Dim cur As Foxtable.Row = OO_00oOO.Tables(m.Groups(1).Value).Current
+                    Return Quote(If(cur Is Nothing, Nothing, cur(m.Groups(2).Value)))
+                End Function)
             _Table.Grid.Width = 700
             _Table.Grid.Height = 260
             Return _Table.Grid

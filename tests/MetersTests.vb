@@ -195,4 +195,53 @@ Public Class MetersTests
                 CloseProject()
             End Sub)
     End Sub
+
+    ''' <summary>A user's double-click on a grid cell.</summary>
+    Private Shared Sub DoubleClickCell(t As Table, row As Integer, col As String)
+        Dim g As DataGridView = t.Grid
+        GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(g.Columns(col).Index, row)})
+    End Sub
+
+    <Fact>
+    Public Sub AReadingPickedForAMeteredChargeLineFillsItsQuantityDatesAndNote()
+        Run(Sub()
+                Dim rooms() As Integer = RentedRoomsWithAWaterMeter()
+                ReadMeters(Date.Today.AddMonths(-1), 100, 120)
+                ReadMeters(Date.Today, 130, 165)
+
+                ' The 水费 line of room 101's charge: its note opens 临时抄表 on the room's readings.
+                Given.Pick(rooms(0))
+                Form("记账-收费").Open()
+                Dim lines As Table = OO_00oOO.Tables("记账-收费_ChTable")
+                Dim line As Integer = lines.FindRow("freeName = '水费'")
+                ClickCell(lines, line, "beizhu")
+                Assert.True(Form("临时抄表").Opened)
+                Dim picker As Table = OO_00oOO.Tables("临时抄表_Table1")
+                Assert.Equal({100.0, 130.0}, picker.DataTable.Select("roomID = " & rooms(0), "dushu").Select(Function(r) CDbl(r("dushu"))))
+                Assert.Equal(2, picker.Rows.Count)
+
+                ' This month's reading gets its previous reading and period in 录入 (抄表调整's 修改).
+                Form("临时抄表").Controls("抄表调整").PerformClick()
+                Dim list As Table = OO_00oOO.Tables("抄表调整_Table1")
+                list.Position = list.FindRow("roomID = " & rooms(0) & " And dushu = 130")
+                Form("抄表调整").Controls("修改").PerformClick()
+                Dim edit As WinForm.Form = Form("录入")
+                Assert.Equal("130", edit.Controls("dushu").Value)
+                edit.Controls("dushu2").Value = 100
+                edit.Controls("starDate").Value = Date.Today.AddMonths(-1)
+                edit.Controls("endate").Value = Date.Today
+                edit.Controls("确定").PerformClick()
+                Assert.Equal("保存成功!", Messages.Last())
+                Form("抄表调整").Controls("关闭").PerformClick()
+
+                ' Picking it fills the line: usage as quantity (so the amount), the period, both readings.
+                DoubleClickCell(picker, picker.FindRow("dushu = 130"), "dushu")
+                Assert.False(Form("临时抄表").Opened)
+                Dim filled As Row = lines.Rows(line)
+                Assert.Equal({30.0, 60.0}, {CDbl(filled("shuliang")), CDbl(filled("xiaoji"))})
+                Assert.Equal({Date.Today.AddMonths(-1), Date.Today}, {CDate(filled("Startdate")), CDate(filled("Enddate"))})
+                Assert.Equal("本次:130  上次:100", filled("beizhu"))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
