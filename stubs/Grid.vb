@@ -160,12 +160,14 @@ Namespace Foxtable
             End Set
         End Property
 
+        Private filterBeforeAdd As String
         Public Property Filter As String
             Get
-                Return If(shown Is Nothing, Binding.Filter, keptFilter)
+                Return If(shown Is Nothing, If(filterBeforeAdd, Binding.Filter), keptFilter)
             End Get
             Set(value As String)
                 ClearSubtotal()
+                filterBeforeAdd = Nothing
                 Binding.Filter = value
             End Set
         End Property
@@ -212,6 +214,12 @@ Namespace Foxtable
         Public Function AddNew() As Row
             Dim dr As DataRow = dataTableValue.AddNew()
             Dim i As Integer = FindRow(dr)
+            If i < 0 AndAlso shown Is Nothing AndAlso Not String.IsNullOrEmpty(Binding.Filter) AndAlso dr.Base.Table.Columns.Contains("_Identify") Then
+                ' A row added stays shown, whatever the filter, until the filter is set again.
+                If filterBeforeAdd Is Nothing Then filterBeforeAdd = Binding.Filter
+                Binding.Filter = "(" & Binding.Filter & ") Or [_Identify] = " & CStr(dr.Base("_Identify"))
+                i = FindRow(dr)
+            End If
             If i < 0 Then Return New Row(Me, dr.Base)
             Position = i
             Return Rows(i)

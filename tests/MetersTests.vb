@@ -19,7 +19,7 @@ Public Class MetersTests
 
     ''' <summary>
     ''' Opens the project; building A座 with rooms 101 and 102 on its floor, the meter fee 水费 at 2 元
-    ''' (新增费用 on 基础设置's fee page, named and switched on in its grid), tenants checked into both
+    ''' (新增费用 on 基础设置's fee page, named, switched on and shared in its grid), tenants checked into both
     ''' rooms two months ago. Returns the rooms' IDs.
     ''' </summary>
     Private Shared Function RentedRoomsWithAWaterMeter() As Integer()
@@ -34,16 +34,40 @@ Public Class MetersTests
         fee.Current("freeName") = "水费"
         fee.Current("Price") = 2
         fee.Current("OKfree") = True
+        fee.Current("公摊") = True
         f.Close()
         Given.Tenant(rooms(0), "张三", checkIn:=Date.Today.AddMonths(-2))
         Given.Tenant(rooms(1), "李四", checkIn:=Date.Today.AddMonths(-2))
         Return rooms
     End Function
 
-    ''' <summary>Opens 批量抄表 from 水电管理 (opened from Top) and lists A座's rooms not read this month.</summary>
-    Private Shared Sub OpenBatch()
+    ''' <summary>The rooms of RentedRoomsWithAWaterMeter read last month (100, 120) and this month (130, 165) in 批量抄表.</summary>
+    Private Shared Function RoomsReadTwoMonths() As Integer()
+        Dim rooms() As Integer = RentedRoomsWithAWaterMeter()
+        ReadMeters(Date.Today.AddMonths(-1), 100, 120)
+        ReadMeters(Date.Today, 130, 165)
+        Return rooms
+    End Function
+
+    ''' <summary>水电管理, opened from Top where it is not open.</summary>
+    Private Shared Function MeterManagement() As WinForm.Form
         If Not Form("水电管理").Opened Then Form("Top").Controls("Btn_水电管理").PerformClick()
-        Form("水电管理").Controls("批量抄表").PerformClick()
+        Return Form("水电管理")
+    End Function
+
+    ''' <summary>水电管理 opened anew on the rooms read two months (RoomsReadTwoMonths), showing this year.</summary>
+    Private Shared Function ThisYearsReadings() As WinForm.Form
+        RoomsReadTwoMonths()
+        MeterManagement().Close()
+        Dim f As WinForm.Form = MeterManagement()
+        f.Controls("comb_xnf").Value = CStr(Date.Today.Year)
+        f.Controls("btn_cx").PerformClick()
+        Return f
+    End Function
+
+    ''' <summary>Opens 批量抄表 from 水电管理 and lists A座's rooms not read this month.</summary>
+    Private Shared Sub OpenBatch()
+        MeterManagement().Controls("批量抄表").PerformClick()
         Form("批量抄表").Controls("cbloufang").Value = "A座"
         Form("批量抄表").Controls("btn_sx").PerformClick()
     End Sub
@@ -62,17 +86,10 @@ Public Class MetersTests
     <Fact>
     Public Sub MeterManagementShowsEachRoomsReadingsOrUsagePerMonth()
         Run(Sub()
-                RentedRoomsWithAWaterMeter()
-                ReadMeters(Date.Today.AddMonths(-1), 100, 120)
-                ReadMeters(Date.Today, 130, 165)
-                Form("水电管理").Close()
-                Form("Top").Controls("Btn_水电管理").PerformClick()
-                Dim f As WinForm.Form = Form("水电管理")
+                Dim f As WinForm.Form = ThisYearsReadings()
                 Assert.Equal("A座", f.Controls("Comb_选楼房").Value)
                 Assert.Equal("全部|1层", f.Controls("Comb_选楼层").ComboList)
                 Assert.Equal("水费 (2 元/立方 )", f.Controls("comb_xyb").Value)
-                f.Controls("comb_xnf").Value = CStr(Date.Today.Year)
-                f.Controls("btn_cx").PerformClick()
                 Dim month As String = CStr(Date.Today.Month)
                 Dim stats As DataTable = OO_00oOO.Tables("水电管理_抄表统计").DataTable
                 Assert.Equal({"101", "102"}, stats.Select("", "fwName").Select(Function(r) CStr(r("fwName"))))
@@ -205,9 +222,7 @@ Public Class MetersTests
     <Fact>
     Public Sub AReadingPickedForAMeteredChargeLineFillsItsQuantityDatesAndNote()
         Run(Sub()
-                Dim rooms() As Integer = RentedRoomsWithAWaterMeter()
-                ReadMeters(Date.Today.AddMonths(-1), 100, 120)
-                ReadMeters(Date.Today, 130, 165)
+                Dim rooms() As Integer = RoomsReadTwoMonths()
 
                 ' The 水费 line of room 101's charge: its note opens 临时抄表 on the room's readings.
                 Given.Pick(rooms(0))
@@ -241,6 +256,63 @@ Public Class MetersTests
                 Assert.Equal({30.0, 60.0}, {CDbl(filled("shuliang")), CDbl(filled("xiaoji"))})
                 Assert.Equal({Date.Today.AddMonths(-1), Date.Today}, {CDate(filled("Startdate")), CDate(filled("Enddate"))})
                 Assert.Equal("本次:130  上次:100", filled("beizhu"))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ASharedMeterRecordSplitsTheRestOfItsUsageOverTheHouseholdsAndIsLockedOnceConfirmed()
+        Run(Sub()
+                RentedRoomsWithAWaterMeter()
+                MeterManagement().Controls("公摊").PerformClick()
+                Dim f As WinForm.Form = Form("公摊管理")
+                f.Controls("Comb_选楼房").Value = "A座"
+                Assert.Equal("水费 (2 元/立方 )", f.Controls("comb_xyb").Value)
+                f.Controls("新增").PerformClick()
+
+                ' The record: price from the fee, the rented rooms as households; the usage typed in.
+                Dim record As WinForm.Form = Form("公摊记录")
+                Assert.Equal({"2", "2"}, {record.Controls("费用单价").Value, record.Controls("公摊户数").Value})
+                record.Controls("总表用量").Value = 100
+                record.Controls("房间总用量").Value = 75
+                Dim records As Table = OO_00oOO.Tables("公摊管理")
+                Assert.Equal({25.0, 50.0, 12.5, 25.0}, {"公摊总用量", "公摊总费用", "每户用量", "每户费用"}.Select(Function(c) CDbl(records.Current(c))))
+                record.Controls("保存").PerformClick()
+                Assert.Equal("保持成功!", Messages.Last())
+                Assert.False(OO_00oOO.DataTables("公摊管理").HasChanges)
+
+                ' Confirming is asked; once confirmed the record is saved and locked.
+                Dim row As Integer = records.FindRow("总表用量 = 100")
+                Answer(DialogResult.No)
+                ClickCell(records, row, "确认")
+                Assert.Equal("是否确认公摊费用记录?", Messages.Last())
+                Assert.False(records.Rows(row).Locked)
+                Answer(DialogResult.Yes)
+                ClickCell(records, row, "确认")
+                Assert.True(CBool(records.Rows(row)("确认")))
+                Assert.True(records.Rows(row).Locked)
+                Assert.False(OO_00oOO.DataTables("公摊管理").HasChanges)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub TheAnalysisChartsTheMonthsOfTheRoomPickedInMeterManagementAndStepsToTheNext()
+        Run(Sub()
+                Dim meters As WinForm.Form = ThisYearsReadings()
+                Dim stats As Table = OO_00oOO.Tables("水电管理_抄表统计")
+                stats.Position = stats.FindRow("fwName = '101'")
+                meters.Strips("抄表管理").Items("水电分析").PerformClick()
+                Dim f As WinForm.Form = Form("单房水电分析")
+                Assert.True(f.Opened)
+                f.Controls("Button1").PerformClick()
+                Dim chart As WinForm.Chart = f.Controls("Chart1")
+                Dim month As Integer = Date.Today.Month
+                Assert.Equal("101-水费 (2 元/立方 )-" & Date.Today.Year & "-读数分析", chart.HeaderText)
+                Assert.Equal(130.0, CDbl(chart.SeriesList.First().Y(month)))
+                f.Controls("Button2").PerformClick()
+                Assert.StartsWith("102-", chart.HeaderText)
+                Assert.Equal(165.0, CDbl(chart.SeriesList.First().Y(month)))
                 CloseProject()
             End Sub)
     End Sub
