@@ -316,4 +316,57 @@ Public Class MetersTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub BatchReadingSavesOnlyThePickedRoomsAndRefusesMissingOrFallingReadings()
+        Run(Sub()
+                Dim rooms() As Integer = RentedRoomsWithAWaterMeter()
+                Dim refused As Action = Sub() Form("批量抄表").Controls("btn_save").PerformClick()
+                Dim save As Action = Sub()
+                                         Answer(DialogResult.Yes)
+                                         refused()
+                                     End Sub
+                OpenBatch()
+                ' A first reading must be dated before this month (the meter's base).
+                EditCell(Batch, 0, "dushu", 100)
+                EditCell(Batch, 1, "dushu", 50)
+                refused()
+                Assert.StartsWith("101  未录入表底读数!请先录入表底读数!", Messages.Last())
+                Assert.Equal(0, Readings.Select("").Count)
+                EditCell(Batch, 0, "riqi", Date.Today.AddMonths(-1))
+                save()
+                Assert.Equal(2, Readings.Select("").Count)
+
+                ' This month: a reading missing or below the last one stops the save.
+                EditCell(Batch, 0, "dushu", 130)
+                refused()
+                Assert.Equal("102  未录入本月读数!请输入数值!", Messages.Last())
+                EditCell(Batch, 1, "dushu", 40)
+                refused()
+                Assert.Equal("102  的本月读数小于上月读数!请重新输入数值!", Messages.Last())
+                Assert.Equal(2, Readings.Select("").Count)
+
+                ' Only the rooms picked (筛选房间, 全选 off, 101 ticked) are read.
+                Dim batchForm As WinForm.Form = Form("批量抄表")
+                batchForm.Controls("筛选房间").Checked = True
+                Assert.True(batchForm.Controls("全选").Visible)
+                batchForm.Controls("全选").Checked = True
+                batchForm.Controls("全选").Checked = False
+                Batch.Rows(0)("xuan") = True
+                batchForm.Controls("筛选房间").Checked = False
+                Assert.Equal(1, Batch.Rows.Count)
+                save()
+                Assert.Equal("抄表成功!", Messages.Last())
+                Assert.Equal({130.0}, Readings.Select("addDate = #" & Date.Today.ToString("MM/dd/yyyy") & "#").Select(Function(r) CDbl(r("dushu"))))
+
+                ' Rooms read this month are shown only: nothing to save, no reading to change.
+                batchForm.Controls("抄表状态").Value = "本月已抄表"
+                batchForm.Controls("btn_sx").PerformClick()
+                Assert.False(batchForm.Controls("btn_save").Enabled)
+                Assert.Equal(1, Batch.Rows.Count)
+                EditCell(Batch, 0, "dushu", 999)
+                Assert.Equal(130.0, CDbl(Batch.Rows(0)("dushu")))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
