@@ -59,7 +59,7 @@ Namespace Foxtable
             Grid.DataSource = Binding
             If dt IsNot Nothing Then DataSource = dt
             If part Is Nothing AndAlso dt IsNot Nothing Then part = Host.TablePart(dt.Name)
-            AddHandler Binding.CurrentChanged, Sub() Raise("CurrentChanged", New TableEventArgs With {.Table = Me})
+            AddHandler Binding.CurrentChanged, Sub() If redrawStopped Then currentWaits = True Else Raise("CurrentChanged", New TableEventArgs With {.Table = Me})
             AddHandler Grid.CellClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("Click", e.RowIndex, e.ColumnIndex)
             AddHandler Grid.CellDoubleClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("DoubleClick", e.RowIndex, e.ColumnIndex)
             AddHandler Grid.CellBeginEdit, Sub(s, e) e.Cancel = RaiseCell("PrepareEdit", e.RowIndex, e.ColumnIndex).Cancel OrElse ShownRow(e.RowIndex).Locked
@@ -160,12 +160,14 @@ Namespace Foxtable
             End Set
         End Property
 
+        Private filterBeforeAdd As String
         Public Property Filter As String
             Get
-                Return If(shown Is Nothing, Binding.Filter, keptFilter)
+                Return If(shown Is Nothing, If(filterBeforeAdd, Binding.Filter), keptFilter)
             End Get
             Set(value As String)
                 ClearSubtotal()
+                filterBeforeAdd = Nothing
                 Binding.Filter = value
             End Set
         End Property
@@ -212,6 +214,12 @@ Namespace Foxtable
         Public Function AddNew() As Row
             Dim dr As DataRow = dataTableValue.AddNew()
             Dim i As Integer = FindRow(dr)
+            If i < 0 AndAlso shown Is Nothing AndAlso Not String.IsNullOrEmpty(Binding.Filter) AndAlso dr.Base.Table.Columns.Contains("_Identify") Then
+                ' A row added stays shown, whatever the filter, until the filter is set again.
+                If filterBeforeAdd Is Nothing Then filterBeforeAdd = Binding.Filter
+                Binding.Filter = "(" & Binding.Filter & ") Or [_Identify] = " & CStr(dr.Base("_Identify"))
+                i = FindRow(dr)
+            End If
             If i < 0 Then Return New Row(Me, dr.Base)
             Position = i
             Return ShownRow(i)
@@ -244,10 +252,16 @@ Namespace Foxtable
             Grid.AutoResizeColumns()
         End Sub
 
+        ''' <summary>While the grid is not redrawn its current row shows no change: CurrentChanged waits for ResumeRedraw.</summary>
         Public Sub StopRedraw()
+            redrawStopped = True
         End Sub
         Public Sub ResumeRedraw()
+            redrawStopped = False
+            If currentWaits Then Raise("CurrentChanged", New TableEventArgs With {.Table = Me})
+            currentWaits = False
         End Sub
+        Private redrawStopped, currentWaits As Boolean
         ' Subtotals: the grid shows a table of copies of the rows shown, with a group row after (or,
         ' GroupAboveData, before) each group's rows; the data rows stay as they are. Rows leaves the
         ' group rows out; Current and the grid's events give them, with IsGroup.

@@ -58,16 +58,17 @@ Public Module Given
     End Function
 
     ''' <summary>Checks a tenant into a free room through 入住登记 (opened from 房间管理's room menu), as a
-    ''' user does; returns the contract's ID.</summary>
-    Public Function Tenant(room As Integer, name As String, Optional tell As String = "13800000000", Optional months As Integer = 12) As Integer
+    ''' user does; returns the contract's ID (checked in today unless checkIn is given).</summary>
+    Public Function Tenant(room As Integer, name As String, Optional tell As String = "13800000000", Optional months As Integer = 12, Optional checkIn As Date = Nothing) As Integer
         BlankContract(room)
         OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").PerformClick()
         Dim f As WinForm.Form = OO_00oOO.Forms("入住登记")
         f.Controls("customerName").Value = name
         f.Controls("Tell").Value = tell
-        f.Controls("CheckInDate").Value = Date.Today
+        If checkIn = Nothing Then checkIn = Date.Today
+        f.Controls("CheckInDate").Value = checkIn
         f.Controls("Term").Value = months
-        f.Controls("outDay").Value = Date.Today.AddMonths(months)
+        f.Controls("outDay").Value = checkIn.AddMonths(months)
         f.Controls("Btn_Save").PerformClick()
         Return CInt(OO_00oOO.Tables("RentManagement").Current("ID"))
     End Function
