@@ -94,7 +94,7 @@ Namespace Foxtable.WinForm
         Friend Function Raise(evt As String, ParamArray values() As Object) As Object
             Dim e As Object = Fire(Def.Attribute(evt)?.Value, Owner, Me, values)
             If evt = "Click" AndAlso Owner IsNot Nothing Then
-                For Each t As Table In Owner.Items.Values.OfType(Of Table)().Where(Function(x) x.Def.@Refill = Def.@Name).ToList()
+                For Each t As Table In Owner.Items.Values.OfType(Of Table)().Where(Function(x) If(x.Def.@Refill, "").Split(" "c).Contains(Def.@Name)).ToList()
                     t.Refill()
                 Next
             End If
@@ -1046,6 +1046,12 @@ Namespace Foxtable.WinForm
 
         ''' <summary>Makes the form's own table anew (a click on the control its Refill names does so).</summary>
         Friend Sub Refill()
+            If Def.@MainTable IsNot Nothing Then
+                ' A main table shown: the rows Where picks now, kept shown until the next refill even when edited.
+                Dim ids As String() = _Table.DataTable.Base.Select(WhereNow()).Select(Function(r) CStr(r("_Identify"))).ToArray()
+                _Table.Filter = If(ids.Length = 0, "_Identify Is Null", "_Identify In (" & String.Join(",", ids) & ")")
+                Return
+            End If
             Dim f As String = _Table.Filter
             _Table.DataSource = LocalTable()
             _Table.Filter = f
@@ -1090,18 +1096,7 @@ Namespace Foxtable.WinForm
                 End If
             Next
             If Def.@Query IsNot Nothing Then
-                Dim where As String = System.Text.RegularExpressions.Regex.Replace(If(Def.@Where, ""), "\{(\w+)(?:\.(\w+))?\}",
-                    Function(m)
-                        If Owner.Items.ContainsKey(m.Groups(1).Value) Then
-                            Dim ctl As Object = Owner.Items(m.Groups(1).Value)
-                            If Not m.Groups(2).Success Then Return Quote(If(ctl.Value, ""))
-                            Dim picked As DataRow = ctl.SelectedItem
-                            Return Quote(If(picked Is Nothing, Nothing, picked(m.Groups(2).Value)))
-                        End If
-                        Dim cur As Foxtable.Row = OO_00oOO.Tables(m.Groups(1).Value).Current
-                        Return Quote(If(cur Is Nothing, Nothing, cur(m.Groups(2).Value)))
-                    End Function)
-                Dim picks As SD.DataRow() = t.Select(where, If(Def.@Sort, ""))
+                Dim picks As SD.DataRow() = t.Select(WhereNow(), If(Def.@Sort, ""))
                 t = t.Clone()
                 For Each r As SD.DataRow In picks
                     t.ImportRow(r)
@@ -1112,6 +1107,22 @@ Namespace Foxtable.WinForm
             Next
             t.AcceptChanges()
             Return New Foxtable.DataTable(t, Nothing) With {.ServingPart = Def.@Part, .ServedForm = Owner}
+        End Function
+
+        ''' <summary>Where with its {..} replaced by the values they stand for now ({tree}: its selected node's Name).</summary>
+        Private Function WhereNow() As String
+            Return System.Text.RegularExpressions.Regex.Replace(If(Def.@Where, ""), "\{(\w+)(?:\.(\w+))?\}",
+                Function(m)
+                    If Owner.Items.ContainsKey(m.Groups(1).Value) Then
+                        Dim ctl As Object = Owner.Items(m.Groups(1).Value)
+                        If TypeOf ctl Is TreeView Then Return Quote(ctl.SelectedNode?.Name)
+                        If Not m.Groups(2).Success Then Return Quote(If(ctl.Value, ""))
+                        Dim picked As DataRow = ctl.SelectedItem
+                        Return Quote(If(picked Is Nothing, Nothing, picked(m.Groups(2).Value)))
+                    End If
+                    Dim cur As Foxtable.Row = OO_00oOO.Tables(m.Groups(1).Value).Current
+                    Return Quote(If(cur Is Nothing, Nothing, cur(m.Groups(2).Value)))
+                End Function)
         End Function
 
         Private Shared Function Quote(v As Object) As String

@@ -133,6 +133,36 @@ Public Class FinanceTests
     End Sub
 
     <Fact>
+    Public Sub AuditListsChargesByGroupAndStateAndPostsTheCurrentOne()
+        Run(Sub()
+                Dim rooms() As Integer = Charged()
+                Dim listed As Table = OO_00oOO.Tables("Waterfee")
+                Dim serials As Func(Of String()) = Function() Enumerable.Range(0, listed.Rows.Count).Select(Function(i) CStr(listed.Rows(i)("Serial"))).ToArray()
+                Dim group As WinForm.TreeView = Control("Tree_分组"), state As WinForm.TreeView = Control("Tree_状态")
+                Assert.Equal({"1003"}, serials())
+                state.SelectedNode = state.Nodes(1)
+                Control("Btn_审核进账").PerformClick()
+                Assert.Equal({"1001", "1002"}, serials())
+                group.SelectedNode = group.Nodes(2)
+                state.SelectedNode = state.Nodes(0)
+                Control("Btn_审核进账").PerformClick()
+                Assert.Empty(serials())
+                group.SelectedNode = group.Nodes(1)
+                Control("Btn_审核进账").PerformClick()
+                Assert.Equal({"1003"}, serials())
+                Answer(DialogResult.Yes)
+                Control("进账").PerformClick()
+                Assert.Empty(serials())
+                Assert.True(CBool(OO_00oOO.DataTables("Waterfee").Find("Serial = '1003'")("Houston")))
+                Assert.True(CBool(OO_00oOO.DataTables("ChargeDetails").Find("Serial = '1003'")("Houston")))
+                Charge(rooms(0), "1004", False, "水费", 5)
+                Control("Btn_审核进账").PerformClick()
+                Assert.Equal({"1004"}, serials())
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ChargeStatisticsShowTodaysMonthsAndYearsPostedAndUnpostedSums()
         Run(Sub()
                 Charged()
