@@ -230,10 +230,10 @@ Public Class DailyTests
                 Assert.Equal(1.0, count("待进账房间数量 :"))
                 Assert.Equal(0.0, count("已标记房间数量 :"))
 
-                ' Each type's items and its subtotal row (+), then the grand total row.
+                ' Each type's items and its subtotal row, then the grand total row, as the grid shows them.
                 Dim income As Table = OO_00oOO.Tables("待办提醒_Tab_收支统计")
-                Dim shown As Func(Of String()) = Function() income.Rows.Select(Function(r) If(r.IsGroup, "+", "") & String.Join(":", {"类型", "项目", "操作", "金额"}.Select(Function(c) CStr(If(r(c), ""))))).ToArray()
-                Dim expected As String() = {"房屋租金等费用:租金:收费:1000", "+房屋租金等费用 小计:::1000", "押金/订金费用:押金:收费:500", "+押金/订金费用 小计:::500", "+:总计::1500"}
+                Dim shown As Func(Of String()) = Function() income.Grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) String.Join(":", {"类型", "项目", "操作", "金额"}.Select(Function(c) Convert.ToString(r.Cells(c).Value)))).ToArray()
+                Dim expected As String() = {"房屋租金等费用:租金:收费:1000", "房屋租金等费用 小计:::1000", "押金/订金费用:押金:收费:500", "押金/订金费用 小计:::500", ":总计::1500"}
                 Assert.Equal(expected, shown())
                 For Each period As String In {"今天", "最近7天", "最近30天"}
                     Control("待办提醒", period).PerformClick()
