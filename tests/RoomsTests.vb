@@ -102,6 +102,33 @@ Public Class RoomsTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub TheRoomListOfAFloorDeletesOnlyARoomThatIsNotRented()
+        Run(Sub()
+                OpenProject()
+                Dim b As Integer = Given.Building("A座", 0)
+                Dim f1 As Integer = Given.Floor(b, "1层")
+                Dim rooms As Integer() = Given.Rooms(b, f1, 20, "单间", "101", "102")
+                Given.Tenant(rooms(0), "张三")
+                Dim basic As WinForm.Form = Form("基础设置")
+                Given.SelectNode(f1)
+                Dim list As ListView = basic.BaseForm.Controls.Find("fwLvw", True).Single()
+                Assert.Equal({"101", "102"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+                Assert.Equal("1层", list.Groups(0).Header)
+
+                list.Items(0).Selected = True
+                basic.Controls("新增房间").PerformClick()
+                Form("编辑房间").Controls("删除").PerformClick()
+                Assert.Equal("该房间还在出租中,不可删除!", Messages.Last())
+                list.Items(1).Selected = True
+                Answer(DialogResult.Yes)
+                Form("编辑房间").Controls("删除").PerformClick()
+                Assert.False(CBool(Rows("ID = " & rooms(1))(0)("usingState")))
+                Assert.Equal({"101"}, list.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+                CloseProject()
+            End Sub)
+    End Sub
+
     ''' <summary>Picks an item of the tree's menu on the node of that row ID.</summary>
     Private Shared Sub MenuOn(id As Integer, item As String)
         Given.SelectNode(id)

@@ -316,6 +316,29 @@ Partial Public Module UserCode
             list.SelectedIndex = 0
         End If
     End Sub
+    Public Sub RoomList_RefreshClick(ByVal e As Foxtable.ControlEventArgs)  '房间列表_刷新按钮_鼠标单击
+        ' Lists the rooms of the building or floor selected in fwTree, a group per floor named by
+        ' its ID. Each item's Tag is the room's fangwuTable row, which 删除 reads.
+        Dim tree As Foxtable.WinForm.TreeView = e.Form.Controls("fwTree")
+        Dim lvw As Foxtable.WinForm.ListView = e.Form.Controls("fwLvw")
+        lvw.Groups.Clear()
+        lvw.Rows.Clear()
+        If tree.SelectedNode Is Nothing OrElse tree.SelectedNode.Level = 0 Then Exit Sub
+        Dim key As String = If(tree.SelectedNode.Level = 1, "louID", "fuID")
+        Dim floor As String = ""
+        For Each room As Foxtable.DataRow In ThisApplication.DataTables("fangwuTable").Select("levelType = '房间' and usingState = 1 and " & key & " = " & tree.SelectedNode.Name, "fuID, ID")
+            If floor <> CStr(room("fuID")) Then
+                floor = room("fuID")
+                Dim grp As Foxtable.WinForm.ListViewGroup = lvw.Groups.Add()
+                grp.Name = room("fuID")
+                grp.Text = ThisApplication.DataTables("fangwuTable").Find("ID = " & room("fuID"))("fwName")
+            End If
+            Dim item As Foxtable.WinForm.ListViewRow = lvw.Rows.Add()
+            item.Group = room("fuID")
+            item.Text = room("fwName")
+            item.Tag = room
+        Next
+    End Sub
     Public Sub PostEntry_Click(ByVal e As Foxtable.ControlEventArgs)   '进账_鼠标单击
         ' True only when at least one row still has 确认进账 unset; once every row is posted, a
         ' further click shows the nothing-to-review message instead.
