@@ -555,7 +555,8 @@ Namespace Foxtable.WinForm
             End Get
             Set(value As String)
                 Items.Clear()
-                If Not String.IsNullOrEmpty(value) Then AddItems(value.Split("|"c))
+                ' An empty entry ("|a|b" as the code builds lists) makes no item.
+                If Not String.IsNullOrEmpty(value) Then AddItems(value.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries))
             End Set
         End Property
 
@@ -1038,7 +1039,12 @@ Namespace Foxtable.WinForm
             If Def.@Columns IsNot Nothing OrElse Def.@Query IsNot Nothing Then dt = LocalTable()
             _Table = New Foxtable.Table(Owner.Name & "_" & Def.@Name, dt)
             OO_00oOO.Tables.Add(_Table)
-            If Def.@Filter IsNot Nothing Then _Table.Filter = Def.@Filter
+            ' {table.col} in the filter stands for that grid table's current value when the form is made.
+            If Def.@Filter IsNot Nothing Then _Table.Filter = System.Text.RegularExpressions.Regex.Replace(Def.@Filter, "\{(\w+)\.(\w+)\}",
+                Function(m)
+                    Dim cur As Foxtable.Row = OO_00oOO.Tables(m.Groups(1).Value).Current
+                    Return Quote(If(cur Is Nothing, Nothing, cur(m.Groups(2).Value)))
+                End Function)
             _Table.Grid.Width = 700
             _Table.Grid.Height = 260
             Return _Table.Grid
@@ -1114,7 +1120,11 @@ Namespace Foxtable.WinForm
                 t.Rows.Add(t.NewRow())
             Next
             t.AcceptChanges()
-            Return New Foxtable.DataTable(t, Nothing) With {.ServingPart = Def.@Part, .ServedForm = Owner}
+            ' DataTables knows it by its name too (the one of an earlier opening gives way).
+            Dim made As New Foxtable.DataTable(t, Nothing) With {.ServingPart = Def.@Part, .ServedForm = Owner}
+            OO_00oOO.DataTables.list.RemoveAll(OO_00oOO.DataTables.Named(t.TableName))
+            OO_00oOO.DataTables.Add(made)
+            Return made
         End Function
 
         Private Shared Function Quote(v As Object) As String
