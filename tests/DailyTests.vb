@@ -272,7 +272,7 @@ Public Class DailyTests
                 Dim rooms As Integer() = RentedAndFreeRoom()
                 Given.Pick(rooms(1))
                 OO_00oOO.Forms("房间管理").Open()
-                For Each button As String In {"押金管理", "费用查询"}
+                For Each button As String In {"临时抄表", "押金管理", "费用查询"}
                     Control("房间管理", button).PerformClick()
                     Assert.Equal("该房间还没出租,不可操作", Messages.Last())
                     Assert.False(OO_00oOO.Forms(button).Opened)
