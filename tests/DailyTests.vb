@@ -93,7 +93,11 @@ Public Class DailyTests
                 Assert.Equal("C9找到 【0】 间房屋", Control("日常管理", "选择说明").Text)
 
                 Control("日常管理", "TextBox1").Text = ""
-                OO_00oOO.Tables("日常管理_房屋情况表").Position = 0
+                ' On page 表格 the row under the mouse becomes current (013).
+                Dim table As Table = OO_00oOO.Tables("日常管理_房屋情况表")
+                Dim enter As Reflection.MethodInfo = GetType(DataGridView).GetMethod("OnCellMouseEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                enter.Invoke(table.Grid, {New DataGridViewCellEventArgs(0, 2)})
+                Assert.Equal("201", table.Current("房屋名称"))
                 OO_00oOO.Forms("日常管理").Strips("房屋查询").Items("记录窗口").PerformClick()
                 ' Its tree lists the free rooms by building and floor.
                 Dim tree As WinForm.TreeView = Control("记录窗口", "TreeView1")
