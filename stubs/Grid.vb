@@ -359,7 +359,7 @@ Namespace Foxtable
                     If name = "" OrElse Not result.Columns.Contains(name) Then Continue For
                     total(name) = run.Where(Function(r) Not IsDBNull(r(name))).Sum(Function(r) CDbl(r(name)))
                 Next
-                Dim captionCol As String = If(g.GroupOn <> "" AndAlso g.GroupOn <> "*" AndAlso result.Columns.Contains(g.GroupOn), g.GroupOn, firstCol)
+                Dim captionCol As String = If(g.GroupOn <> "*" AndAlso result.Columns.Contains(g.GroupOn), g.GroupOn, firstCol)
                 total(captionCol) = String.Format(If(g.Caption, "{0}"), key.Item2)
                 If GroupAboveData Then result.Rows.Add(total)
                 AddGroups(result, groups, level + 1, run, firstCol)
@@ -369,7 +369,7 @@ Namespace Foxtable
 
         ''' <summary>A row's group: the value it is grouped by and the value its caption shows.</summary>
         Private Shared Function GroupKey(g As SubtotalGroup, r As SD.DataRow) As Tuple(Of Object, Object)
-            If String.IsNullOrEmpty(g.GroupOn) OrElse g.GroupOn = "*" Then Return Tuple.Create(Of Object, Object)("", "")
+            If g.GroupOn = "*" Then Return Tuple.Create(Of Object, Object)("", "")
             Dim v As Object = r(g.GroupOn)
             If Not TypeOf v Is Date Then Return Tuple.Create(v, v)
             Dim d As Date = CDate(v)
