@@ -206,7 +206,7 @@ Public Class ChargesTests
             End Sub)
     End Sub
     <Fact>
-    Public Sub AnUnpostedChargeIsPostedWithItsLinesFromItsDetails()
+    Public Sub AChargesPaymentIsEditedUntilItIsPostedWithItsLinesFromItsDetails()
         Run(Sub()
                 OpenCharged()
                 Assert.False(CBool(OO_00oOO.DataTables("Waterfee").Find("Serial = '0000001'")("Houston")))
@@ -214,8 +214,16 @@ Public Class ChargesTests
                 Control("日常管理", "查费用").PerformClick()
                 Control("费用查询", "收费详情").PerformClick()
                 Answer(DialogResult.Yes)
+                ' Until posted, only paid, payDate and payment are edited; the arrears follow paid.
+                Dim header As Table = OO_00oOO.Tables("收费详情_sfzongjiTab")
+                Dim row As Integer = header.FindRow("Serial = '0000001'")
+                Given.EditCell(header, row, "Receivable", 5000)
+                Given.EditCell(header, row, "paid", 800)
+                Assert.Equal({1000.0, 800.0, 200.0}, {header.Rows(row)("Receivable"), header.Rows(row)("paid"), header.Rows(row)("Arrears")})
                 Control("收费详情", "进账").PerformClick()
                 Assert.Equal("您确认该收费进账吗?" & vbCrLf & "确认进账后,该费用将不可修改!", Messages.Last())
+                Given.EditCell(header, row, "paid", 1000)
+                Assert.Equal(800.0, header.Rows(row)("paid"))
                 Assert.True(CBool(OO_00oOO.DataTables("Waterfee").Find("Serial = '0000001'")("Houston")))
                 Assert.All(Lines("0000001"), Sub(r) Assert.True(CBool(r("Houston"))))
                 Assert.False(Control("收费详情", "实收金额").Enabled)
