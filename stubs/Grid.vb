@@ -120,12 +120,14 @@ Namespace Foxtable
         Private Sub PaintCell(sender As Object, e As DataGridViewCellPaintingEventArgs)
             If e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse e.RowIndex >= Binding.Count Then Exit Sub
             If definition Is Nothing Then Exit Sub
+            ' A check box cell of a row whose value is empty (DBNull) shows no text.
+            Dim shown As String = If(IsDBNull(e.FormattedValue), "", CStr(If(e.FormattedValue, "")))
             Dim args As New DrawCellEventArgs With {.Table = Me, .Row = ShownRow(e.RowIndex), .Col = Cols(e.ColumnIndex), .Graphics = e.Graphics,
-                .X = e.CellBounds.X, .Y = e.CellBounds.Y, .Width = e.CellBounds.Width, .Height = e.CellBounds.Height, .Text = CStr(If(e.FormattedValue, ""))}
+                .X = e.CellBounds.X, .Y = e.CellBounds.Y, .Width = e.CellBounds.Width, .Height = e.CellBounds.Height, .Text = shown}
             ' The handler paints over the cell's background; the text (its own, if it set one) goes on top.
             e.PaintBackground(e.CellBounds, True)
             Raise("DrawCell", args)
-            If args.Text <> CStr(If(e.FormattedValue, "")) Then
+            If args.Text <> shown Then
                 TextRenderer.DrawText(e.Graphics, args.Text, Grid.Font, e.CellBounds, Grid.ForeColor, TextFormatFlags.VerticalCenter)
             Else
                 e.PaintContent(e.CellBounds)
