@@ -94,7 +94,7 @@ Namespace Foxtable.WinForm
         Friend Function Raise(evt As String, ParamArray values() As Object) As Object
             Dim e As Object = Fire(Def.Attribute(evt)?.Value, Owner, Me, values)
             If evt = "Click" AndAlso Owner IsNot Nothing Then
-                For Each t As Table In Owner.Items.Values.OfType(Of Table)().Where(Function(x) x.Def.@Refill = Def.@Name).ToList()
+                For Each t As Table In Owner.Items.Values.OfType(Of Table)().Where(Function(x) If(x.Def.@Refill, "").Split(" "c).Contains(Def.@Name)).ToList()
                     t.Refill()
                 Next
             End If
@@ -555,7 +555,8 @@ Namespace Foxtable.WinForm
             End Get
             Set(value As String)
                 Items.Clear()
-                If Not String.IsNullOrEmpty(value) Then AddItems(value.Split("|"c))
+                ' An empty entry ("|a|b" as the code builds lists) makes no item.
+                If Not String.IsNullOrEmpty(value) Then AddItems(value.Split({"|"c}, StringSplitOptions.RemoveEmptyEntries))
             End Set
         End Property
 
@@ -1038,7 +1039,12 @@ Namespace Foxtable.WinForm
             If Def.@Columns IsNot Nothing OrElse Def.@Query IsNot Nothing Then dt = LocalTable()
             _Table = New Foxtable.Table(Owner.Name & "_" & Def.@Name, dt)
             OO_00oOO.Tables.Add(_Table)
-            If Def.@Filter IsNot Nothing Then _Table.Filter = Def.@Filter
+            ' {table.col} in the filter stands for that grid table's current value when the form is made.
+            If Def.@Filter IsNot Nothing Then _Table.Filter = System.Text.RegularExpressions.Regex.Replace(Def.@Filter, "\{(\w+)\.(\w+)\}",
+                Function(m)
+                    Dim cur As Foxtable.Row = OO_00oOO.Tables(m.Groups(1).Value).Current
+                    Return Quote(If(cur Is Nothing, Nothing, cur(m.Groups(2).Value)))
+                End Function)
             _Table.Grid.Width = 700
             _Table.Grid.Height = 260
             Return _Table.Grid
@@ -1046,9 +1052,18 @@ Namespace Foxtable.WinForm
 
         ''' <summary>Makes the form's own table anew (a click on the control its Refill names does so).</summary>
         Friend Sub Refill()
+            If Def.@MainTable IsNot Nothing Then
+                ' A main table shown: the rows Where picks now, kept shown until the next refill even when edited.
+                Dim ids As String() = _Table.DataTable.Base.Select(WhereNow()).Select(Function(r) CStr(r("_Identify"))).ToArray()
+                _Table.Filter = If(ids.Length = 0, "_Identify Is Null", "_Identify In (" & String.Join(",", ids) & ")")
+                Return
+            End If
             Dim f As String = _Table.Filter
+            ' Its columns stay shown as they were (SetColVisibleWidth); a column the grid had not is hidden.
+            Dim shown = _Table.Grid.Columns.Cast(Of SWF.DataGridViewColumn)().Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).Select(Function(c) {c.Name, CStr(c.Width)}).ToList()
             _Table.DataSource = LocalTable()
             _Table.Filter = f
+            If shown.Count > 0 Then _Table.SetColVisibleWidth(String.Join("|", shown.SelectMany(Function(c) c)))
         End Sub
 
         ''' <summary>
@@ -1090,18 +1105,7 @@ Namespace Foxtable.WinForm
                 End If
             Next
             If Def.@Query IsNot Nothing Then
-                Dim where As String = System.Text.RegularExpressions.Regex.Replace(If(Def.@Where, ""), "\{(\w+)(?:\.(\w+))?\}",
-                    Function(m)
-                        If Owner.Items.ContainsKey(m.Groups(1).Value) Then
-                            Dim ctl As Object = Owner.Items(m.Groups(1).Value)
-                            If Not m.Groups(2).Success Then Return Quote(If(ctl.Value, ""))
-                            Dim picked As DataRow = ctl.SelectedItem
-                            Return Quote(If(picked Is Nothing, Nothing, picked(m.Groups(2).Value)))
-                        End If
-                        Dim cur As Foxtable.Row = OO_00oOO.Tables(m.Groups(1).Value).Current
-                        Return Quote(If(cur Is Nothing, Nothing, cur(m.Groups(2).Value)))
-                    End Function)
-                Dim picks As SD.DataRow() = t.Select(where, If(Def.@Sort, ""))
+                Dim picks As SD.DataRow() = t.Select(WhereNow(), If(Def.@Sort, ""))
                 t = t.Clone()
                 For Each r As SD.DataRow In picks
                     t.ImportRow(r)
@@ -1111,7 +1115,27 @@ Namespace Foxtable.WinForm
                 t.Rows.Add(t.NewRow())
             Next
             t.AcceptChanges()
-            Return New Foxtable.DataTable(t, Nothing) With {.ServingPart = Def.@Part, .ServedForm = Owner}
+            ' DataTables knows it by its name too (the one of an earlier opening gives way).
+            Dim made As New Foxtable.DataTable(t, Nothing) With {.ServingPart = Def.@Part, .ServedForm = Owner}
+            OO_00oOO.DataTables.list.RemoveAll(OO_00oOO.DataTables.Named(t.TableName))
+            OO_00oOO.DataTables.Add(made)
+            Return made
+        End Function
+
+        ''' <summary>Where with its {..} replaced by the values they stand for now ({tree}: its selected node's Name).</summary>
+        Private Function WhereNow() As String
+            Return System.Text.RegularExpressions.Regex.Replace(If(Def.@Where, ""), "\{(\w+)(?:\.(\w+))?\}",
+                Function(m)
+                    If Owner.Items.ContainsKey(m.Groups(1).Value) Then
+                        Dim ctl As Object = Owner.Items(m.Groups(1).Value)
+                        If TypeOf ctl Is TreeView Then Return Quote(ctl.SelectedNode?.Name)
+                        If Not m.Groups(2).Success Then Return Quote(If(ctl.Value, ""))
+                        Dim picked As DataRow = ctl.SelectedItem
+                        Return Quote(If(picked Is Nothing, Nothing, picked(m.Groups(2).Value)))
+                    End If
+                    Dim cur As Foxtable.Row = OO_00oOO.Tables(m.Groups(1).Value).Current
+                    Return Quote(If(cur Is Nothing, Nothing, cur(m.Groups(2).Value)))
+                End Function)
         End Function
 
         Private Shared Function Quote(v As Object) As String

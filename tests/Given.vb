@@ -58,16 +58,17 @@ Public Module Given
     End Function
 
     ''' <summary>Checks a tenant into a free room through 入住登记 (opened from 房间管理's room menu), as a
-    ''' user does; returns the contract's ID.</summary>
-    Public Function Tenant(room As Integer, name As String, Optional tell As String = "13800000000", Optional months As Integer = 12) As Integer
+    ''' user does; returns the contract's ID (checked in today unless checkIn is given).</summary>
+    Public Function Tenant(room As Integer, name As String, Optional tell As String = "13800000000", Optional months As Integer = 12, Optional checkIn As Date = Nothing) As Integer
         BlankContract(room)
         OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").PerformClick()
         Dim f As WinForm.Form = OO_00oOO.Forms("入住登记")
         f.Controls("customerName").Value = name
         f.Controls("Tell").Value = tell
-        f.Controls("CheckInDate").Value = Date.Today
+        If checkIn = Nothing Then checkIn = Date.Today
+        f.Controls("CheckInDate").Value = checkIn
         f.Controls("Term").Value = months
-        f.Controls("outDay").Value = Date.Today.AddMonths(months)
+        f.Controls("outDay").Value = checkIn.AddMonths(months)
         f.Controls("Btn_Save").PerformClick()
         Return CInt(OO_00oOO.Tables("RentManagement").Current("ID"))
     End Function
@@ -104,14 +105,14 @@ Public Module Given
         Return CInt(OO_00oOO.DataTables("fangwuTable").Select("fuID = " & parent & " and usingState = 1").First(Function(r) CStr(r("fwName")) = name)("ID"))
     End Function
     ''' <summary>
-    ''' Charges the room under its latest contract through 记账-收费, as a user does: the room and
-    ''' contract picked, each named fee ticked with its quantity (name, quantity, name, quantity ..),
+    ''' Charges the room under its latest contract through 记账-收费 (from 房间管理's menu), as a user does:
+    ''' the room and contract picked, each named fee ticked with its quantity (name, quantity, name, quantity ..),
     ''' dated today, the serial typed, 确认 clicked. Returns the serial.
     ''' </summary>
     Public Function Charge(room As Integer, serial As String, ParamArray feeQuantities() As Object) As String
         Pick(room)
+        OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("收费记账").PerformClick()
         Dim f As WinForm.Form = OO_00oOO.Forms("记账-收费")
-        f.Open()
         Dim lines As Table = OO_00oOO.Tables("记账-收费_ChTable")
         For i As Integer = 0 To feeQuantities.Length - 1 Step 2
             Dim row As Integer = lines.FindRow("freeName = '" & CStr(feeQuantities(i)) & "'")
