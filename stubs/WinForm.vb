@@ -250,6 +250,12 @@ Namespace Foxtable.WinForm
             For Each c As ControlBase In Items.Values
                 c.Unbind()
             Next
+            ' A closed form's grids let go of their rows (a built table is emptied and remade on the next opening).
+            For Each t As Table In Items.Values.OfType(Of Table)()
+                Dim view As IDisposable = TryCast(t.Table.Binding.DataSource, IDisposable)
+                t.Table.Binding.DataSource = Nothing
+                view?.Dispose()
+            Next
             timer.Dispose()
             Dim w As SWF.Form = window
             window = Nothing

@@ -857,9 +857,10 @@ Namespace Foxtable.WinForm
             End Get
         End Property
 
-        ''' <summary>Shows the drop form below the box; its DropDownBox is this box while it is down.</summary>
+        ''' <summary>Raises DropDownOpening, then shows the drop form below the box; its DropDownBox is this box while it is down.</summary>
         Public Sub OpenDropDown()
             If DroppedDown Then Exit Sub
+            Raise("DropDownOpening")
             Dim f As Form = DropForm
             f.DropDownBox = Me
             If Base.IsHandleCreated Then
@@ -868,7 +869,6 @@ Namespace Foxtable.WinForm
             Else
                 f.Open()
             End If
-            Raise("DropDownOpening")
         End Sub
 
         ''' <summary>Raises DropDownClosed (on the drop form and on the box) and closes the drop form.</summary>

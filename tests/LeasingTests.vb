@@ -222,6 +222,8 @@ Public Class LeasingTests
                 Assert.Contains("rentID = " & first, OO_00oOO.Tables("费用查询_freeTable").Filter)
 
                 box.OpenDropDown()
+                box.Text = "李"
+                Assert.Equal({"李四"}, OO_00oOO.Tables("房间历史租客_Table1").Rows.Select(Function(r) CStr(r("客户姓名"))))
                 Control("房间历史租客", "当前租客").PerformClick()
                 Assert.Equal("李四", box.Value)
                 Assert.Equal(second, CInt(OO_00oOO.Tables("RentManagement").Current("ID")))
