@@ -369,4 +369,25 @@ Public Class MetersTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub AMonthCellTipsItsReadingsAndADoubleClickOpensTheRoomsReadings()
+        Run(Sub()
+                ThisYearsReadings()
+                Dim stats As Table = OO_00oOO.Tables("水电管理_抄表统计")
+                Dim row As Integer = stats.FindRow("fwName = '102'")
+                Dim g As DataGridView = stats.Grid
+                Dim cell As New DataGridViewCellEventArgs(g.Columns(CStr(Date.Today.Month)).Index, row)
+                GetType(DataGridView).GetMethod("OnCellMouseEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {cell})
+                Assert.Equal("   抄表日期: " & Date.Today & "   读数: 165     " & vbCrLf, g.Rows(row).Cells(cell.ColumnIndex).ToolTipText)
+
+                stats.Position = row
+                DoubleClickCell(stats, row, "fwName")
+                Assert.Equal("102", OO_00oOO.Tables("fangwuTable").Current("fwName"))
+                Assert.True(Form("临时抄表").Opened)
+                Dim picker As Table = OO_00oOO.Tables("临时抄表_Table1")
+                Assert.Equal({120.0, 165.0}, Enumerable.Range(0, picker.Rows.Count).Select(Function(i) CDbl(picker.Rows(i)("dushu"))).OrderBy(Function(v) v))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
