@@ -1,3 +1,5 @@
+Imports System.Windows.Forms
+
 ''' <summary>Daily management: 日常管理's room list, the status check, 房间管理, 待办提醒, driven through their forms.</summary>
 Public Class DailyTests
 
@@ -13,13 +15,13 @@ Public Class DailyTests
 
     ''' <summary>A fee of the room (按月计费, chosen): no form of the code sets one room's fees here, so a user
     ''' adds it as a row of the main table CostSetting with the main window's 增加行.</summary>
-    Private Shared Sub Fee(room As Integer, name As String, price As Double)
+    Private Shared Sub Fee(room As Integer, name As String, price As Double, Optional type As String = "按月计费")
         OO_00oOO.MainTable = OO_00oOO.Tables("CostSetting")
         DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
         Dim r As Row = OO_00oOO.Tables("CostSetting").Current
         r("roomID") = room
         r("freeName") = name
-        r("freeType") = "按月计费"
+        r("freeType") = type
         r("Price") = price
         r("chargeCycle") = 1
         r("OKfree") = True
@@ -50,6 +52,18 @@ Public Class DailyTests
         strip.Close()
     End Sub
 
+    ''' <summary>The serials of the charges 房间管理 lists (its group rows left out).</summary>
+    Private Shared Function Charges() As String()
+        Return OO_00oOO.Tables("房间管理_freeTable").Rows.Where(Function(r) Not r.IsGroup).Select(Function(r) CStr(r("Serial"))).ToArray()
+    End Function
+
+    ''' <summary>Room 101 of A栋's 1层 (20 ㎡, 单间), listed in 日常管理 opened from Top.</summary>
+    Private Shared Sub DailyOnRoom101()
+        Dim a As Integer = Given.Building("A栋", 1)
+        Given.Rooms(a, CInt(OO_00oOO.DataTables("fangwuTable").Find("fuID = " & a)("ID")), 20, "单间", "101")
+        OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+    End Sub
+
     <Fact>
     Public Sub RoomListShowsTheChosenBuildingAndFloorWithStatusesAndSearches()
         Run(Sub()
@@ -67,7 +81,7 @@ Public Class DailyTests
 
                 Control("日常管理", "fwLouCeng").Value = "2层"
                 Control("日常管理", "Btn_状态检查").PerformClick()
-                Control("日常管理", "展示样式").PerformClick()
+                OO_00oOO.Forms("日常管理").Strips("样式切换").Items("平铺").PerformClick()
                 Assert.Equal({"201:wz"}, Listed())
 
                 Control("日常管理", "fwLouCeng").Value = "全部"
@@ -77,6 +91,13 @@ Public Class DailyTests
                 Control("日常管理", "TextBox1").Text = "C9"
                 Assert.Empty(Listed())
                 Assert.Equal("C9找到 【0】 间房屋", Control("日常管理", "选择说明").Text)
+
+                Control("日常管理", "TextBox1").Text = ""
+                OO_00oOO.Tables("日常管理_房屋情况表").Position = 0
+                OO_00oOO.Forms("日常管理").Strips("房屋查询").Items("记录窗口").PerformClick()
+                ' Its tree lists the free rooms by building and floor.
+                Dim tree As WinForm.TreeView = Control("记录窗口", "TreeView1")
+                Assert.Equal({"102", "201"}, tree.Nodes(0).Nodes.Cast(Of WinForm.TreeNode).SelectMany(Function(f) f.Nodes.Cast(Of WinForm.TreeNode)).Select(Function(n) n.Text).ToArray())
                 CloseProject()
             End Sub)
     End Sub
@@ -89,7 +110,7 @@ Public Class DailyTests
                 Given.Pick(rooms(0))
                 OO_00oOO.Forms("房间管理").Open()
                 Control("房间管理", "统计").Value = "合计所有"
-                Assert.Equal({"0000001"}, OO_00oOO.Tables("房间管理_freeTable").Rows.Where(Function(r) Not r.IsGroup).Select(Function(r) CStr(r("Serial"))).ToArray())
+                Assert.Equal({"0000001"}, Charges())
                 Dim due As Table = OO_00oOO.Tables("房间管理_Table_应收")
                 Assert.Equal({"租金", "物业费"}, due.Rows.Select(Function(r) CStr(r("freeName"))).ToArray())
                 Given.ClickCell(due, 0, "操作")
@@ -158,6 +179,174 @@ Public Class DailyTests
                 Assert.Equal("flagState", flags(rooms(1)))
                 Assert.Equal("rentalState,contractStatus", flags(more(0)))
                 Assert.Equal({"101:Houston", "102:wz_bj", "103:dq"}, Listed())
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EditingAChargeHeaderUpdatesItsLinesAndArrears()
+        Run(Sub()
+                OpenProject()
+                Dim rooms As Integer() = RentedAndFreeRoom()
+                Given.Pick(rooms(0))
+                OO_00oOO.Forms("房间管理").Open()
+                Control("房间管理", "统计").Value = "合计所有"
+                Dim charges As Table = OO_00oOO.Tables("Waterfee")
+                charges.Position = charges.FindRow("Serial = '0000001'")
+                Control("房间管理", "收费详情").PerformClick()
+                Dim lines As Func(Of String, Object()) = Function(col) OO_00oOO.DataTables("ChargeDetails").Select("Serial = '0000001'").Select(Function(r) r(col)).ToArray()
+
+                Control("收费详情", "实收金额").Value = 800
+                Assert.Equal(200.0, CDbl(charges.Current("Arrears")))
+                Control("收费详情", "收费日期").Value = Date.Today.AddDays(-1)
+                Assert.Equal({CObj(Date.Today.AddDays(-1))}, lines("addDate"))
+                Answer(DialogResult.Yes)
+                Control("收费详情", "进账").PerformClick()
+                Assert.Equal({CObj(True)}, lines("Houston"))
+                Answer(DialogResult.Yes)
+                Control("收费详情", "作废").PerformClick()
+                Assert.Equal({CObj("作废")}, lines("State"))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ToDoShowsTheRoomCountsAndEachPeriodsIncomeWithSubtotals()
+        Run(Sub()
+                OpenProject()
+                Dim rooms As Integer() = RentedAndFreeRoom()
+                Fee(rooms(0), "押金", 500, "押金")
+                Given.Pick(rooms(0))
+                Menu("押金管理")
+                Given.EditCell(OO_00oOO.Tables("押金管理_Table1"), 0, "Serial", "0000002")
+                Control("押金管理", "收取").PerformClick()
+                OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+
+                OO_00oOO.Forms("Top").Controls("Btn_待办提醒").PerformClick()
+                Dim counts As Table = OO_00oOO.Tables("待办提醒_Tab_待办提醒")
+                Dim count As Func(Of String, Double) = Function(item) CDbl(counts.Rows.First(Function(r) CStr(r("提醒项目")) = item)("数量"))
+                Assert.Equal(2.0, count("所有的房间数量 :"))
+                Assert.Equal(1.0, count("已出租房间数量 :"))
+                Assert.Equal(1.0, count("待进账房间数量 :"))
+                Assert.Equal(0.0, count("已标记房间数量 :"))
+
+                ' Each type's items and its subtotal row (+), then the grand total row.
+                Dim income As Table = OO_00oOO.Tables("待办提醒_Tab_收支统计")
+                Dim shown As Func(Of String()) = Function() income.Rows.Select(Function(r) If(r.IsGroup, "+", "") & String.Join(":", {"类型", "项目", "操作", "金额"}.Select(Function(c) CStr(If(r(c), ""))))).ToArray()
+                Dim expected As String() = {"房屋租金等费用:租金:收费:1000", "+房屋租金等费用 小计:::1000", "押金/订金费用:押金:收费:500", "+押金/订金费用 小计:::500", "+:总计::1500"}
+                Assert.Equal(expected, shown())
+                For Each period As String In {"今天", "最近7天", "最近30天"}
+                    Control("待办提醒", period).PerformClick()
+                    Assert.Equal(expected, shown())
+                Next
+                Control("待办提醒", "昨天").PerformClick()
+                Assert.Empty(shown())
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ARoomTypePickedIsSearchedFor()
+        Run(Sub()
+                OpenProject()
+                Dim a As Integer = Given.Building("A栋", 1)
+                Dim floor As Integer = CInt(OO_00oOO.DataTables("fangwuTable").Find("fuID = " & a)("ID"))
+                Given.Rooms(a, floor, 20, "单间", "101")
+                Given.Rooms(a, floor, 30, "套间", "102", "103")
+                OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+                Dim type As WinForm.ComboBox = Control("日常管理", "类型")
+                type.OpenDropDown()
+                Assert.Equal("单间|套间", type.ComboList)
+                type.Value = "套间"
+                Assert.Equal("套间", Control("日常管理", "TextBox1").Text)
+                Assert.Equal({"102:wz", "103:wz"}, Listed())
+                Assert.Equal("套间找到 【2】 间房屋", Control("日常管理", "选择说明").Text)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RoomManagementRefusesAFreeRoomsDepositAndChargesOutOfOrderAndListsVoidedCharges()
+        Run(Sub()
+                OpenProject()
+                Dim rooms As Integer() = RentedAndFreeRoom()
+                Given.Pick(rooms(1))
+                OO_00oOO.Forms("房间管理").Open()
+                For Each button As String In {"押金管理", "费用查询"}
+                    Control("房间管理", button).PerformClick()
+                    Assert.Equal("该房间还没出租,不可操作", Messages.Last())
+                    Assert.False(OO_00oOO.Forms(button).Opened)
+                Next
+                Control("房间管理", "空置管理").PerformClick()
+                Assert.Equal("该房间已空置了0天", Control("房间管理", "空置管理").Text)
+                OO_00oOO.Forms("房间管理").Close()
+
+                Given.Pick(rooms(0))
+                OO_00oOO.Forms("房间管理").Open()
+                Dim due As Table = OO_00oOO.Tables("房间管理_Table_应收")
+                Dim doubleClick As Reflection.MethodInfo = GetType(Windows.Forms.DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                doubleClick.Invoke(due.Grid, {New Windows.Forms.DataGridViewCellEventArgs(0, 1)})
+                Assert.Equal("请按顺序收取费用", Messages.Last())
+                Assert.False(OO_00oOO.Forms("记账-收费").Opened)
+
+                ' The charges are read-only here (004's PrepareEdit).
+                Given.EditCell(OO_00oOO.Tables("房间管理_freeTable"), 0, "paid", 1)
+                Assert.Equal(1000.0, CDbl(OO_00oOO.DataTables("Waterfee").Find("Serial = '0000001'")("paid")))
+                Control("房间管理", "统计").Value = "合计所有"
+                OO_00oOO.Tables("Waterfee").Position = OO_00oOO.Tables("Waterfee").FindRow("Serial = '0000001'")
+                Control("房间管理", "收费详情").PerformClick()
+                Answer(DialogResult.Yes)
+                Control("收费详情", "作废").PerformClick()
+                OO_00oOO.Forms("收费详情").Close()
+                Control("房间管理", "统计").Value = "按类型汇总"
+                Assert.Empty(Charges())
+                Control("房间管理", "统计").Value = "回收站"
+                Assert.Equal({"0000001"}, Charges())
+                Assert.True(Control("房间管理", "删除作废").Visible)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AViewStyleIsShownAndStoredForTheNextOpening()
+        Run(Sub()
+                OpenProject()
+                DailyOnRoom101()
+                Dim lvw As WinForm.ListView = Control("日常管理", "fwLvw")
+                Dim styles As WinForm.Strip = OO_00oOO.Forms("日常管理").Strips("样式切换")
+                styles.Items("平铺").PerformClick()
+                Assert.Equal(Windows.Forms.View.Tile, lvw.View)
+                styles.Items("列表").PerformClick()
+                Assert.Equal(Windows.Forms.View.Details, lvw.View)
+                Assert.Equal("单间 | 20 ㎡", lvw.Rows(0)("房屋面积"))
+                styles.Items("表格").PerformClick()
+                Assert.Equal(1, Control("日常管理", "TabControl1").SelectedIndex)
+                OO_00oOO.Forms("日常管理").Close()
+                OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+                Assert.Equal("表格", Control("日常管理", "展示样式").Text)
+                Assert.Equal(1, Control("日常管理", "TabControl1").SelectedIndex)
+                styles = OO_00oOO.Forms("日常管理").Strips("样式切换")
+                styles.Items("平铺").PerformClick()
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub NavigationPagesSetTheActionButtonResetTheSearchAndOpenTheirForms()
+        Run(Sub()
+                OpenProject()
+                DailyOnRoom101()
+                Control("日常管理", "TextBox1").Text = "101"
+                Dim tree As WinForm.TreeView = Control("日常管理", "TreeView1")
+                tree.SelectedNode = tree.Nodes(1)
+                Assert.True(Control("日常管理", "操作按钮").Visible)
+                Assert.Equal("订房管理", Control("日常管理", "操作按钮").Text)
+                Assert.Equal("订房管理", Control("日常管理", "选择说明").Text)
+                Assert.Equal("输入房号,租客姓名或电话查找", Control("日常管理", "TextBox1").Text)
+                tree.SelectedNode = tree.Nodes(0)
+                Assert.False(Control("日常管理", "操作按钮").Visible)
+                tree.SelectedNode = tree.Nodes(3)
+                Assert.True(OO_00oOO.Forms("家具统计").Opened)
                 CloseProject()
             End Sub)
     End Sub
