@@ -18,28 +18,38 @@ Public Class MetersTests
     End Property
 
     ''' <summary>
-    ''' Opens the project; building A座 with rooms 101 and 102 on its floor, the meter fee 水费 at 2 元
-    ''' (新增费用 on 基础设置's fee page, named, switched on and shared in its grid), tenants checked into both
+    ''' Opens the project; building A座 with rooms 101 and 102 on its floor, the shared meter fee 水费
+    ''' at 2 元 (SharedMeterFees), tenants checked into both
     ''' rooms two months ago. Returns the rooms' IDs.
     ''' </summary>
     Private Shared Function RentedRoomsWithAWaterMeter() As Integer()
         OpenProject()
         Dim b As Integer = Given.Building("A座", 0)
         Dim rooms() As Integer = Given.Rooms(b, Given.Floor(b, "1层"), 20, "单间", "101", "102")
-        Dim f As WinForm.Form = Form("基础设置")
-        f.Controls("TabControl1").SelectedIndex = f.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
-        Answer(DialogResult.Yes)
-        f.Controls("新增费用").PerformClick()
-        Dim fee As Table = OO_00oOO.Tables("基础设置_FreeTable")
-        fee.Current("freeName") = "水费"
-        fee.Current("Price") = 2
-        fee.Current("OKfree") = True
-        fee.Current("公摊") = True
-        f.Close()
+        SharedMeterFees("A座", "水费")
         Given.Tenant(rooms(0), "张三", checkIn:=Date.Today.AddMonths(-2))
         Given.Tenant(rooms(1), "李四", checkIn:=Date.Today.AddMonths(-2))
         Return rooms
     End Function
+
+    ''' <summary>Adds the named fees at 2 元 to the building (新增费用 on 基础设置's fee page, each named,
+    ''' switched on and shared in its grid).</summary>
+    Private Shared Sub SharedMeterFees(building As String, ParamArray names() As String)
+        Dim f As WinForm.Form = Form("基础设置")
+        f.Controls("TabControl1").SelectedIndex = f.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
+        f.Controls("freeloufang").Value = building
+        Dim fee As Table = OO_00oOO.Tables("基础设置_FreeTable")
+        For Each name As String In names
+            Answer(DialogResult.Yes)
+            f.Controls("新增费用").PerformClick()
+            fee.Position = fee.Rows.Count - 1
+            fee.Current("freeName") = name
+            fee.Current("Price") = 2
+            fee.Current("OKfree") = True
+            fee.Current("公摊") = True
+        Next
+        f.Close()
+    End Sub
 
     ''' <summary>The rooms of RentedRoomsWithAWaterMeter read last month (100, 120) and this month (130, 165) in 批量抄表.</summary>
     Private Shared Function RoomsReadTwoMonths() As Integer()
@@ -387,6 +397,30 @@ Public Class MetersTests
                 Assert.True(Form("临时抄表").Opened)
                 Dim picker As Table = OO_00oOO.Tables("临时抄表_Table1")
                 Assert.Equal({120.0, 165.0}, Enumerable.Range(0, picker.Rows.Count).Select(Function(i) CDbl(picker.Rows(i)("dushu"))).OrderBy(Function(v) v))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EachBuildingsSharedFeesAreListedAnewSoARecordTakesThePickedFee()
+        Run(Sub()
+                OpenProject()
+                ' Fee IDs (senID) count up over a building's rooms' fees, so each building has a room.
+                For Each name As String In {"A座", "B座"}
+                    Dim b As Integer = Given.Building(name, 0)
+                    Given.Rooms(b, Given.Floor(b, "1层"), 20, "单间", name & "101")
+                Next
+                SharedMeterFees("A座", "水费")
+                SharedMeterFees("B座", "水费", "电费")
+                MeterManagement().Controls("公摊").PerformClick()
+                Dim f As WinForm.Form = Form("公摊管理")
+                f.Controls("Comb_选楼房").Value = "A座"
+                f.Controls("Comb_选楼房").Value = "B座"
+                Assert.Equal("水费 (2 元/立方 )|电费 (2 元/度 )", f.Controls("comb_xyb").ComboList)
+                f.Controls("comb_xyb").SelectedIndex = 1
+                f.Controls("新增").PerformClick()
+                Dim record As Row = OO_00oOO.Tables("公摊管理").Current
+                Assert.Equal({"电费", "2"}, {CStr(record("仪表名称")).Trim(), CStr(record("费用ID"))})
                 CloseProject()
             End Sub)
     End Sub

@@ -354,7 +354,7 @@ Sub 选择性质Changed(ByVal e As Foxtable.ControlEventArgs)
     Dim FZ As Foxtable.DataRow = e.Sender.SelectedItem
     Dim listFree As New List(Of Foxtable.DataRow)
     Dim rowFree As Foxtable.DataRow
-    Vars("xyb") = ""
+    Vars("gtyb") = ""
     ' The pick list is emptied first so items from the previously chosen room do not remain.
     comxyb.ComboList = ""
     listFree = tabCost.Select(" roomID = " & FZ("ID") & "and selected= 1 and 公摊 = 1 and (freeType= '用量计费 ' or freeType= '限额计费 ' or freeType= '阶梯计费 ')")
