@@ -302,6 +302,14 @@ Public Class MetersTests
                 Assert.True(CBool(records.Rows(row)("确认")))
                 Assert.True(records.Rows(row).Locked)
                 Assert.False(OO_00oOO.DataTables("公摊管理").HasChanges)
+
+                ' Opened again, the building's fee lists the years recorded and shows that year's records.
+                f.Close()
+                MeterManagement().Controls("公摊").PerformClick()
+                f.Controls("Comb_选楼房").Value = "A座"
+                Assert.Equal(CStr(Date.Today.Year), f.Controls("comb_xnf").Value)
+                Assert.StartsWith("费用ID = 1and 记录日期 >= #", records.Filter)
+                Assert.Equal({100.0}, records.Rows.Select(Function(r) CDbl(r("总表用量"))))
                 CloseProject()
             End Sub)
     End Sub
