@@ -175,6 +175,10 @@ Public Class MetersTests
                 ' Entry: a new reading of the room, dated as its batch row.
                 Dim one As WinForm.Form = OneReading("101", "单个录入")
                 one.Controls("dushu").Value = 130
+                one.Controls("DateTimePicker1").Value = Date.Today.AddMonths(1)
+                one.Controls("btn_save").PerformClick()
+                Assert.Equal("101  的抄表日期似乎大于当前日期!请重新输入数值!", Messages.Last())
+                one.Controls("DateTimePicker1").Value = Date.Today
                 one.Controls("btn_save").PerformClick()
                 Assert.Equal("操作成功!", Messages.Last())
                 Assert.False(one.Opened)
