@@ -120,12 +120,14 @@ Namespace Foxtable
         Private Sub PaintCell(sender As Object, e As DataGridViewCellPaintingEventArgs)
             If e.RowIndex < 0 OrElse e.ColumnIndex < 0 OrElse e.RowIndex >= Binding.Count Then Exit Sub
             If definition Is Nothing Then Exit Sub
+            ' A check box cell of a row whose value is empty (DBNull) shows no text.
+            Dim shown As String = If(IsDBNull(e.FormattedValue), "", CStr(If(e.FormattedValue, "")))
             Dim args As New DrawCellEventArgs With {.Table = Me, .Row = ShownRow(e.RowIndex), .Col = Cols(e.ColumnIndex), .Graphics = e.Graphics,
-                .X = e.CellBounds.X, .Y = e.CellBounds.Y, .Width = e.CellBounds.Width, .Height = e.CellBounds.Height, .Text = CStr(If(e.FormattedValue, ""))}
+                .X = e.CellBounds.X, .Y = e.CellBounds.Y, .Width = e.CellBounds.Width, .Height = e.CellBounds.Height, .Text = shown}
             ' The handler paints over the cell's background; the text (its own, if it set one) goes on top.
             e.PaintBackground(e.CellBounds, True)
             Raise("DrawCell", args)
-            If args.Text <> CStr(If(e.FormattedValue, "")) Then
+            If args.Text <> shown Then
                 TextRenderer.DrawText(e.Graphics, args.Text, Grid.Font, e.CellBounds, Grid.ForeColor, TextFormatFlags.VerticalCenter)
             Else
                 e.PaintContent(e.CellBounds)
@@ -359,7 +361,7 @@ Namespace Foxtable
                     If name = "" OrElse Not result.Columns.Contains(name) Then Continue For
                     total(name) = run.Where(Function(r) Not IsDBNull(r(name))).Sum(Function(r) CDbl(r(name)))
                 Next
-                Dim captionCol As String = If(g.GroupOn <> "" AndAlso g.GroupOn <> "*" AndAlso result.Columns.Contains(g.GroupOn), g.GroupOn, firstCol)
+                Dim captionCol As String = If(g.GroupOn <> "*" AndAlso result.Columns.Contains(g.GroupOn), g.GroupOn, firstCol)
                 total(captionCol) = String.Format(If(g.Caption, "{0}"), key.Item2)
                 If GroupAboveData Then result.Rows.Add(total)
                 AddGroups(result, groups, level + 1, run, firstCol)
@@ -369,7 +371,7 @@ Namespace Foxtable
 
         ''' <summary>A row's group: the value it is grouped by and the value its caption shows.</summary>
         Private Shared Function GroupKey(g As SubtotalGroup, r As SD.DataRow) As Tuple(Of Object, Object)
-            If String.IsNullOrEmpty(g.GroupOn) OrElse g.GroupOn = "*" Then Return Tuple.Create(Of Object, Object)("", "")
+            If g.GroupOn = "*" Then Return Tuple.Create(Of Object, Object)("", "")
             Dim v As Object = r(g.GroupOn)
             If Not TypeOf v Is Date Then Return Tuple.Create(v, v)
             Dim d As Date = CDate(v)
