@@ -18,28 +18,38 @@ Public Class MetersTests
     End Property
 
     ''' <summary>
-    ''' Opens the project; building A座 with rooms 101 and 102 on its floor, the meter fee 水费 at 2 元
-    ''' (新增费用 on 基础设置's fee page, named, switched on and shared in its grid), tenants checked into both
+    ''' Opens the project; building A座 with rooms 101 and 102 on its floor, the shared meter fee 水费
+    ''' at 2 元 (SharedMeterFees), tenants checked into both
     ''' rooms two months ago. Returns the rooms' IDs.
     ''' </summary>
     Private Shared Function RentedRoomsWithAWaterMeter() As Integer()
         OpenProject()
         Dim b As Integer = Given.Building("A座", 0)
         Dim rooms() As Integer = Given.Rooms(b, Given.Floor(b, "1层"), 20, "单间", "101", "102")
-        Dim f As WinForm.Form = Form("基础设置")
-        f.Controls("TabControl1").SelectedIndex = f.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
-        Answer(DialogResult.Yes)
-        f.Controls("新增费用").PerformClick()
-        Dim fee As Table = OO_00oOO.Tables("基础设置_FreeTable")
-        fee.Current("freeName") = "水费"
-        fee.Current("Price") = 2
-        fee.Current("OKfree") = True
-        fee.Current("公摊") = True
-        f.Close()
+        SharedMeterFees("A座", "水费")
         Given.Tenant(rooms(0), "张三", checkIn:=Date.Today.AddMonths(-2))
         Given.Tenant(rooms(1), "李四", checkIn:=Date.Today.AddMonths(-2))
         Return rooms
     End Function
+
+    ''' <summary>Adds the named fees at 2 元 to the building (新增费用 on 基础设置's fee page, each named,
+    ''' switched on and shared in its grid).</summary>
+    Private Shared Sub SharedMeterFees(building As String, ParamArray names() As String)
+        Dim f As WinForm.Form = Form("基础设置")
+        f.Controls("TabControl1").SelectedIndex = f.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
+        f.Controls("freeloufang").Value = building
+        Dim fee As Table = OO_00oOO.Tables("基础设置_FreeTable")
+        For Each name As String In names
+            Answer(DialogResult.Yes)
+            f.Controls("新增费用").PerformClick()
+            fee.Position = fee.Rows.Count - 1
+            fee.Current("freeName") = name
+            fee.Current("Price") = 2
+            fee.Current("OKfree") = True
+            fee.Current("公摊") = True
+        Next
+        f.Close()
+    End Sub
 
     ''' <summary>The rooms of RentedRoomsWithAWaterMeter read last month (100, 120) and this month (130, 165) in 批量抄表.</summary>
     Private Shared Function RoomsReadTwoMonths() As Integer()
@@ -165,6 +175,10 @@ Public Class MetersTests
                 ' Entry: a new reading of the room, dated as its batch row.
                 Dim one As WinForm.Form = OneReading("101", "单个录入")
                 one.Controls("dushu").Value = 130
+                one.Controls("DateTimePicker1").Value = Date.Today.AddMonths(1)
+                one.Controls("btn_save").PerformClick()
+                Assert.Equal("101  的抄表日期似乎大于当前日期!请重新输入数值!", Messages.Last())
+                one.Controls("DateTimePicker1").Value = Date.Today
                 one.Controls("btn_save").PerformClick()
                 Assert.Equal("操作成功!", Messages.Last())
                 Assert.False(one.Opened)
@@ -292,6 +306,14 @@ Public Class MetersTests
                 Assert.True(CBool(records.Rows(row)("确认")))
                 Assert.True(records.Rows(row).Locked)
                 Assert.False(OO_00oOO.DataTables("公摊管理").HasChanges)
+
+                ' Opened again, the building's fee lists the years recorded and shows that year's records.
+                f.Close()
+                MeterManagement().Controls("公摊").PerformClick()
+                f.Controls("Comb_选楼房").Value = "A座"
+                Assert.Equal(CStr(Date.Today.Year), f.Controls("comb_xnf").Value)
+                Assert.StartsWith("费用ID = 1and 记录日期 >= #", records.Filter)
+                Assert.Equal({100.0}, records.Rows.Select(Function(r) CDbl(r("总表用量"))))
                 CloseProject()
             End Sub)
     End Sub
@@ -366,6 +388,51 @@ Public Class MetersTests
                 Assert.Equal(1, Batch.Rows.Count)
                 EditCell(Batch, 0, "dushu", 999)
                 Assert.Equal(130.0, CDbl(Batch.Rows(0)("dushu")))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AMonthCellTipsItsReadingsAndADoubleClickOpensTheRoomsReadings()
+        Run(Sub()
+                ThisYearsReadings()
+                Dim stats As Table = OO_00oOO.Tables("水电管理_抄表统计")
+                Dim row As Integer = stats.FindRow("fwName = '102'")
+                Dim g As DataGridView = stats.Grid
+                Dim cell As New DataGridViewCellEventArgs(g.Columns(CStr(Date.Today.Month)).Index, row)
+                GetType(DataGridView).GetMethod("OnCellMouseEnter", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {cell})
+                Assert.Equal("   抄表日期: " & Date.Today & "   读数: 165     " & vbCrLf, g.Rows(row).Cells(cell.ColumnIndex).ToolTipText)
+
+                stats.Position = row
+                DoubleClickCell(stats, row, "fwName")
+                Assert.Equal("102", OO_00oOO.Tables("fangwuTable").Current("fwName"))
+                Assert.True(Form("临时抄表").Opened)
+                Dim picker As Table = OO_00oOO.Tables("临时抄表_Table1")
+                Assert.Equal({120.0, 165.0}, Enumerable.Range(0, picker.Rows.Count).Select(Function(i) CDbl(picker.Rows(i)("dushu"))).OrderBy(Function(v) v))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub EachBuildingsSharedFeesAreListedAnewSoARecordTakesThePickedFee()
+        Run(Sub()
+                OpenProject()
+                ' Fee IDs (senID) count up over a building's rooms' fees, so each building has a room.
+                For Each name As String In {"A座", "B座"}
+                    Dim b As Integer = Given.Building(name, 0)
+                    Given.Rooms(b, Given.Floor(b, "1层"), 20, "单间", name & "101")
+                Next
+                SharedMeterFees("A座", "水费")
+                SharedMeterFees("B座", "水费", "电费")
+                MeterManagement().Controls("公摊").PerformClick()
+                Dim f As WinForm.Form = Form("公摊管理")
+                f.Controls("Comb_选楼房").Value = "A座"
+                f.Controls("Comb_选楼房").Value = "B座"
+                Assert.Equal("水费 (2 元/立方 )|电费 (2 元/度 )", f.Controls("comb_xyb").ComboList)
+                f.Controls("comb_xyb").SelectedIndex = 1
+                f.Controls("新增").PerformClick()
+                Dim record As Row = OO_00oOO.Tables("公摊管理").Current
+                Assert.Equal({"电费", "2"}, {CStr(record("仪表名称")).Trim(), CStr(record("费用ID"))})
                 CloseProject()
             End Sub)
     End Sub
