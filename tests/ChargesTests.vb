@@ -7,11 +7,12 @@ Public Class ChargesTests
         Return OO_00oOO.Forms(form).Controls(name)
     End Function
 
-    ''' <summary>Room 101 (50 ㎡) of building A栋 let to 张三; the building's fees, set on 基础设置's fee
-    ''' page as a user does: 租金 (1000 a month), 物业费 (2 a ㎡) and 押金 (500).</summary>
-    Private Shared Function RentedRoom() As Integer
+    ''' <summary>Room 101 (50 ㎡) of building A栋 let to 张三 (and the rooms named after it, let to 李四); the
+    ''' building's fees, set on 基础设置's fee page as a user does: 租金 (1000 a month), 物业费 (2 a ㎡) and 押金 (500).</summary>
+    Private Shared Function RentedRoom(ParamArray others() As String) As Integer
         Dim building As Integer = Given.Building("A栋", 0)
-        Dim room As Integer = Given.Rooms(building, Given.Floor(building, "1层"), 50, "住宅", "101")(0)
+        Dim rooms As Integer() = Given.Rooms(building, Given.Floor(building, "1层"), 50, "住宅", {"101"}.Concat(others).ToArray())
+        Dim room As Integer = rooms(0)
         Dim f As WinForm.Form = OO_00oOO.Forms("基础设置")
         f.Controls("TabControl1").SelectedIndex = f.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
         Dim master As Table = OO_00oOO.Tables("基础设置_FreeTable")
@@ -24,6 +25,9 @@ Public Class ChargesTests
             master.Current("OKfree") = True
         Next
         Given.Tenant(room, "张三")
+        For Each other As Integer In rooms.Skip(1)
+            Given.Tenant(other, "李四")
+        Next
         Return room
     End Function
 
@@ -232,31 +236,52 @@ Public Class ChargesTests
             End Sub)
     End Sub
     <Fact>
-    Public Sub TheRentSheetListsRentedRoomsNotChargedThisMonthAndTheReviewTicksTheUnpostedCharges()
+    Public Sub TheRentSheetsConfirmedRoomsAreChargedRowByRowAndTheReviewTicksTheUnpostedCharges()
         Run(Sub()
                 OpenProject()
-                Dim room As Integer = RentedRoom()
+                Dim room As Integer = RentedRoom("102")
+                Dim other As Integer = CInt(OO_00oOO.DataTables("fangwuTable").Find("fwName = '102'")("ID"))
                 OO_00oOO.Forms("批量收房租").Open()
                 Control("批量收房租", "Comb_lf").Value = "A栋"
                 Dim sheet As Table = OO_00oOO.Tables("批量收房租_Table1")
-                Assert.Equal(1, sheet.Rows.Count)
-                Assert.Equal({"101", "张三"}, {sheet.Rows(0)("房间名称"), sheet.Rows(0)("租户名称")})
                 Dim rent As String = CStr(OO_00oOO.DataTables("CostSetting").Find("freeName = '租金' And lfID = 0")("senID"))
-                Assert.Equal(1000.0, sheet.Rows(0)(rent))
-                Control("批量收房租", "收费确认").Checked = True
-                Assert.True(CBool(sheet.Rows(0)("收费确认")))
-                Assert.True(OO_00oOO.Forms("批量记账确认").Opened)
+                Assert.Equal({"101:张三:1000:0000001", "102:李四:1000:0000002"}, sheet.Rows.Select(Function(r) r("房间名称") & ":" & r("租户名称") & ":" & r(rent) & ":" & r("流水号")))
 
-                Given.Charge(room, "0000001", "租金", 1)
+                ' 查找记录 picks the first row's room; 全部确认 ticks the rows and opens its charge.
+                sheet.Position = 0
+                Control("批量收房租", "查找记录").PerformClick()
+                Control("批量收房租", "收费确认").Checked = True
+                Assert.All(sheet.Rows, Sub(r) Assert.True(CBool(r("收费确认"))))
+                Dim chargeShown = Sub(charged As Integer)
+                                      Dim fees As Table = OO_00oOO.Tables("批量记账确认_ChTable")
+                                      Assert.Equal({"租金:" & charged, "物业费:" & charged}, fees.Rows.Select(Function(r) r("freeName") & ":" & r("roomID")))
+                                      Given.ClickCell(fees, 0, "select")
+                                      Given.EditCell(fees, 0, "shuliang", 1)
+                                      Dim serial As String = Control("批量记账确认", "流水号").Text
+                                      Control("批量记账确认", "确认").PerformClick()
+                                      Assert.Equal("记账成功!", Messages.Last())
+                                      Dim header As DataRow = OO_00oOO.DataTables("Waterfee").Find("Serial = '" & serial & "'")
+                                      Assert.Equal({charged, 1000.0}, {header("roomID"), header("Receivable")})
+                                      Assert.Equal({"租金:1000:" & charged}, Lines(serial).Select(Function(r) r("freeName") & ":" & r("xiaoji") & ":" & r("roomID")))
+                                  End Sub
+                ' No late fee is set for the room: 滞纳金 is refused and flips back.
+                Control("批量记账确认", "滞纳金").Checked = True
+                Assert.Equal("未设置滞纳金费用项目 , 请到基础设置中设置!", Messages.Last())
+                Assert.False(Control("批量记账确认", "滞纳金").Checked)
+                chargeShown(room)
+                ' 确认 closes the form; opened again as 全部确认 opens it, 切换房间 goes on to the next row's room.
+                OO_00oOO.Forms("批量记账确认").Open()
+                Control("批量记账确认", "切换房间").PerformClick()
+                chargeShown(other)
                 Control("批量收房租", "btn_本月查询").PerformClick()
                 Assert.Equal(0, sheet.Rows.Count)
 
                 OO_00oOO.Forms("批量审查打单").Open()
                 Dim review As Table = OO_00oOO.Tables("批量审查打单_Table_shenhe")
-                Assert.Equal({"0000001"}, review.Rows.Select(Function(r) CStr(r("Serial"))))
+                Assert.Equal({"0000001", "0000002"}, review.Rows.Select(Function(r) CStr(r("Serial"))))
                 Answer(DialogResult.Yes)
                 Control("批量审查打单", "进账").PerformClick()
-                Assert.True(CBool(review.Rows(0)("确认进账")))
+                Assert.All(review.Rows, Sub(r) Assert.True(CBool(r("确认进账"))))
                 Control("批量审查打单", "进账").PerformClick()
                 Assert.Equal("没有需要审核的费用", Messages.Last())
                 CloseProject()

@@ -233,6 +233,16 @@ Partial Public Module UserCode
         End If
 
     End Sub
+    Public Sub BatchRent_FindClick(ByVal e As Foxtable.ControlEventArgs)  '查找记录_鼠标单击
+        ' The rent sheet's current row picks its room and contract in the main tables, which
+        ' 批量记账确认 charges.
+        Dim 房租表 As Table = ThisApplication.Tables(e.Form.Name & "_Table1")
+        If 房租表.Current Is Nothing Then Exit Sub
+        Dim 房间表 As Table = ThisApplication.Tables("fangwuTable")
+        Dim 租赁管理表 As Table = ThisApplication.Tables("RentManagement")
+        房间表.Position = 房间表.FindRow(房间表.DataTable.Find("ID = " & 房租表.Current("房间ID")))
+        租赁管理表.Position = 租赁管理表.FindRow(租赁管理表.DataTable.Find("ID = " & 房租表.Current("合同ID")))
+    End Sub
     Public Sub CustomerInfoForm_Load(ByVal e As Foxtable.ControlEventArgs)    '客户信息窗体_Load
         Dim builder As New DataTableBuilder("客户")
         With builder

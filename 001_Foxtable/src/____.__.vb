@@ -170,8 +170,9 @@ Partial Public Module UserCode
     Sub AWd4zAsdsEtkU6NFh(ByVal e As Foxtable.ControlEventArgs)
 
         Dim costRow As DataRow = DataTables("CostSetting").Find("freeType = '滞纳金' and roomID = " & Tables("fangwuTable").Current.Item("ID"))
-        If costRow Is Nothing Then
-            ' The checkbox is flipped back, so it does not show a late fee that cannot be stored.
+        If costRow Is Nothing AndAlso e.Sender.Checked Then
+            ' The checkbox is flipped back, so it does not show a late fee that cannot be stored
+            ' (the unchecking raises this again, which then only refreshes).
             e.Sender.Checked = Not (e.Sender.Checked)
             MessageBox.Show("未设置滞纳金费用项目 , 请到基础设置中设置!")
         Else
