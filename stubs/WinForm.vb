@@ -251,7 +251,7 @@ Namespace Foxtable.WinForm
                 c.Unbind()
             Next
             ' A closed form's grids let go of their rows (a built table is emptied and remade on the next opening).
-            For Each t As Table In Items.Values.OfType(Of Table)()
+            For Each t As Table In Items.Values.OfType(Of Table)().Where(Function(x) x.Def.@MainTable Is Nothing)
                 Dim view As IDisposable = TryCast(t.Table.Binding.DataSource, IDisposable)
                 t.Table.Binding.DataSource = Nothing
                 view?.Dispose()
