@@ -155,11 +155,10 @@ Public Class MetersTests
             End Sub)
     End Sub
 
-    ''' <summary>Opens 抄表 on the batch row of the room in the mode that 批量抄表's btn_sx names (no code sets that text: README).</summary>
+    ''' <summary>Opens 抄表 on the batch row of the room with the 抄表方式 item of that mode.</summary>
     Private Shared Function OneReading(room As String, mode As String) As WinForm.Form
         Batch.Position = Batch.FindRow("roomName = '" & room & "'")
-        Form("批量抄表").Controls("btn_sx").Text = mode
-        Form("批量抄表").Controls("btn_抄表").PerformClick()
+        Form("批量抄表").Strips("抄表方式").Items(mode).PerformClick()
         Assert.Equal(mode, Form("抄表").Text)
         Assert.Equal(room, Form("抄表").Controls("房间名称").Value)
         Return Form("抄表")

@@ -349,6 +349,11 @@ Partial Public Module UserCode
             item.Tag = room
         Next
     End Sub
+    Public Sub MeterMode_StripItemClick(ByVal e As Foxtable.StripItemEventArgs)  '抄表方式_点击后
+        ' The item's text is the mode that the 抄表 form takes from btn_sx's text when it opens.
+        e.Form.Controls("btn_sx").Text = e.StripItem.Text
+        ThisApplication.Forms("抄表").Open()
+    End Sub
     Public Sub PostEntry_Click(ByVal e As Foxtable.ControlEventArgs)   '进账_鼠标单击
         ' True only when at least one row still has 确认进账 unset; once every row is posted, a
         ' further click shows the nothing-to-review message instead.
