@@ -111,7 +111,7 @@ Public Class WalkTests
                 Assert.Equal("发放成功!", Messages.Last())
                 Assert.Equal(CInt(contract("ID")), CInt(OO_00oOO.DataTables("门匙管理").Find("门匙类型 = '传统钥匙'")("合同ID")))
 
-                ' Every report: 财务中心's tabs, 收费统计, 待办提醒, 家具统计.
+                ' Every report: 财务中心's tabs, 收费统计, 待办提醒, 水电管理 (opened anew: it lists the years read as it opens), 家具统计.
                 top.Controls("Btn_财务中心").PerformClick()
                 For i As Integer = 0 To 6
                     Control("财务中心", "TabControl1").SelectedIndex = i
@@ -128,6 +128,12 @@ Public Class WalkTests
                 Assert.True(OO_00oOO.Forms("收费统计").Opened)
                 top.Controls("Btn_待办提醒").PerformClick()
                 Assert.Equal(1.0, CDbl(OO_00oOO.Tables("待办提醒_Tab_待办提醒").Rows.First(Function(r) CStr(r("提醒项目")) = "已出租房间数量 :")("数量")))
+                OO_00oOO.Forms("水电管理").Close()
+                top.Controls("Btn_水电管理").PerformClick()
+                Control("水电管理", "comb_xnf").Value = CStr(Date.Today.Year)
+                Control("水电管理", "btn_cx").PerformClick()
+                Dim meters As Table = OO_00oOO.Tables("水电管理_抄表统计")
+                Assert.Equal(130.0, CDbl(meters.Rows(meters.FindRow("fwName = '101'"))(CStr(Date.Today.Month))))
                 top.Controls("Btn_家具统计").PerformClick()
                 Assert.True(OO_00oOO.Forms("家具统计").Opened)
 
@@ -155,6 +161,8 @@ Public Class WalkTests
                 Assert.Equal("退房成功!", Messages.Last())
                 Assert.Equal("退房", contract("ContractStatus"))
                 Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("rentalState")))
+                Control("日常管理", "Btn_状态检查").PerformClick()
+                Assert.Equal({"101:wz", "102:wz"}, DirectCast(Control("日常管理", "fwLvw"), WinForm.ListView).Rows.Select(Function(r) r.Text & ":" & r.ImageKey))
 
                 ' The idle lock, set to a minute, closes the screen.
                 OO_00oOO.ConfigBar.Items("锁屏管理").PerformClick()
