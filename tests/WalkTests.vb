@@ -150,6 +150,7 @@ Public Class WalkTests
                 Dim printed As String = String.Join("", IO.Directory.GetFiles(IO.Path.Combine(folder, "Print")).Select(Function(p) IO.File.ReadAllText(p)))
                 Assert.Contains("流水号: 0000002", printed)
                 Assert.Contains("租户: 张三", printed)
+                Assert.Contains("租金: 1000 元/月" & vbLf & "押金: 500", printed)
 
                 ' Check-out, normal: the deposit is back, so the room is freed.
                 Given.Pick(room)
