@@ -19,7 +19,7 @@ Public Class WalkTests
                 Dim settings As WinForm.Form = OO_00oOO.Forms("基础设置")
                 settings.Controls("TabControl1").SelectedIndex = settings.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
                 Dim master As Table = OO_00oOO.Tables("基础设置_FreeTable")
-                For Each fee As Object() In {New Object() {"租金", 1000}, New Object() {"水费", 2}, New Object() {"押金", 500}}
+                For Each fee As Object() In {New Object() {"租金", 1000}, New Object() {"物业费", 2}, New Object() {"水费", 2}, New Object() {"押金", 500}}
                     Answer(DialogResult.Yes)
                     settings.Controls("新增费用").PerformClick()
                     master.Position = master.FindRow("lfID = 0 And freeName Is Null")
@@ -27,7 +27,7 @@ Public Class WalkTests
                     master.Current("Price") = fee(1)
                     master.Current("OKfree") = True
                 Next
-                Assert.Equal(6, OO_00oOO.DataTables("CostSetting").Select("lfID <> 0 And OKfree = True").Count)
+                Assert.Equal(8, OO_00oOO.DataTables("CostSetting").Select("lfID <> 0 And OKfree = True").Count)
                 settings.Close()
 
                 ' Booking 101 from 订房管理 (日常管理's building), then checking 张三 in two months ago.
@@ -70,13 +70,13 @@ Public Class WalkTests
                 Next
                 Assert.Equal({100.0, 130.0}, OO_00oOO.DataTables("yibiao").Select("roomID = " & room, "addDate").Select(Function(r) CDbl(r("dushu"))))
 
-                ' A posted charge (租金 and the 30 of 水费; the booking's 订金 took serial 0000001), then a refund of 200.
+                ' A posted charge (租金, 物业费 on 50 ㎡ and the 30 of 水费; the booking's 订金 took serial 0000001), then a refund of 200.
                 Given.Pick(room)
                 OO_00oOO.Forms("记账-收费").Open()
                 Control("记账-收费", "收费免审").Checked = True
-                Given.Charge(room, "0000002", "租金", 1, "水费", 30)
+                Given.Charge(room, "0000002", "租金", 1, "物业费", 1, "水费", 30)
                 Assert.Equal("收费成功!", Messages.Last())
-                Assert.Equal(1060.0, CDbl(OO_00oOO.DataTables("Waterfee").Find("Serial = '0000002'")("Receivable")))
+                Assert.Equal(1160.0, CDbl(OO_00oOO.DataTables("Waterfee").Find("Serial = '0000002'")("Receivable")))
                 menu("退费记账").PerformClick()
                 Control("记账-退费", "增加").PerformClick()
                 Given.EditCell(OO_00oOO.Tables("记账-退费_tfTable"), 0, "freeName", "租金")
@@ -123,7 +123,7 @@ Public Class WalkTests
                 Control("财务中心", "Btn_审核进账").PerformClick()
                 Dim charges As Table = OO_00oOO.Tables("Waterfee")
                 charges.Position = charges.FindRow("Serial = '0000002'")
-                Assert.Equal(1060.0, CDbl(charges.Current("paid")))
+                Assert.Equal(1160.0, CDbl(charges.Current("paid")))
                 top.Controls("Btn_收费统计").PerformClick()
                 Assert.True(OO_00oOO.Forms("收费统计").Opened)
                 top.Controls("Btn_待办提醒").PerformClick()
@@ -150,7 +150,7 @@ Public Class WalkTests
                 Dim printed As String = String.Join("", IO.Directory.GetFiles(IO.Path.Combine(folder, "Print")).Select(Function(p) IO.File.ReadAllText(p)))
                 Assert.Contains("流水号: 0000002", printed)
                 Assert.Contains("租户: 张三", printed)
-                Assert.Contains("租金: 1000 元/月" & vbLf & "押金: 500", printed)
+                Assert.Contains("租金: 1000 元/月" & vbLf & "押金: 500" & vbLf & "物业费: 2" & vbLf, printed)
 
                 ' Check-out, normal: the deposit is back, so the room is freed.
                 Given.Pick(room)

@@ -240,9 +240,9 @@ Partial Public Module UserCode
     '==动态绑定物业费单元格的值==
     Public Sub ATXNWz1TJCMhFjIJX(ByVal e As Foxtable.FormattingEventArgs)
         Dim cst As Table = OO_00oOO.Tables.Item("CostSetting")
-        ' The cell shows the 押金 price from CostSetting for the current room. When no such row
+        ' The cell shows the 物业费 price from CostSetting for the current room. When no such row
         ' exists, the cell keeps its own text.
-        Dim costRow As Foxtable.DataRow = cst.DataTable.Find("roomID = " & OO_00oOO.Tables.Item("fangwuTable").Current.Item("ID") & "and freeName = '押金'")
+        Dim costRow As Foxtable.DataRow = cst.DataTable.Find("roomID = " & OO_00oOO.Tables.Item("fangwuTable").Current.Item("ID") & "and freeName = '物业费'")
         If costRow IsNot Nothing Then
             e.Text = costRow.Item("Price")
         End If
