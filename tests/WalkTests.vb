@@ -111,7 +111,7 @@ Public Class WalkTests
                 Assert.Equal("发放成功!", Messages.Last())
                 Assert.Equal(CInt(contract("ID")), CInt(OO_00oOO.DataTables("门匙管理").Find("门匙类型 = '传统钥匙'")("合同ID")))
 
-                ' Every report: 财务中心's tabs, 收费统计, 待办提醒, 水电管理 (opened anew: it lists the years read as it opens), 家具统计.
+                ' Every report: 财务中心's tabs, 收费统计, 待办提醒, 水电管理 (opened anew: it lists the years read as it opens) and its analysis, 家具统计.
                 top.Controls("Btn_财务中心").PerformClick()
                 For i As Integer = 0 To 6
                     Control("财务中心", "TabControl1").SelectedIndex = i
@@ -125,7 +125,7 @@ Public Class WalkTests
                 charges.Position = charges.FindRow("Serial = '0000002'")
                 Assert.Equal(1160.0, CDbl(charges.Current("paid")))
                 top.Controls("Btn_收费统计").PerformClick()
-                Assert.True(OO_00oOO.Forms("收费统计").Opened)
+                Assert.Equal("已进账收入总计 : 1960 元", Control("收费统计", "TopicBar1").Pages("今日收费统计").Links(0).Text)
                 top.Controls("Btn_待办提醒").PerformClick()
                 Assert.Equal(1.0, CDbl(OO_00oOO.Tables("待办提醒_Tab_待办提醒").Rows.First(Function(r) CStr(r("提醒项目")) = "已出租房间数量 :")("数量")))
                 OO_00oOO.Forms("水电管理").Close()
@@ -134,6 +134,10 @@ Public Class WalkTests
                 Control("水电管理", "btn_cx").PerformClick()
                 Dim meters As Table = OO_00oOO.Tables("水电管理_抄表统计")
                 Assert.Equal(130.0, CDbl(meters.Rows(meters.FindRow("fwName = '101'"))(CStr(Date.Today.Month))))
+                meters.Position = meters.FindRow("fwName = '101'")
+                OO_00oOO.Forms("水电管理").Strips("抄表管理").Items("水电分析").PerformClick()
+                Control("单房水电分析", "Button1").PerformClick()
+                Assert.Equal(130.0, CDbl(DirectCast(Control("单房水电分析", "Chart1"), WinForm.Chart).SeriesList.First().Y(Date.Today.Month)))
                 top.Controls("Btn_家具统计").PerformClick()
                 Assert.True(OO_00oOO.Forms("家具统计").Opened)
 
