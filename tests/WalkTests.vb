@@ -12,10 +12,11 @@ Public Class WalkTests
                 Dim top As WinForm.Form = OO_00oOO.Forms("Top")
                 Dim menu As WinForm.StripItems = OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items
 
-                ' Set-up: building, floor, rooms; fees on the building's fee page.
-                Dim b As Integer = Given.Building("A栋", 1)
-                Dim floor As Integer = CInt(OO_00oOO.DataTables("fangwuTable").Find("fuID = " & b)("ID"))
-                Dim room As Integer = Given.Rooms(b, floor, 50, "单间", "101", "102")(0)
+                ' Set-up: a building, two floors, rooms; fees on the building's fee page.
+                Dim b As Integer = Given.Building("A栋", 2)
+                Dim floors As Integer() = OO_00oOO.DataTables("fangwuTable").Select("fuID = " & b, "ID").Select(Function(r) CInt(r("ID"))).ToArray()
+                Dim room As Integer = Given.Rooms(b, floors(0), 50, "单间", "101", "102")(0)
+                Given.Rooms(b, floors(1), 30, "单间", "201")
                 Dim settings As WinForm.Form = OO_00oOO.Forms("基础设置")
                 settings.Controls("TabControl1").SelectedIndex = settings.Controls("TabControl1").TabPages.IndexOfKey("费用管理")
                 Dim master As Table = OO_00oOO.Tables("基础设置_FreeTable")
@@ -27,7 +28,7 @@ Public Class WalkTests
                     master.Current("Price") = fee(1)
                     master.Current("OKfree") = True
                 Next
-                Assert.Equal(8, OO_00oOO.DataTables("CostSetting").Select("lfID <> 0 And OKfree = True").Count)
+                Assert.Equal(12, OO_00oOO.DataTables("CostSetting").Select("lfID <> 0 And OKfree = True").Count)
                 settings.Close()
 
                 ' Booking 101 from 订房管理 (日常管理's building), then checking 张三 in two months ago.
@@ -167,7 +168,7 @@ Public Class WalkTests
                 Assert.Equal("退房", contract("ContractStatus"))
                 Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("rentalState")))
                 Control("日常管理", "Btn_状态检查").PerformClick()
-                Assert.Equal({"101:wz", "102:wz"}, DirectCast(Control("日常管理", "fwLvw"), WinForm.ListView).Rows.Select(Function(r) r.Text & ":" & r.ImageKey))
+                Assert.Equal({"101:wz", "102:wz", "201:wz"}, DirectCast(Control("日常管理", "fwLvw"), WinForm.ListView).Rows.Select(Function(r) r.Text & ":" & r.ImageKey))
 
                 ' The idle lock, set to a minute, closes the screen.
                 OO_00oOO.ConfigBar.Items("锁屏管理").PerformClick()
