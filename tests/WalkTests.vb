@@ -179,6 +179,14 @@ Public Class WalkTests
                 Assert.True(OO_00oOO.Forms("锁屏界面").Opened)
                 Assert.False(OO_00oOO.Forms("日常管理").Opened)
                 CloseProject()
+
+                ' All of it is saved.
+                Dim saved As New System.Data.DataSet
+                saved.ReadXml(IO.Path.Combine(folder, "Source", "Data", "lorvedexData.mdb"), System.Data.XmlReadMode.ReadSchema)
+                Assert.Equal(5, saved.Tables("Waterfee").Rows.Count)
+                Assert.Equal({"退房"}, saved.Tables("RentManagement").Rows.Cast(Of System.Data.DataRow)().Select(Function(r) CStr(r("ContractStatus"))))
+                Assert.Equal(2, saved.Tables("yibiao").Rows.Count)
+                Assert.Equal(1, saved.Tables("门匙管理").Rows.Count)
             End Sub)
     End Sub
 End Class
