@@ -251,7 +251,12 @@ Namespace Foxtable.WinForm
                 c.Unbind()
             Next
             ' A closed form's grids let go of their rows (a built table is emptied and remade on the next opening).
-            For Each t As Table In Items.Values.OfType(Of Table)().Where(Function(x) x.Def.@MainTable Is Nothing)
+            For Each t As Table In Items.Values.OfType(Of Table)()
+                If t.Def.@MainTable IsNot Nothing Then
+                    ' A main table shown in the form gets back the filter it had.
+                    t.Table.Filter = t.KeptFilter
+                    Continue For
+                End If
                 Dim view As IDisposable = TryCast(t.Table.Binding.DataSource, IDisposable)
                 t.Table.Binding.DataSource = Nothing
                 view?.Dispose()

@@ -1026,11 +1026,14 @@ Namespace Foxtable.WinForm
     Public Class Table
         Inherits ControlBase
         Public ReadOnly Property Table As Foxtable.Table
+        ''' <summary>A main table's filter as the form found it; the form gives it back when it closes.</summary>
+        Friend KeptFilter As String
 
         Friend Overrides Function MakeBase() As SWF.Control
             If Def.@MainTable IsNot Nothing Then
                 ' A main table shown in the form: a second grid over its rows, filter and current row, whose cell clicks are the table's.
                 _Table = OO_00oOO.Tables(Def.@MainTable)
+                KeptFilter = _Table.Filter
                 Dim g As New SWF.DataGridView With {.DataSource = _Table.Binding, .AllowUserToAddRows = False, .Width = 700, .Height = 260}
                 AddHandler g.CellClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then _Table.RaiseCell("Click", e.RowIndex, e.ColumnIndex)
                 Return g

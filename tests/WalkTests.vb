@@ -118,10 +118,9 @@ Public Class WalkTests
                     Control("财务中心", "TabControl1").SelectedIndex = i
                 Next
                 Assert.Equal({"0000001", "0000002", "0000004", "0000005"}, OO_00oOO.Tables("财务中心_Table_按流水").Rows.Select(Function(r) CStr(r("流水号"))))
-                ' 审核进账 shows the main table Waterfee: its filter stays there, so the charge is picked among the posted ones.
+                ' 审核进账 shows the main table Waterfee (its unposted charges); closed, 财务中心 gives it back its filter.
                 Control("财务中心", "TabControl1").SelectedIndex = 0
-                Control("财务中心", "Tree_状态").SelectedNode = Control("财务中心", "Tree_状态").Nodes(1)
-                Control("财务中心", "Btn_审核进账").PerformClick()
+                OO_00oOO.Forms("财务中心").Close()
                 Dim charges As Table = OO_00oOO.Tables("Waterfee")
                 charges.Position = charges.FindRow("Serial = '0000002'")
                 Assert.Equal(1160.0, CDbl(charges.Current("paid")))
