@@ -20,6 +20,15 @@ Namespace Foxtable
             t.Registered = True
             If t.DataTable IsNot Nothing Then t.Raise("AfterLoadTableSetting", New TableEventArgs With {.Table = t})
         End Sub
+
+        ''' <summary>A main table shown in a form is found under the form's name for it too (form_control).</summary>
+        Friend ReadOnly Aliases As New Dictionary(Of String, Table)(StringComparer.OrdinalIgnoreCase)
+
+        Default Public Shadows ReadOnly Property Item(name As Object) As Table
+            Get
+                Return If(Aliases.ContainsKey(CStr(name)), Aliases(CStr(name)), MyBase.Item(name))
+            End Get
+        End Property
     End Class
 
     Public Class Table

@@ -92,13 +92,13 @@ Namespace Foxtable.WinForm
 
         ''' <summary>Calls the handler the definition names for the event; returns the args it got.</summary>
         Friend Function Raise(evt As String, ParamArray values() As Object) As Object
-            Dim e As Object = Fire(Def.Attribute(evt)?.Value, Owner, Me, values)
+            ' A click remakes the tables its Refill names first, so that its handler sees them.
             If evt = "Click" AndAlso Owner IsNot Nothing Then
                 For Each t As Table In Owner.Items.Values.OfType(Of Table)().Where(Function(x) If(x.Def.@Refill, "").Split(" "c).Contains(Def.@Name)).ToList()
                     t.Refill()
                 Next
             End If
-            Return e
+            Return Fire(Def.Attribute(evt)?.Value, Owner, Me, values)
         End Function
 
         ''' <summary>After a change of value: writes it to the bound column and raises ValueChanged.</summary>
@@ -1034,6 +1034,9 @@ Namespace Foxtable.WinForm
                 ' A main table shown in the form: a second grid over its rows, filter and current row, whose cell clicks are the table's.
                 _Table = OO_00oOO.Tables(Def.@MainTable)
                 KeptFilter = _Table.Filter
+                OO_00oOO.Tables.Aliases(Owner.Name & "_" & Def.@Name) = _Table
+                ' With a Where and no button to refill it, it shows the rows Where picks as the form opens.
+                If Def.@Where IsNot Nothing AndAlso Def.@Refill Is Nothing Then Refill()
                 Dim g As New SWF.DataGridView With {.DataSource = _Table.Binding, .AllowUserToAddRows = False, .Width = 700, .Height = 260}
                 AddHandler g.CellClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then _Table.RaiseCell("Click", e.RowIndex, e.ColumnIndex)
                 Return g

@@ -54,7 +54,7 @@ Public Class ChargesTests
                 OpenProject()
                 Dim room As Integer = RentedRoom()
                 Given.Pick(room)
-                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("收费记账").PerformClick()
+                Given.Menu("收费记账")
                 Dim fees As Table = OO_00oOO.Tables("记账-收费_ChTable")
                 Assert.Equal({"租金", "物业费"}, fees.Rows.Select(Function(r) CStr(r("freeName"))))
                 Control("记账-收费", "确认").PerformClick()
@@ -98,7 +98,7 @@ Public Class ChargesTests
     Public Sub ARefundWritesANegativeHeaderAndLinesTotalledFromTheRefundLines()
         Run(Sub()
                 OpenCharged()
-                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("退费记账").PerformClick()
+                Given.Menu("退费记账")
                 Dim refund As Table = OO_00oOO.Tables("记账-退费_tfTable")
                 Control("记账-退费", "增加").PerformClick()
                 Given.EditCell(refund, 0, "freeName", "租金")
@@ -129,12 +129,12 @@ Public Class ChargesTests
                 Dim building As Integer = CInt(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("louID"))
                 Dim free As Integer = Given.Rooms(building, CInt(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("fuID")), 30, "住宅", "102")(0)
                 OO_00oOO.Tables("fangwuTable").Position = OO_00oOO.Tables("fangwuTable").FindRow("ID = " & free)
-                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("押金管理").PerformClick()
+                Given.Menu("押金管理")
                 Assert.Equal("请先出租,再收取租户的押金", Messages.Last())
                 Assert.False(OO_00oOO.Forms("押金管理").Opened)
 
                 Given.Pick(room)
-                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("押金管理").PerformClick()
+                Given.Menu("押金管理")
                 Dim deposit As Table = OO_00oOO.Tables("押金管理_Table1")
                 Given.EditCell(deposit, 0, "Serial", "0000001")
                 Control("押金管理", "收取").PerformClick()
@@ -198,7 +198,8 @@ Public Class ChargesTests
                 Dim folder As String = OpenProject()
                 Dim room As Integer = RentedRoom()
                 Given.Charge(room, "0000001", "租金", 2, "物业费", 3)
-                OO_00oOO.Forms("普通票据").Open()
+                Control("房间管理", "收费详情").PerformClick()
+                Control("收费详情", "Button1").PerformClick()
                 Control("普通票据", "打印").PerformClick()
                 Dim printed As String = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(folder, "Print")).Single())
                 Assert.Contains("流水号: 0000001", printed)
@@ -206,6 +207,10 @@ Public Class ChargesTests
                 Assert.Matches("租金\t1000\t2\t2000", printed)
                 Assert.Matches("物业费\t2\t3\t300", printed)
                 Assert.Contains("应收金额: 2300", printed)
+                ' The bill (收费详情's 记账-水费账单): the room's first serial and the charge's lines.
+                Control("收费详情", "记账-水费账单").PerformClick()
+                Assert.Equal("NO . 0000001", Control("记账-水费账单", "NO").Text)
+                Assert.Equal(2, OO_00oOO.Tables("记账-水费账单_Table1").Rows.Count)
                 CloseProject()
             End Sub)
     End Sub
@@ -236,12 +241,12 @@ Public Class ChargesTests
             End Sub)
     End Sub
     <Fact>
-    Public Sub TheRentSheetsConfirmedRoomsAreChargedRowByRowAndTheReviewTicksTheUnpostedCharges()
+    Public Sub TheRentSheetsConfirmedRoomsAreChargedRowByRowAndTheReviewPostsTheUnpostedCharges()
         Run(Sub()
                 OpenProject()
                 Dim room As Integer = RentedRoom("102")
                 Dim other As Integer = CInt(OO_00oOO.DataTables("fangwuTable").Find("fwName = '102'")("ID"))
-                OO_00oOO.Forms("批量收房租").Open()
+                OO_00oOO.Forms("Top").Controls("Btn_批量收房租").PerformClick()
                 Control("批量收房租", "Comb_lf").Value = "A栋"
                 Dim sheet As Table = OO_00oOO.Tables("批量收房租_Table1")
                 Dim rent As String = CStr(OO_00oOO.DataTables("CostSetting").Find("freeName = '租金' And lfID = 0")("senID"))
@@ -269,21 +274,28 @@ Public Class ChargesTests
                 Assert.Equal("未设置滞纳金费用项目 , 请到基础设置中设置!", Messages.Last())
                 Assert.False(Control("批量记账确认", "滞纳金").Checked)
                 chargeShown(room)
-                ' 确认 closes the form; opened again as 全部确认 opens it, 切换房间 goes on to the next row's room.
-                OO_00oOO.Forms("批量记账确认").Open()
+                ' 确认 closes the form; 全部确认 (unticked and ticked again) opens it, 切换房间 goes on to the next row's room.
+                Control("批量收房租", "收费确认").Checked = False
+                Control("批量收房租", "收费确认").Checked = True
                 Control("批量记账确认", "切换房间").PerformClick()
                 chargeShown(other)
                 Control("批量收房租", "btn_本月查询").PerformClick()
                 Assert.Equal(0, sheet.Rows.Count)
 
-                OO_00oOO.Forms("批量审查打单").Open()
+                ' 批量审查打单 (Top) lists the unposted charges; 全部进账 posts them with their lines.
+                OO_00oOO.Forms("Top").Controls("Btn_批量审查打单").PerformClick()
                 Dim review As Table = OO_00oOO.Tables("批量审查打单_Table_shenhe")
                 Assert.Equal({"0000001", "0000002"}, review.Rows.Select(Function(r) CStr(r("Serial"))))
                 Answer(DialogResult.Yes)
                 Control("批量审查打单", "进账").PerformClick()
-                Assert.All(review.Rows, Sub(r) Assert.True(CBool(r("确认进账"))))
+                Assert.All(review.Rows, Sub(r) Assert.True(CBool(r("Houston"))))
+                Assert.All(Lines("0000001").Concat(Lines("0000002")), Sub(r) Assert.True(CBool(r("Houston"))))
                 Control("批量审查打单", "进账").PerformClick()
                 Assert.Equal("没有需要审核的费用", Messages.Last())
+                ' 财务中心's 按流水 counts them.
+                OO_00oOO.Forms("Top").Controls("Btn_财务中心").PerformClick()
+                Control("财务中心", "TabControl1").SelectedIndex = 5
+                Assert.Equal({"0000001", "0000002"}, OO_00oOO.Tables("财务中心_Table_按流水").Rows.Select(Function(r) CStr(r("流水号"))))
                 CloseProject()
             End Sub)
     End Sub

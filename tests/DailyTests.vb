@@ -40,18 +40,6 @@ Public Class DailyTests
         Return rooms
     End Function
 
-    ''' <summary>Right-clicks 房间管理 for its room menu and clicks the item.</summary>
-    Private Shared Sub Menu(ParamArray path() As String)
-        Dim strip As WinForm.Strip = OO_00oOO.Forms("房间管理").Strips("房间管理菜单")
-        Control("房间管理", "SplitContainer1").ShowContextStrip(0, 0, strip)
-        Dim item As WinForm.StripItem = strip.Items(path(0))
-        For i As Integer = 1 To path.Length - 1
-            item = item.Items(path(i))
-        Next
-        item.PerformClick()
-        strip.Close()
-    End Sub
-
     ''' <summary>The serials of the charges 房间管理 lists (its group rows left out).</summary>
     Private Shared Function Charges() As String()
         Return OO_00oOO.Tables("房间管理_freeTable").Rows.Where(Function(r) Not r.IsGroup).Select(Function(r) CStr(r("Serial"))).ToArray()
@@ -112,7 +100,6 @@ Public Class DailyTests
                 OpenProject()
                 Dim rooms As Integer() = RentedAndFreeRoom()
                 Given.Pick(rooms(0))
-                OO_00oOO.Forms("房间管理").Open()
                 Control("房间管理", "统计").Value = "合计所有"
                 Assert.Equal({"0000001"}, Charges())
                 Dim due As Table = OO_00oOO.Tables("房间管理_Table_应收")
@@ -121,28 +108,28 @@ Public Class DailyTests
                 Assert.True(OO_00oOO.Forms("记账-收费").Opened)
                 OO_00oOO.Forms("记账-收费").Close()
 
-                Menu("出租管理", "入住登记")
+                Given.Menu("出租管理", "入住登记")
                 Assert.Equal("合同管理", OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").Text)
                 Assert.True(OO_00oOO.Forms("合同管理").Opened)
                 OO_00oOO.Forms("合同管理").Close()
-                Menu("押金管理")
+                Given.Menu("押金管理")
                 Assert.True(OO_00oOO.Forms("押金管理").Opened)
                 OO_00oOO.Forms("押金管理").Close()
 
                 Given.Pick(rooms(1))
-                Menu("押金管理")
+                Given.Menu("押金管理")
                 Assert.Equal("请先出租,再收取租户的押金", Messages.Last())
                 Assert.False(OO_00oOO.Forms("押金管理").Opened)
-                Menu("出租管理", "入住登记")
+                Given.Menu("出租管理", "入住登记")
                 Assert.True(OO_00oOO.Forms("入住登记").Opened)
                 OO_00oOO.Forms("入住登记").Close()
 
-                Menu("视图", "预收视图")
+                Given.Menu("视图", "预收视图")
                 Dim split As WinForm.SplitContainer = Control("房间管理", "SplitContainer1")
                 Assert.True(split.Panel2.Collapsed)
                 Assert.False(split.Panel1.Collapsed)
                 Assert.Equal("预收视图", OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("视图").Text)
-                Menu("视图", "已收视图")
+                Given.Menu("视图", "已收视图")
                 Assert.True(split.Panel1.Collapsed)
                 Assert.False(split.Panel2.Collapsed)
                 CloseProject()
@@ -160,7 +147,7 @@ Public Class DailyTests
                 Given.Pick(more(0))
                 OO_00oOO.Tables("RentManagement").AddNew()
                 OO_00oOO.Tables("customerInfo").AddNew()
-                Menu("出租管理", "入住登记")
+                Given.Menu("出租管理", "入住登记")
                 Control("入住登记", "customerName").Value = "李四"
                 Control("入住登记", "Tell").Value = "13700000000"
                 Control("入住登记", "CheckInDate").Value = Date.Today.AddMonths(-2)
@@ -169,7 +156,7 @@ Public Class DailyTests
                 Control("入住登记", "Btn_Save").PerformClick()
                 ' 102 marked through 标记备注.
                 Given.Pick(rooms(1))
-                Menu("标记备注")
+                Given.Menu("标记备注")
                 Control("标记备注", "标记状态").PerformClick()
                 Assert.Equal("取消标记", Control("标记备注", "标记状态").Text)
 
@@ -193,7 +180,6 @@ Public Class DailyTests
                 OpenProject()
                 Dim rooms As Integer() = RentedAndFreeRoom()
                 Given.Pick(rooms(0))
-                OO_00oOO.Forms("房间管理").Open()
                 Control("房间管理", "统计").Value = "合计所有"
                 Dim charges As Table = OO_00oOO.Tables("Waterfee")
                 charges.Position = charges.FindRow("Serial = '0000001'")
@@ -221,7 +207,7 @@ Public Class DailyTests
                 Dim rooms As Integer() = RentedAndFreeRoom()
                 Fee(rooms(0), "押金", 500, "押金")
                 Given.Pick(rooms(0))
-                Menu("押金管理")
+                Given.Menu("押金管理")
                 Given.EditCell(OO_00oOO.Tables("押金管理_Table1"), 0, "Serial", "0000002")
                 Control("押金管理", "收取").PerformClick()
                 OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
@@ -275,7 +261,6 @@ Public Class DailyTests
                 OpenProject()
                 Dim rooms As Integer() = RentedAndFreeRoom()
                 Given.Pick(rooms(1))
-                OO_00oOO.Forms("房间管理").Open()
                 For Each button As String In {"临时抄表", "押金管理", "费用查询"}
                     Control("房间管理", button).PerformClick()
                     Assert.Equal("该房间还没出租,不可操作", Messages.Last())
@@ -286,7 +271,6 @@ Public Class DailyTests
                 OO_00oOO.Forms("房间管理").Close()
 
                 Given.Pick(rooms(0))
-                OO_00oOO.Forms("房间管理").Open()
                 Dim due As Table = OO_00oOO.Tables("房间管理_Table_应收")
                 Dim doubleClick As Reflection.MethodInfo = GetType(Windows.Forms.DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
                 doubleClick.Invoke(due.Grid, {New Windows.Forms.DataGridViewCellEventArgs(0, 1)})
@@ -336,6 +320,31 @@ Public Class DailyTests
     End Sub
 
     <Fact>
+    Public Sub APickedRoomIsLocatedWithItsContractAndTenantIn房间管理()
+        Run(Sub()
+                OpenProject()
+                Dim rooms As Integer() = RentedAndFreeRoom()
+                ' The free room 102, picked in the list: current, with a blank contract, and no charges shown.
+                Given.Pick(rooms(1))
+                Assert.Equal(rooms(1), CInt(OO_00oOO.Tables("fangwuTable").Current("ID")))
+                Assert.True(OO_00oOO.Tables("RentManagement").Current.IsNull("roomID"))
+                Assert.Empty(Charges())
+                Assert.StartsWith("该房间已空置了", CStr(Control("房间管理", "空置管理").Text))
+                ' 101, double-clicked on the table page: its contract and tenant, its charge, its receivables.
+                Dim table As Table = OO_00oOO.Tables("日常管理_房屋情况表")
+                table.Position = table.FindRow("房间ID = " & rooms(0))
+                Dim g As DataGridView = table.Grid
+                GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(0, table.Position)})
+                Assert.Equal(rooms(0), CInt(OO_00oOO.Tables("fangwuTable").Current("ID")))
+                Assert.Equal("张三", OO_00oOO.Tables("customerInfo").Current("customerName"))
+                Assert.Equal(rooms(0), CInt(OO_00oOO.Tables("RentManagement").Current("roomID")))
+                Assert.Equal({"0000001"}, Charges())
+                Assert.Equal(2, OO_00oOO.Tables("房间管理_Table_应收").Rows.Count)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub NavigationPagesSetTheActionButtonResetTheSearchAndOpenTheirForms()
         Run(Sub()
                 OpenProject()
@@ -347,6 +356,8 @@ Public Class DailyTests
                 Assert.Equal("订房管理", Control("日常管理", "操作按钮").Text)
                 Assert.Equal("订房管理", Control("日常管理", "选择说明").Text)
                 Assert.Equal("输入房号,租客姓名或电话查找", Control("日常管理", "TextBox1").Text)
+                Control("日常管理", "操作按钮").PerformClick()
+                Assert.True(OO_00oOO.Forms("订房管理").Opened)
                 tree.SelectedNode = tree.Nodes(0)
                 Assert.False(Control("日常管理", "操作按钮").Visible)
                 tree.SelectedNode = tree.Nodes(3)

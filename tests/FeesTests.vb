@@ -79,7 +79,8 @@ Public Class FeesTests
                 Assert.Equal({500.0, 500.0, 500.0}, {price(rooms(0)), price(rooms(1)), price(rooms(2))})
 
                 ' Room 102 gets its own setting in 费用设置: that marks the master, whose edits then spare it.
-                OO_00oOO.Forms("费用设置").Open()
+                Given.Pick(rooms(1))
+                Given.Menu("费用设置")
                 Dim all As Table = OO_00oOO.Tables("费用设置_Table1")
                 all.Rows(all.FindRow("roomID = " & rooms(1)))("IndSetting") = True
                 Assert.True(CBool(Master.Current("IndSetting")))
@@ -155,17 +156,16 @@ Public Class FeesTests
         Run(Sub()
                 Dim rooms() As Integer = BuildingWithAFeeItem()
                 Given.Pick(rooms(0))
-                Dim menu As WinForm.Strip = OO_00oOO.Forms("房间管理").Strips("房间管理菜单")
-                menu.Items("费用设置").PerformClick()
+                Given.Menu("费用设置")
                 Assert.True(OO_00oOO.Forms("费用设置").Opened)
-                menu.Items("收费提醒设置").PerformClick()
+                Given.Menu("收费提醒设置")
                 Dim mode As Object = Control("收费提醒设置", "reminderMode")
                 mode.Value = "按租赁月提醒"
                 Control("收费提醒设置", "tiqianDay").Value = 3
                 Dim room As DataRow = OO_00oOO.DataTables("fangwuTable").Find("ID = " & rooms(0))
                 Assert.Equal({"按租赁月提醒", "3"}, {room("reminderMode"), CStr(room("tiqianDay"))})
                 OO_00oOO.Forms("收费提醒设置").Close()
-                menu.Items("收费提醒设置").PerformClick()
+                Given.Menu("收费提醒设置")
                 Assert.Equal("按租赁月提醒: 即每隔一个月(可以设置多个月)提醒收费", Control("收费提醒设置", "reminderMode").ToolTip)
                 CloseProject()
             End Sub)
@@ -233,8 +233,15 @@ Public Class FeesTests
     <Fact>
     Public Sub PrintSettingsPresetsFillSizesAndSaveStoresThem()
         Run(Sub()
-                OpenProject()
-                OO_00oOO.Forms("打印设置").Open()
+                ' From a charge's receipt: 房间管理's 收费详情, its 打印票据, then 打印设置.
+                Dim rooms() As Integer = BuildingWithAFeeItem()
+                Master.Current("freeName") = "租金"
+                Master.Current("OKfree") = True
+                Given.Tenant(rooms(0), "张三")
+                Given.Charge(rooms(0), "0000001", "租金", 1)
+                Control("房间管理", "收费详情").PerformClick()
+                Control("收费详情", "Button1").PerformClick()
+                Control("普通票据", "打印设置").PerformClick()
                 ' The installed printers are listed; the stored (empty) printer name replaces the first.
                 Assert.Equal(1, Control("打印设置", "PrinterName").Items.Count)
                 Assert.Equal("PDF", Control("打印设置", "PrinterName").Items(0))

@@ -26,7 +26,7 @@ Public Class FinanceTests
     ''' <summary>A charge through 记账-收费; posted ones have 收费免审 ticked.</summary>
     Private Shared Sub Charge(room As Integer, serial As String, posted As Boolean, ParamArray feeQuantities() As Object)
         Given.Pick(room)
-        OO_00oOO.Forms("记账-收费").Open()
+        Given.Menu("收费记账")
         OO_00oOO.Forms("记账-收费").Controls("收费免审").Checked = posted
         Given.Charge(room, serial, feeQuantities)
     End Sub

@@ -57,11 +57,11 @@ Public Module Given
         Return ids.ToArray()
     End Function
 
-    ''' <summary>Checks a tenant into a free room through 入住登记 (opened from 房间管理's room menu), as a
+    ''' <summary>Checks a tenant into a free room through 入住登记 (picked in 日常管理, then 房间管理's room menu), as a
     ''' user does; returns the contract's ID (checked in today unless checkIn is given).</summary>
     Public Function Tenant(room As Integer, name As String, Optional tell As String = "13800000000", Optional months As Integer = 12, Optional checkIn As Date = Nothing) As Integer
-        BlankContract(room)
-        OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").PerformClick()
+        Pick(room)
+        Menu("出租管理", "入住登记")
         Dim f As WinForm.Form = OO_00oOO.Forms("入住登记")
         f.Controls("customerName").Value = name
         f.Controls("Tell").Value = tell
@@ -72,19 +72,6 @@ Public Module Given
         f.Controls("Btn_Save").PerformClick()
         Return CInt(OO_00oOO.Tables("RentManagement").Current("ID"))
     End Function
-
-    ''' <summary>
-    ''' Selects the room in the main table fangwuTable and adds a blank contract and tenant (the host's
-    ''' 增加行 on RentManagement and customerInfo): the current rows 入住登记 fills in.
-    ''' </summary>
-    Public Sub BlankContract(room As Integer)
-        Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
-        rooms.Position = rooms.FindRow("ID = " & room)
-        For Each t As String In {"RentManagement", "customerInfo"}
-            OO_00oOO.MainTable = OO_00oOO.Tables(t)
-            DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
-        Next
-    End Sub
 
     ''' <summary>Selects the building's or floor's node in 基础设置's tree, as a click on it does.</summary>
     Public Sub SelectNode(id As Integer)
@@ -111,7 +98,7 @@ Public Module Given
     ''' </summary>
     Public Function Charge(room As Integer, serial As String, ParamArray feeQuantities() As Object) As String
         Pick(room)
-        OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("收费记账").PerformClick()
+        Menu("收费记账")
         Dim f As WinForm.Form = OO_00oOO.Forms("记账-收费")
         Dim lines As Table = OO_00oOO.Tables("记账-收费_ChTable")
         For i As Integer = 0 To feeQuantities.Length - 1 Step 2
@@ -125,12 +112,31 @@ Public Module Given
         Return serial
     End Function
 
-    ''' <summary>Makes the room and its latest contract current, as picking them in the main tables does.</summary>
+    ''' <summary>
+    ''' Picks the room in 日常管理's room list (opened from Top, its building chosen, the status checked), as a
+    ''' user does: 定位 makes the room, its live contract and tenant current and shows 房间管理.
+    ''' </summary>
     Public Sub Pick(room As Integer)
-        Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
-        rooms.Position = rooms.FindRow("ID = " & room)
-        Dim rents As Table = OO_00oOO.Tables("RentManagement")
-        rents.Position = rents.FindRow(OO_00oOO.DataTables("RentManagement").Find("roomID = " & room, "ID DESC"))
+        Dim daily As WinForm.Form = OO_00oOO.Forms("日常管理")
+        If Not daily.Opened Then OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+        Dim rooms As DataTable = OO_00oOO.DataTables("fangwuTable")
+        daily.Controls("fwLouFang").Value = rooms.Find("ID = " & CInt(rooms.Find("ID = " & room)("louID")))("fwName")
+        daily.Controls("Btn_状态检查").PerformClick()
+        Dim list As Windows.Forms.ListView = daily.BaseForm.Controls.Find("fwLvw", True).Single()
+        list.SelectedItems.Clear()
+        list.Items(CStr(room)).Selected = True
+    End Sub
+
+    ''' <summary>Right-clicks 房间管理 for its room menu and clicks the item.</summary>
+    Public Sub Menu(ParamArray path() As String)
+        Dim strip As WinForm.Strip = OO_00oOO.Forms("房间管理").Strips("房间管理菜单")
+        OO_00oOO.Forms("房间管理").Controls("SplitContainer1").ShowContextStrip(0, 0, strip)
+        Dim item As WinForm.StripItem = strip.Items(path(0))
+        For i As Integer = 1 To path.Length - 1
+            item = item.Items(path(i))
+        Next
+        item.PerformClick()
+        strip.Close()
     End Sub
 
     ''' <summary>A user's click on a grid cell.</summary>

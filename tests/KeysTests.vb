@@ -141,7 +141,7 @@ Public Class KeysTests
 
                 ' The room's equipment: 新增 on 家具管理 (room menu), the name brings the price, the quantity the total.
                 Given.Pick(r)
-                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("家具管理").PerformClick()
+                Given.Menu("家具管理")
                 Control("家具管理", "新增").PerformClick()
                 Dim items As Table = OO_00oOO.Tables("shebei")
                 Dim line As Row = items.Current
@@ -196,7 +196,7 @@ Public Class KeysTests
 
                 ' On 记账-收费 the template is taken with Enter.
                 Given.Pick(r)
-                OO_00oOO.Forms("记账-收费").Open()
+                Given.Menu("收费记账")
                 Control("记账-收费", "短信模板").OpenDropDown()
                 Act(OO_00oOO.Tables("短信模板_Table1").Grid, "OnKeyDown", New Windows.Forms.KeyEventArgs(Keys.Enter))
                 Assert.Equal(text, Control("记账-收费", "Text_sfbz").Value)
@@ -206,7 +206,7 @@ Public Class KeysTests
     ''' <summary>A line of equipment for the room through 家具管理 (room menu): 新增, then type, name and quantity typed.</summary>
     Private Shared Sub Equip(room As Integer, type As String, name As String, quantity As Integer)
         Given.Pick(room)
-        OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("家具管理").PerformClick()
+        Given.Menu("家具管理")
         Control("家具管理", "新增").PerformClick()
         Dim items As Table = OO_00oOO.Tables("shebei")
         Given.EditCell(items, items.Position, "shebeiType", type)

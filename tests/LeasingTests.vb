@@ -14,12 +14,19 @@ Public Class LeasingTests
         tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
     End Sub
 
+    ''' <summary>Opens 订房登记 from 订房管理 (日常管理's page 订房管理, building A栋, its 操作按钮).</summary>
+    Private Shared Sub OpenBooking()
+        OO_00oOO.Forms("Top").Controls("Btn_日常管理").PerformClick()
+        Control("日常管理", "fwLouFang").Value = "A栋"
+        Dim pages As WinForm.TreeView = Control("日常管理", "TreeView1")
+        pages.SelectedNode = pages.Nodes(1)
+        Control("日常管理", "操作按钮").PerformClick()
+        Control("订房管理", "订房").PerformClick()
+    End Sub
+
     ''' <summary>Books the first free room for 李四 with a deposit of 500 from 订房管理 (for 日常管理's building A栋).</summary>
     Private Shared Sub BookTheFirstRoom()
-        OO_00oOO.Forms("日常管理").Open()
-        Control("日常管理", "fwLouFang").Value = "A栋"
-        OO_00oOO.Forms("订房管理").Open()
-        Control("订房管理", "订房").PerformClick()
+        OpenBooking()
         Control("订房登记", "客户名称").Value = "李四"
         Control("订房登记", "联系电话").Value = "13900000000"
         Control("订房登记", "订金").Value = 500
@@ -38,8 +45,8 @@ Public Class LeasingTests
         Run(Sub()
                 OpenProject()
                 Dim room As Integer = FreeRoom()
-                Given.BlankContract(room)
-                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").PerformClick()
+                Given.Pick(room)
+                Given.Menu("出租管理", "入住登记")
                 Assert.True(OO_00oOO.Forms("入住登记").Opened)
 
                 Control("入住登记", "customerName").Value = "张三"
@@ -89,10 +96,10 @@ Public Class LeasingTests
                 Control("订房管理", "TextBox1").Value = "1390"
                 Assert.Equal(1, list.Rows.Count)
 
-                ' Breach: with the booking's rows current, its deposit becomes a penalty and the room is free.
-                Dim rooms As Table = OO_00oOO.Tables("fangwuTable")
-                rooms.Position = rooms.FindRow("ID = " & room)
-                OO_00oOO.Forms("违约处理").Open()
+                ' 打印收据 shows the booking's 订金 receipt; 违约 breaks it: its deposit becomes a penalty, the room is free.
+                Given.ClickCell(list, 0, "打印收据")
+                Assert.Equal(deposit("Serial"), Control("普通票据", "流水号").Value)
+                Given.ClickCell(list, 0, "违约")
                 Control("违约处理", "beizhu").Value = "未按期入住"
                 Answer(DialogResult.Yes)
                 Control("违约处理", "确定").PerformClick()
@@ -111,7 +118,7 @@ Public Class LeasingTests
                 Dim folder As String = OpenProject()
                 Dim room As Integer = FreeRoom()
                 Dim contract As Integer = Given.Tenant(room, "张三", "13800000000")
-                OO_00oOO.Forms("合同管理").Open()
+                Given.Menu("出租管理", "入住登记")
                 Assert.Equal("张三", Control("合同管理", "customerName").Value)
                 Control("合同管理", "Term").Value = 24
                 Control("合同管理", "修改租期").PerformClick()
@@ -119,7 +126,7 @@ Public Class LeasingTests
                 Assert.Equal(24, CInt(OO_00oOO.DataTables("RentManagement").Find("ID = " & contract)("Term")))
                 Assert.False(OO_00oOO.DataTables("RentManagement").HasChanges)
 
-                OO_00oOO.Forms("合同打印").Open()
+                Given.Menu("出租管理", "合同打印")
                 Control("合同打印", "打印").PerformClick()
                 Dim printed As String = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(folder, "Print")).Single())
                 Assert.Contains("租户: 张三", printed)
@@ -136,9 +143,7 @@ Public Class LeasingTests
                 OpenProject()
                 Dim room As Integer = FreeRoom()
                 Dim contract As Integer = Given.Tenant(room, "张三")
-                OO_00oOO.Forms("日常管理").Open()
-                Control("日常管理", "fwLouFang").Value = "A栋"
-                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("退房管理").PerformClick()
+                Given.Menu("出租管理", "退房管理")
                 Control("退房登记", "DateTimePicker1").Value = Date.Today
                 Control("退房登记", "退房方式").Checked = True
                 Assert.Equal("正常退房", Control("退房登记", "退房方式").Text)
@@ -165,7 +170,7 @@ Public Class LeasingTests
         Run(Sub()
                 OpenProject()
                 Dim room As Integer = FreeRoom()
-                OO_00oOO.Forms("订房登记").Open()
+                OpenBooking()
                 Control("订房登记", "客户名称").Value = "李四"
                 Control("订房登记", "确定").PerformClick()
                 Assert.Equal("请选择要预订的房间!", Messages.Last())
@@ -179,8 +184,8 @@ Public Class LeasingTests
                 Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("IsBook")))
                 Assert.Equal(0, OO_00oOO.DataTables("RentManagement").DataRows.Count)
 
-                Given.BlankContract(room)
-                OO_00oOO.Forms("入住登记").Open()
+                Given.Pick(room)
+                Given.Menu("出租管理", "入住登记")
                 Control("入住登记", "outDay").Value = Date.Today.AddMonths(12)
                 Control("入住登记", "Btn_Save").PerformClick()
                 Assert.Equal("用户名称不可以为空", Messages.Last())
@@ -197,18 +202,20 @@ Public Class LeasingTests
                 OpenProject()
                 Dim room As Integer = FreeRoom()
                 Dim first As Integer = Given.Tenant(room, "张三")
-                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("退房管理").PerformClick()
+                Given.Menu("出租管理", "退房管理")
                 Control("退房登记", "DateTimePicker1").Value = Date.Today
                 Answer(DialogResult.Yes)
                 Control("退房登记", "确认").PerformClick()
                 Dim second As Integer = Given.Tenant(room, "李四")
 
-                OO_00oOO.Forms("选租客房间").Open()
+                OO_00oOO.Forms("Top").Controls("Btn_门匙管理").PerformClick()
+                Control("门匙管理", "发放门匙").PerformClick()
+                Control("发放门匙", "DropBox1").OpenDropDown()
                 Dim node As WinForm.TreeNode = Control("选租客房间", "TreeView1").Nodes(0).Nodes(0).Nodes(0)
                 Assert.Equal("101 |李四", node.Text)
                 Assert.Equal(room & "|" & second & "|" & OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("louID"), node.Name)
 
-                OO_00oOO.Forms("费用查询").Open()
+                Control("房间管理", "费用查询").PerformClick()
                 Dim box As WinForm.DropDownBox = Control("费用查询", "DropDownBox")
                 box.OpenDropDown()
                 Dim history As Table = OO_00oOO.Tables("房间历史租客_Table1")
@@ -237,10 +244,8 @@ Public Class LeasingTests
                 Dim room As Integer = FreeRoom()
                 BookTheFirstRoom()
                 Dim booking As DataRow = OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)
-                Given.Pick(room)
-                Dim tenants As Table = OO_00oOO.Tables("customerInfo")
-                tenants.Position = tenants.FindRow("ID = " & booking("customerID"))
-                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").PerformClick()
+                ' The booking's 入住 cell opens 入住登记 on its contract and tenant.
+                Given.ClickCell(OO_00oOO.Tables("订房管理_Table1"), 0, "入住")
                 Assert.Equal("李四", Control("入住登记", "customerName").Value)
                 Control("入住登记", "outDay").Value = Date.Today.AddMonths(12)
                 Control("入住登记", "Btn_Save").PerformClick()
@@ -269,17 +274,14 @@ Public Class LeasingTests
                 fee("Price") = 1000
                 fee("OKfree") = True
                 Dim contract As Integer = Given.Tenant(room, "张三")
-                OO_00oOO.Forms("日常管理").Open()
-                Control("日常管理", "fwLouFang").Value = "A栋"
-                Dim menu As WinForm.StripItems = OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items
-                menu("出租管理").Items("退房管理").PerformClick()
+                Given.Menu("出租管理", "退房管理")
                 Control("退房登记", "DateTimePicker1").Value = Date.Today
                 Control("退房登记", "退房方式").Checked = True
                 Assert.StartsWith("您还有费用未记账,请先记账!", CStr(Control("退房登记", "记账情况").Text))
                 Control("退房登记", "确认").PerformClick()
                 Assert.Equal("您还有费用未收取", Messages.Last())
 
-                menu("押金管理").PerformClick()
+                Given.Menu("押金管理")
                 OO_00oOO.Tables("押金管理_Table1").Current("Serial") = "0000009"
                 Control("押金管理", "收取").PerformClick()
                 Assert.Equal("收取押金成功!", Messages.Last())

@@ -214,7 +214,9 @@ Public Class MetersTests
                 Assert.Equal({"5", "换表", CStr(Date.Today)}, {CStr(of101().Last()("dushu")), CStr(of101().Last()("gl")), CStr(of101().Last()("addDate"))})
 
                 ' 抄表调整: the kind of the reading picked in its list.
-                Forms("抄表调整").Open()
+                Given.Pick(rooms(1))
+                Given.Menu("临时抄表")
+                Form("临时抄表").Controls("抄表调整").PerformClick()
                 Dim list As Table = OO_00oOO.Tables("抄表调整_Table1")
                 list.Position = list.FindRow("roomID = " & rooms(1))
                 Form("抄表调整").Controls("操作类型").Value = "临时补录"

@@ -10,7 +10,6 @@ Public Class WalkTests
         Run(Sub()
                 Dim folder As String = OpenProject()
                 Dim top As WinForm.Form = OO_00oOO.Forms("Top")
-                Dim menu As WinForm.StripItems = OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items
 
                 ' Set-up: a building, two floors, rooms; fees on the building's fee page.
                 Dim b As Integer = Given.Building("A栋", 2)
@@ -34,7 +33,8 @@ Public Class WalkTests
                 ' Booking 101 from 订房管理 (日常管理's building), then checking 张三 in two months ago.
                 top.Controls("Btn_日常管理").PerformClick()
                 Control("日常管理", "fwLouFang").Value = "A栋"
-                OO_00oOO.Forms("订房管理").Open()
+                Control("日常管理", "TreeView1").SelectedNode = Control("日常管理", "TreeView1").Nodes(1)
+                Control("日常管理", "操作按钮").PerformClick()
                 Control("订房管理", "订房").PerformClick()
                 Control("订房登记", "客户名称").Value = "张三"
                 Control("订房登记", "联系电话").Value = "13800000000"
@@ -48,8 +48,7 @@ Public Class WalkTests
                 Dim contract As DataRow = OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)
                 Assert.Equal("预订", contract("ContractStatus"))
                 Given.Pick(room)
-                OO_00oOO.Tables("customerInfo").Position = OO_00oOO.Tables("customerInfo").FindRow("ID = " & contract("customerID"))
-                menu("出租管理").Items("入住登记").PerformClick()
+                Given.Menu("出租管理", "入住登记")
                 Control("入住登记", "CheckInDate").Value = Date.Today.AddMonths(-2)
                 Control("入住登记", "outDay").Value = Date.Today.AddMonths(10)
                 Control("入住登记", "Btn_Save").PerformClick()
@@ -73,12 +72,12 @@ Public Class WalkTests
 
                 ' A posted charge (租金, 物业费 on 50 ㎡ and the 30 of 水费; the booking's 订金 took serial 0000001), then a refund of 200.
                 Given.Pick(room)
-                OO_00oOO.Forms("记账-收费").Open()
+                Given.Menu("收费记账")
                 Control("记账-收费", "收费免审").Checked = True
                 Given.Charge(room, "0000002", "租金", 1, "物业费", 1, "水费", 30)
                 Assert.Equal("收费成功!", Messages.Last())
                 Assert.Equal(1160.0, CDbl(OO_00oOO.DataTables("Waterfee").Find("Serial = '0000002'")("Receivable")))
-                menu("退费记账").PerformClick()
+                Given.Menu("退费记账")
                 Control("记账-退费", "增加").PerformClick()
                 Given.EditCell(OO_00oOO.Tables("记账-退费_tfTable"), 0, "freeName", "租金")
                 Given.EditCell(OO_00oOO.Tables("记账-退费_tfTable"), 0, "xiaoji", 200)
@@ -90,7 +89,7 @@ Public Class WalkTests
 
                 ' The deposit taken, posted and returned.
                 Given.Pick(room)
-                menu("押金管理").PerformClick()
+                Given.Menu("押金管理")
                 Given.EditCell(OO_00oOO.Tables("押金管理_Table1"), 0, "Serial", "0000004")
                 Control("押金管理", "收取").PerformClick()
                 Assert.Equal("收取押金成功!", Messages.Last())
@@ -149,7 +148,7 @@ Public Class WalkTests
                 Control("费用查询", "收费详情").PerformClick()
                 Control("收费详情", "Button1").PerformClick()
                 Control("普通票据", "打印").PerformClick()
-                OO_00oOO.Forms("合同打印").Open()
+                Given.Menu("出租管理", "合同打印")
                 Control("合同打印", "打印").PerformClick()
                 Dim printed As String = String.Join("", IO.Directory.GetFiles(IO.Path.Combine(folder, "Print")).Select(Function(p) IO.File.ReadAllText(p)))
                 Assert.Contains("流水号: 0000002", printed)
@@ -158,7 +157,7 @@ Public Class WalkTests
 
                 ' Check-out, normal: the deposit is back, so the room is freed.
                 Given.Pick(room)
-                menu("出租管理").Items("退房管理").PerformClick()
+                Given.Menu("出租管理", "退房管理")
                 Control("退房登记", "DateTimePicker1").Value = Date.Today
                 Control("退房登记", "退房方式").Checked = True
                 Answer(DialogResult.Yes)
@@ -183,7 +182,7 @@ Public Class WalkTests
                 Dim saved As New System.Data.DataSet
                 saved.ReadXml(IO.Path.Combine(folder, "Source", "Data", "lorvedexData.mdb"), System.Data.XmlReadMode.ReadSchema)
                 Assert.Equal(5, saved.Tables("Waterfee").Rows.Count)
-                Assert.Equal({"退房"}, saved.Tables("RentManagement").Rows.Cast(Of System.Data.DataRow)().Select(Function(r) CStr(r("ContractStatus"))))
+                Assert.Equal({"退房"}, saved.Tables("RentManagement").Select("roomID = " & room).Select(Function(r) CStr(r("ContractStatus"))))
                 Assert.Equal(2, saved.Tables("yibiao").Rows.Count)
                 Assert.Equal(1, saved.Tables("门匙管理").Rows.Count)
             End Sub)

@@ -265,12 +265,12 @@ Partial Public Module UserCode
     Public Sub AVrGMlvbGJzI3cSTm(e As Foxtable.ControlEventArgs)
         ' When 询问 is ticked, payment is confirmed without asking.
         If (e.Form.Controls("询问").Checked = True) Then
-            Tables("批量审查打单_Table_shenhe").Current.Item("确认进账") = True
+            Tables("批量审查打单_Table_shenhe").Current.Item("Houston") = True
         Else
             Dim strMessage As String = "您确认该收费进账吗?" & Chr(13) & Chr(10) & "确认进账后,该费用将不可修改!"
             Dim r As DialogResult = MessageBox.Show(strMessage, "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             If r = DialogResult.Yes Then
-                Tables("批量审查打单_Table_shenhe").Current.Item("确认进账") = True
+                Tables("批量审查打单_Table_shenhe").Current.Item("Houston") = True
             End If
         End If
 

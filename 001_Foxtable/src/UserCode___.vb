@@ -243,6 +243,59 @@ Partial Public Module UserCode
         房间表.Position = 房间表.FindRow(房间表.DataTable.Find("ID = " & 房租表.Current("房间ID")))
         租赁管理表.Position = 租赁管理表.FindRow(租赁管理表.DataTable.Find("ID = " & 房租表.Current("合同ID")))
     End Sub
+    Public Sub Locate_Click(ByVal e As Foxtable.ControlEventArgs)  '定位_鼠标单击
+        ' The room picked in the room table becomes current with its live contract and that contract's
+        ' tenant; a free room gets a blank contract and tenant, which 入住登记 fills. 房间管理 shows it.
+        Dim 房屋表 As Table = ThisApplication.Tables(e.Form.Name & "_房屋情况表")
+        If 房屋表.Current Is Nothing Then Exit Sub
+        Dim 房间表 As Table = ThisApplication.Tables("fangwuTable")
+        Dim 租赁管理表 As Table = ThisApplication.Tables("RentManagement")
+        Dim 客户表 As Table = ThisApplication.Tables("customerInfo")
+        房间表.Position = 房间表.FindRow("ID = " & 房屋表.Current("房间ID"))
+        Dim 合同 As Foxtable.DataRow = 租赁管理表.DataTable.Find("roomID = " & 房屋表.Current("房间ID") & " and ContractStatus in ('在租', '预订', '延期')")
+        If 合同 Is Nothing Then
+            租赁管理表.AddNew()
+            客户表.AddNew()
+        Else
+            租赁管理表.Position = 租赁管理表.FindRow(合同)
+            客户表.Position = 客户表.FindRow("ID = " & 合同("customerID"))
+        End If
+        If ThisApplication.Forms("房间管理").Opened Then
+            ' An open 房间管理 is refreshed as the code's other handlers do: vacancy, receivables, charges.
+            Dim 房间管理 As Foxtable.WinForm.Form = ThisApplication.Forms("房间管理")
+            房间管理.Controls("空置管理").PerformClick()
+            房间管理.Controls("ys_刷新").PerformClick()
+            Dim 统计 As Foxtable.WinForm.ComboBox = 房间管理.Controls("统计")
+            Dim 选择 As Integer = Math.Max(统计.SelectedIndex, 0)
+            统计.SelectedIndex = -1
+            统计.SelectedIndex = 选择
+        Else
+            ThisApplication.Forms("房间管理").Open()
+        End If
+    End Sub
+    Public Sub BookingAction_CellClick(ByVal e As Foxtable.RowColEventArgs)  '订房操作_单元格单击
+        ' An action cell acts on its booking: the room, contract and tenant current, and for 违约 and 打印收据
+        ' its 订金 charge current in Waterfee and ChargeDetails. 延期 has no form to open.
+        If e.Row Is Nothing OrElse e.Col.Name <> "入住" AndAlso e.Col.Name <> "违约" AndAlso e.Col.Name <> "打印收据" Then Exit Sub
+        Dim 房间表 As Table = ThisApplication.Tables("fangwuTable")
+        Dim 租赁管理表 As Table = ThisApplication.Tables("RentManagement")
+        Dim 客户表 As Table = ThisApplication.Tables("customerInfo")
+        Dim 水费表 As Table = ThisApplication.Tables("Waterfee")
+        Dim 收费详情表 As Table = ThisApplication.Tables("ChargeDetails")
+        房间表.Position = 房间表.FindRow("ID = " & e.Row("房间ID"))
+        租赁管理表.Position = 租赁管理表.FindRow("ID = " & e.Row("合同ID"))
+        客户表.Position = 客户表.FindRow("ID = " & 租赁管理表.Current("customerID"))
+        水费表.Position = 水费表.FindRow("Serial = '" & e.Row("订金流水号") & "'")
+        收费详情表.Position = 收费详情表.FindRow("Serial = '" & e.Row("订金流水号") & "'")
+        Select Case e.Col.Name
+            Case "入住"
+                ThisApplication.Forms("入住登记").Open()
+            Case "违约"
+                ThisApplication.Forms("违约处理").Open()
+            Case "打印收据"
+                ThisApplication.Forms("普通票据").Open()
+        End Select
+    End Sub
     Public Sub CustomerInfoForm_Load(ByVal e As Foxtable.ControlEventArgs)    '客户信息窗体_Load
         Dim builder As New DataTableBuilder("客户")
         With builder
@@ -355,15 +408,15 @@ Partial Public Module UserCode
         ThisApplication.Forms("抄表").Open()
     End Sub
     Public Sub PostEntry_Click(ByVal e As Foxtable.ControlEventArgs)   '进账_鼠标单击
-        ' True only when at least one row still has 确认进账 unset; once every row is posted, a
-        ' further click shows the nothing-to-review message instead.
-        If ThisApplication.Tables(e.Form.Name & "_Table_shenhe").DataTable.Find("确认进账 = 0 ") Is Nothing = False Then
+        ' True only when at least one charge is still unposted (Houston unset); once every one is
+        ' posted, a further click shows the nothing-to-review message instead.
+        If ThisApplication.Tables(e.Form.Name & "_Table_shenhe").DataTable.Find("Houston = 0 ") Is Nothing = False Then
             Dim r As DialogResult
             r = MessageBox.Show("您确认选择的收费进账吗?" & vbCrLf & "确认进账后,该费用将不可修改!", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             If r = Windows.Forms.DialogResult.Yes Then
-                ' Posts by setting 确认进账 to True through ReplaceFor, and only after the user
+                ' Posts by setting Houston to True through ReplaceFor, and only after the user
                 ' answers Yes to the warning that posted fees can no longer be changed.
-                ThisApplication.Tables(e.Form.Name & "_Table_shenhe").DataTable.ReplaceFor("确认进账", True)
+                ThisApplication.Tables(e.Form.Name & "_Table_shenhe").DataTable.ReplaceFor("Houston", True)
             End If
         Else
             MessageBox.Show("没有需要审核的费用", "提示")
