@@ -287,4 +287,18 @@ Public Class ChargesTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ClearingThePastTenantsBoxListsNone()
+        Run(Sub()
+                OpenCharged()
+                Control("日常管理", "查费用").PerformClick()
+                Dim box As WinForm.DropDownBox = Control("费用查询", "DropDownBox")
+                box.OpenDropDown()
+                Assert.Equal(1, OO_00oOO.Tables("房间历史租客_Table1").Rows.Count)
+                box.Text = ""
+                Assert.Equal(0, OO_00oOO.Tables("房间历史租客_Table1").Rows.Count)
+                CloseProject()
+            End Sub)
+    End Sub
 End Class

@@ -172,9 +172,9 @@ Partial Public Module UserCode
         If dp.DroppedDown = False Then Return
         Dim t As Foxtable.Table = OO_00oOO.Tables("房间历史租客_Table1")
         If dp.Text = "" Then
-            ' Empty text lists no past tenants rather than all of them, as long as no row has ID
+            ' Empty text lists no past tenants rather than all of them, as long as no row has 合同ID
             ' -1.
-            t.Filter = "ID = -1"
+            t.Filter = "合同ID = -1"
         Else
             ' Quotes are doubled so a typed apostrophe does not break the filter. The % on both
             ' sides matches the text anywhere, in the date columns too.
