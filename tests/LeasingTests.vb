@@ -302,4 +302,23 @@ Public Class LeasingTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub CheckInOpensShowingTheRoomsSelectedFees()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = FreeRoom()
+                OO_00oOO.MainTable = OO_00oOO.Tables("CostSetting")
+                For Each fee As String In {"租金", "水费"}
+                    DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
+                    OO_00oOO.Tables("CostSetting").Current("roomID") = room
+                    OO_00oOO.Tables("CostSetting").Current("freeName") = fee
+                    OO_00oOO.Tables("CostSetting").Current("selected") = (fee = "租金")
+                Next
+                Given.BlankContract(room)
+                OO_00oOO.Forms("房间管理").Strips("房间管理菜单").Items("出租管理").Items("入住登记").PerformClick()
+                Assert.Equal({"租金"}, OO_00oOO.Tables("入住登记_settingTable").Rows.Select(Function(r) CStr(r("freeName"))))
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
