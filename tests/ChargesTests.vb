@@ -289,6 +289,27 @@ Public Class ChargesTests
     End Sub
 
     <Fact>
+    Public Sub ChargeDetailsActsOnTheChargePickedAmongTheRoomsOwn()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = RentedRoom("102")
+                Given.Charge(room, "0000001", "租金", 1)
+                Given.Charge(CInt(OO_00oOO.DataTables("fangwuTable").Find("fwName = '102'")("ID")), "0000002", "物业费", 1)
+                Given.Pick(room)
+                Control("日常管理", "查费用").PerformClick()
+                Dim charges As Table = OO_00oOO.Tables("费用查询_freeTable")
+                Assert.Equal({"0000001"}, charges.Rows.Select(Function(r) CStr(r("Serial"))))
+                Given.ClickCell(charges, 0, "Serial")
+                Control("费用查询", "收费详情").PerformClick()
+                Assert.Equal(1000.0, CDbl(Control("收费详情", "实收金额").Value))
+                Answer(DialogResult.Yes)
+                Control("收费详情", "进账").PerformClick()
+                Assert.Equal({True, False}, {"0000001", "0000002"}.Select(Function(s) CBool(OO_00oOO.DataTables("Waterfee").Find("Serial = '" & s & "'")("Houston"))))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ClearingThePastTenantsBoxListsNone()
         Run(Sub()
                 OpenCharged()

@@ -67,6 +67,8 @@ Partial Public Module UserCode
         ElseIf Forms("房间管理").Opened = True Then
             serial = Tables("房间管理_freeTable").Current.Item("Serial")
         End If
+        ' The charge picked becomes Waterfee's current row, which the bound fields, 进账, 作废 and 刷新 act on.
+        Tables("Waterfee").Position = Tables("Waterfee").FindRow("Serial = '" & serial & "'")
         Dim tab As Foxtable.Table
         tab = Tables(e.Form.Name & "_xqTable")
         tab.ExtendLastCol = True
