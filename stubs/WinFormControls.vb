@@ -1101,7 +1101,8 @@ Namespace Foxtable.WinForm
                         r(c) = If(found Is Nothing, DBNull.Value, found.Base(m.Groups(2).Value))
                     Next
                 ElseIf p.Length > 2 Then
-                    c.DefaultValue = Convert.ChangeType(p(2), c.DataType)
+                    ' A default {table.col} is that grid table's current value.
+                    c.DefaultValue = Convert.ChangeType(System.Text.RegularExpressions.Regex.Replace(p(2), "\{(\w+)\.(\w+)\}", Function(x) CStr(OO_00oOO.Tables(x.Groups(1).Value).Current(x.Groups(2).Value))), c.DataType)
                     For Each r As SD.DataRow In t.Rows
                         r(c) = c.DefaultValue
                     Next

@@ -310,6 +310,24 @@ Public Class ChargesTests
     End Sub
 
     <Fact>
+    Public Sub AnExtraFeeLineIsChargedUnderTheCurrentChargesSerial()
+        Run(Sub()
+                OpenCharged()
+                OO_00oOO.Forms("临时收费").Open()
+                Control("临时收费", "添加一行").PerformClick()
+                Dim extra As Table = OO_00oOO.Tables("临时收费_ChTable")
+                Given.EditCell(extra, 0, "freeName", "清洁费")
+                Given.EditCell(extra, 0, "Price", 30)
+                Given.EditCell(extra, 0, "shuliang", 2)
+                Control("临时收费", "提交收费").PerformClick()
+                Assert.Equal("收费成功!", Messages.Last())
+                Assert.Equal({"租金:1000", "清洁费:60"}, Lines("0000001").Select(Function(r) r("freeName") & ":" & r("xiaoji")))
+                Assert.Equal(OO_00oOO.Tables("fangwuTable").Current("ID"), Lines("0000001").Last()("roomID"))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ClearingThePastTenantsBoxListsNone()
         Run(Sub()
                 OpenCharged()
