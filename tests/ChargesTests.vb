@@ -299,4 +299,58 @@ Public Class ChargesTests
                 CloseProject()
             End Sub)
     End Sub
+
+    <Fact>
+    Public Sub ChargeDetailsActsOnTheChargePickedAmongTheRoomsOwn()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = RentedRoom("102")
+                Given.Charge(room, "0000001", "租金", 1)
+                Given.Charge(CInt(OO_00oOO.DataTables("fangwuTable").Find("fwName = '102'")("ID")), "0000002", "物业费", 1)
+                Given.Pick(room)
+                Control("日常管理", "查费用").PerformClick()
+                Dim charges As Table = OO_00oOO.Tables("费用查询_freeTable")
+                Assert.Equal({"0000001"}, charges.Rows.Select(Function(r) CStr(r("Serial"))))
+                Given.ClickCell(charges, 0, "Serial")
+                Control("费用查询", "收费详情").PerformClick()
+                Assert.Equal(1000.0, CDbl(Control("收费详情", "实收金额").Value))
+                Answer(DialogResult.Yes)
+                Control("收费详情", "进账").PerformClick()
+                Assert.Equal({True, False}, {"0000001", "0000002"}.Select(Function(s) CBool(OO_00oOO.DataTables("Waterfee").Find("Serial = '" & s & "'")("Houston"))))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub AnExtraFeeLineIsChargedUnderTheCurrentChargesSerial()
+        Run(Sub()
+                OpenCharged()
+                Control("房间管理", "收费详情").PerformClick()
+                Control("收费详情", "临时收费").PerformClick()
+                Control("临时收费", "添加一行").PerformClick()
+                Dim extra As Table = OO_00oOO.Tables("临时收费_ChTable")
+                Given.EditCell(extra, 0, "freeName", "清洁费")
+                Given.EditCell(extra, 0, "Price", 30)
+                Given.EditCell(extra, 0, "shuliang", 2)
+                Control("临时收费", "提交收费").PerformClick()
+                Assert.Equal("收费成功!", Messages.Last())
+                Assert.Equal({"租金:1000", "清洁费:60"}, Lines("0000001").Select(Function(r) r("freeName") & ":" & r("xiaoji")))
+                Assert.Equal(OO_00oOO.Tables("fangwuTable").Current("ID"), Lines("0000001").Last()("roomID"))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ClearingThePastTenantsBoxListsNone()
+        Run(Sub()
+                OpenCharged()
+                Control("日常管理", "查费用").PerformClick()
+                Dim box As WinForm.DropDownBox = Control("费用查询", "DropDownBox")
+                box.OpenDropDown()
+                Assert.Equal(1, OO_00oOO.Tables("房间历史租客_Table1").Rows.Count)
+                box.Text = ""
+                Assert.Equal(0, OO_00oOO.Tables("房间历史租客_Table1").Rows.Count)
+                CloseProject()
+            End Sub)
+    End Sub
 End Class
