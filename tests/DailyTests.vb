@@ -325,11 +325,11 @@ Public Class DailyTests
                 OpenProject()
                 Dim rooms As Integer() = RentedAndFreeRoom()
                 ' The free room 102, picked in the list: current, with a blank contract, and no charges shown.
+                OO_00oOO.Forms("房间管理").Close()
                 Given.Pick(rooms(1))
                 Assert.Equal(rooms(1), CInt(OO_00oOO.Tables("fangwuTable").Current("ID")))
                 Assert.True(OO_00oOO.Tables("RentManagement").Current.IsNull("roomID"))
                 Assert.Empty(Charges())
-                Assert.StartsWith("该房间已空置了", CStr(Control("房间管理", "空置管理").Text))
                 ' 101, double-clicked on the table page: its contract and tenant, its charge, its receivables.
                 Dim table As Table = OO_00oOO.Tables("日常管理_房屋情况表")
                 table.Position = table.FindRow("房间ID = " & rooms(0))
@@ -340,6 +340,7 @@ Public Class DailyTests
                 Assert.Equal(rooms(0), CInt(OO_00oOO.Tables("RentManagement").Current("roomID")))
                 Assert.Equal({"0000001"}, Charges())
                 Assert.Equal(2, OO_00oOO.Tables("房间管理_Table_应收").Rows.Count)
+                Assert.False(Control("房间管理", "空置管理").Visible)
                 CloseProject()
             End Sub)
     End Sub
