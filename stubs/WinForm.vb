@@ -4,7 +4,8 @@
 ' Form definitions are elements of project/*.xml (root <Project>); no coordinates, the controls
 ' flow in reading order, and input controls get a caption label (Caption, else Name):
 '   <Form Name="Login" Text="title" Width="640" Height="480" AfterLoad="016_My:AfterLoad"
-'         BeforeClose=".." AfterClose=".." TimerTick=".." DropDownClosed=".." AutoOpen="True (opens with the project)">
+'         BeforeClose=".." AfterClose=".." TimerTick=".." DropDownClosed=".." AutoOpen="True (opens with the project)"
+'         ContextMenu="a Strip's Name (the form's right-click menu)">
 '     <Control Name="UserName" Type="ComboBox" Caption=".." Text=".." Value=".." ComboList="a|b"
 '              DataTable="fangwuTable" DisplayField="fwName" Filter=".." Sort=".."
 '              BindingField="table.column" Width=".." Height=".." Enabled="False" Visible="False"
@@ -199,6 +200,8 @@ Namespace Foxtable.WinForm
             Next
             body.BringToFront()
             AddControls(body, Definition)
+            ' The form's ContextMenu is its right-click menu, on the form and on each of its controls.
+            If Definition.@ContextMenu IsNot Nothing Then SetMenu(window, DirectCast(StripList(Definition.@ContextMenu).Base, SWF.ContextMenuStrip))
             timer = New SWF.Timer
             AddHandler timer.Tick, Sub() Fire(Definition.@TimerTick, Me, Nothing)
             AddHandler window.FormClosing, Sub() Fire(Definition.@BeforeClose, Me, Nothing)
@@ -210,6 +213,13 @@ Namespace Foxtable.WinForm
                 c.Loaded()
             Next
             Building = False
+        End Sub
+
+        Private Shared Sub SetMenu(c As SWF.Control, menu As SWF.ContextMenuStrip)
+            If c.ContextMenuStrip Is Nothing Then c.ContextMenuStrip = menu
+            For Each child As SWF.Control In c.Controls
+                SetMenu(child, menu)
+            Next
         End Sub
 
         ''' <summary>The control or strip of that name (the form makes its controls first, if not yet); an error if none.</summary>

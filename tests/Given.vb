@@ -130,7 +130,8 @@ Public Module Given
     ''' <summary>Right-clicks 房间管理 for its room menu and clicks the item.</summary>
     Public Sub Menu(ParamArray path() As String)
         Dim strip As WinForm.Strip = OO_00oOO.Forms("房间管理").Strips("房间管理菜单")
-        OO_00oOO.Forms("房间管理").Controls("SplitContainer1").ShowContextStrip(0, 0, strip)
+        Dim window As Windows.Forms.Form = OO_00oOO.Forms("房间管理").BaseForm
+        window.ContextMenuStrip.Show(window, Drawing.Point.Empty)
         Dim item As WinForm.StripItem = strip.Items(path(0))
         For i As Integer = 1 To path.Length - 1
             item = item.Items(path(i))
