@@ -60,6 +60,8 @@ Namespace Foxtable
             If dt IsNot Nothing Then DataSource = dt
             If part Is Nothing AndAlso dt IsNot Nothing Then part = Host.TablePart(dt.Name)
             AddHandler Binding.CurrentChanged, Sub() If redrawStopped Then currentWaits = True Else Raise("CurrentChanged", New TableEventArgs With {.Table = Me})
+            ' The current row stays current while a sort moves it.
+            AddHandler Binding.ListChanged, Sub(s, e) If e.ListChangedType = System.ComponentModel.ListChangedType.ItemMoved AndAlso e.OldIndex = Binding.Position Then Binding.Position = e.NewIndex
             AddHandler Grid.CellClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("Click", e.RowIndex, e.ColumnIndex)
             AddHandler Grid.CellDoubleClick, Sub(s, e) If e.RowIndex >= 0 AndAlso e.ColumnIndex >= 0 Then RaiseCell("DoubleClick", e.RowIndex, e.ColumnIndex)
             AddHandler Grid.CellBeginEdit, Sub(s, e) e.Cancel = RaiseCell("PrepareEdit", e.RowIndex, e.ColumnIndex).Cancel OrElse ShownRow(e.RowIndex).Locked

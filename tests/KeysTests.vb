@@ -203,6 +203,38 @@ Public Class KeysTests
                 CloseProject()
             End Sub)
     End Sub
+
+    ''' <summary>Equipment types as rows typed in the main window (增加行 on 设备参数): type, name, price, type ..</summary>
+    Private Shared Sub Types(ParamArray values() As String)
+        OO_00oOO.MainTable = OO_00oOO.Tables("设备参数")
+        Dim types As Table = OO_00oOO.Tables("设备参数")
+        For i As Integer = 0 To values.Length - 1 Step 3
+            DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
+            Given.EditCell(types, types.Position, "类型", values(i))
+            Given.EditCell(types, types.Position, "名称", values(i + 1))
+            Given.EditCell(types, types.Position, "价格", values(i + 2))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub EditParametersKeepsToItsRowWhenTheChosenTypeMovesIt()
+        Run(Sub()
+                OpenProject()
+                Types("家电", "冰箱", "1500", "家具", "书桌", "260")
+                OO_00oOO.Forms("Top").Controls("Btn_设备参数").PerformClick()
+                DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
+                Act(GridOf("设备参数", "Table1"), "OnDoubleClick", EventArgs.Empty)
+                Control("编辑参数", "ComboBox1").Value = "家电"
+                Assert.Null(Control("编辑参数", "TextBox2").Value)
+                Control("编辑参数", "TextBox2").Value = "电视机"
+                Control("编辑参数", "价格").Value = 2200
+                Control("编辑参数", "保存").PerformClick()
+                Dim rows = OO_00oOO.DataTables("设备参数").Select("", "价格")
+                Assert.Equal({"家具书桌260", "家电冰箱1500", "家电电视机2200"}, rows.Select(Function(r) CStr(r("类型")) & CStr(r("名称")) & CStr(r("价格"))))
+                CloseProject()
+            End Sub)
+    End Sub
+
     ''' <summary>A line of equipment for the room through 家具管理 (room menu): 新增, then type, name and quantity typed.</summary>
     Private Shared Sub Equip(room As Integer, type As String, name As String, quantity As Integer)
         Given.Pick(room)
@@ -222,14 +254,7 @@ Public Class KeysTests
                 Dim rooms() As Integer = Given.Rooms(a, Given.Floor(a, "1层"), 20, "单间", "101", "102")
                 Dim b As Integer = Given.Building("B栋", 0)
                 Dim other As Integer = Given.Rooms(b, Given.Floor(b, "1层"), 20, "单间", "201")(0)
-                OO_00oOO.MainTable = OO_00oOO.Tables("设备参数")
-                Dim types As Table = OO_00oOO.Tables("设备参数")
-                For Each t As String() In {New String() {"家具", "衣柜", "800"}, New String() {"家电", "空调", "2000"}}
-                    DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
-                    Given.EditCell(types, types.Position, "类型", t(0))
-                    Given.EditCell(types, types.Position, "名称", t(1))
-                    Given.EditCell(types, types.Position, "价格", t(2))
-                Next
+                Types("家具", "衣柜", "800", "家电", "空调", "2000")
                 Equip(rooms(0), "家具", "衣柜", 2)
                 Equip(rooms(1), "家具", "衣柜", 1)
                 Equip(rooms(1), "家电", "空调", 1)
