@@ -76,7 +76,7 @@ Namespace Foxtable.WinForm
         Public ReadOnly Property Controls As FormControls
         Public ReadOnly Property Strips As FormStrips
         Public ReadOnly Property Page As New FormPage
-        ''' <summary>The box that dropped this form down, while it is down.</summary>
+        ''' <summary>The box that dropped this form down, while the form is open (hidden once the drop-down closes).</summary>
         Public Property DropDownBox As DropDownBox
         ''' <summary>No grid cell drops a form down here.</summary>
         Public ReadOnly Property DropTable As Foxtable.Table
@@ -133,6 +133,7 @@ Namespace Foxtable.WinForm
         ''' <summary>Shows the form non-modally at (x, y); Integer.MaxValue centres it.</summary>
         Public Sub Open(x As Integer, y As Integer)
             If Opened Then
+                window.Show()
                 window.Activate()
                 Exit Sub
             End If
@@ -247,6 +248,10 @@ Namespace Foxtable.WinForm
 
         Private Sub Teardown()
             If window Is Nothing Then Exit Sub
+            ' A drop-down form closes with the form that owns its box.
+            For Each f As Form In OO_00oOO.Forms
+                If f.DropDownBox IsNot Nothing AndAlso f.DropDownBox.Owner Is Me Then f.Close()
+            Next
             For Each c As ControlBase In Items.Values
                 c.Unbind()
             Next

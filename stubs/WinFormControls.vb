@@ -853,7 +853,7 @@ Namespace Foxtable.WinForm
 
         Public ReadOnly Property DroppedDown As Boolean
             Get
-                Return Def.@DropForm IsNot Nothing AndAlso DropForm.Opened AndAlso DropForm.DropDownBox Is Me
+                Return Def.@DropForm IsNot Nothing AndAlso DropForm.Opened AndAlso DropForm.DropDownBox Is Me AndAlso DropForm.BaseForm.Visible
             End Get
         End Property
 
@@ -871,13 +871,13 @@ Namespace Foxtable.WinForm
             End If
         End Sub
 
-        ''' <summary>Raises DropDownClosed (on the drop form and on the box) and closes the drop form.</summary>
+        ''' <summary>Raises DropDownClosed (on the drop form and on the box) and hides the drop form: it stays open until the form that owns the box closes.</summary>
         Public Sub CloseDropdown(Optional selected As Boolean = True)
             If Not DroppedDown Then Exit Sub
             Dim f As Form = DropForm
             Fire(f.Definition.@DropDownClosed, f, Me, "Selected", selected)
             Fire(Def.@DropDownClosed, f, Me, "Selected", selected)
-            f.Close()
+            f.BaseForm.Hide()
         End Sub
     End Class
 

@@ -18,9 +18,9 @@ Public Class KeysTests
         Return DirectCast(OO_00oOO.Forms(form).BaseForm.Controls.Find(name, True).Single(), DataGridView)
     End Function
 
-    ''' <summary>A user's action on a grid: the grid's protected On.. method with its event args.</summary>
-    Private Shared Sub Act(grid As DataGridView, method As String, e As EventArgs)
-        Dim m As MethodInfo = GetType(DataGridView).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing)
+    ''' <summary>A user's action on a grid or tree: its protected On.. method with its event args.</summary>
+    Private Shared Sub Act(grid As Windows.Forms.Control, method As String, e As EventArgs)
+        Dim m As MethodInfo = grid.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing)
         m.Invoke(grid, {e})
     End Sub
 
@@ -97,6 +97,29 @@ Public Class KeysTests
                 Assert.Equal("正常", grid.Rows(1 - lost)("状态"))
                 Given.ClickCell(grid, lost, "回挂")
                 Assert.False(OO_00oOO.Forms("回挂管理").Opened)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ATenantDoubleClickedInTheDropDownIsIssuedKeysAndTheDropDownClosesWithTheForm()
+        Run(Sub()
+                OpenProject()
+                Dim contract As Integer = Given.Tenant(Room(), "张三")
+                OO_00oOO.Forms("Top").Controls("Btn_门匙管理").PerformClick()
+                Control("门匙管理", "发放门匙").PerformClick()
+                Control("发放门匙", "DropBox1").OpenDropDown()
+                Dim tree As WinForm.TreeView = Control("选租客房间", "TreeView1")
+                tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
+                Dim treeBase As Windows.Forms.TreeView = OO_00oOO.Forms("选租客房间").BaseForm.Controls.Find("TreeView1", True).Single()
+                Act(treeBase, "OnNodeMouseDoubleClick", New TreeNodeMouseClickEventArgs(treeBase.SelectedNode, MouseButtons.Left, 2, 0, 0))
+                Assert.False(Control("发放门匙", "DropBox1").DroppedDown)
+                Control("发放门匙", "btn_cf").PerformClick()
+                Assert.Equal(1, OO_00oOO.Tables("发放门匙_Table1").Rows.Count)
+                Answer(DialogResult.Yes)
+                Control("发放门匙", "确定").PerformClick()
+                Assert.Equal(contract, CInt(OO_00oOO.DataTables("门匙管理").DataRows(0)("合同ID")))
+                Assert.False(OO_00oOO.Forms("选租客房间").Opened)
                 CloseProject()
             End Sub)
     End Sub
@@ -189,7 +212,7 @@ Public Class KeysTests
                 Given.ClickCell(templates, 0, "moren")
                 Assert.True(CBool(templates.Rows(0)("moren")))
                 Act(templates.Grid, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 0))
-                Assert.False(OO_00oOO.Forms("短信模板").Opened)
+                Assert.False(Control("短信管理", "短信模板").DroppedDown)
                 Assert.Equal("收租提醒", Control("短信管理", "短信模板").Value)
                 Dim text As String = CStr(templates.DataTable.Find("paraName = '收租提醒'")("paraValue"))
                 Assert.Equal(text, Control("短信管理", "Txt_短信内容").Value)
