@@ -106,6 +106,22 @@ Public Class LeasingTests
     End Sub
 
     <Fact>
+    Public Sub TheNextBookingsRoomTreeNoLongerOffersTheRoomBooked()
+        Run(Sub()
+                OpenProject()
+                Dim building As Integer = Given.Building("A栋", 0)
+                Given.Rooms(building, Given.Floor(building, "1层"), 20, "单间", "101", "102")
+                BookTheFirstRoom()
+                Assert.False(OO_00oOO.Forms("订房选择房间").Opened)
+                Control("订房管理", "订房").PerformClick()
+                Control("订房登记", "DropBox1").OpenDropDown()
+                Dim floor As WinForm.TreeNode = Control("订房选择房间", "TreeView1").Nodes(0).Nodes(0)
+                Assert.Equal({"102"}, floor.Nodes.Cast(Of WinForm.TreeNode).Select(Function(n) n.Text))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ATermChangeIsSavedAndThePrintedContractHoldsItsValues()
         Run(Sub()
                 Dim folder As String = OpenProject()
