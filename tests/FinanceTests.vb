@@ -133,6 +133,20 @@ Public Class FinanceTests
     End Sub
 
     <Fact>
+    Public Sub AllYearsGiveTheYearlyTableOfEveryPostedCharge()
+        Run(Sub()
+                Charged()
+                Control("TabControl1").SelectedIndex = 2
+                Dim years As WinForm.ComboBox = Control("Comb_annf")
+                years.OpenDropDown()
+                Assert.Equal(Date.Today.Year & "|全部年份", years.ComboList)
+                years.Value = "全部年份"
+                Assert.Equal("年份=总计 收费_租金=2000 收费_水费=30 合计=2030", Shown(Grid("annian"), "年份", "收费_租金", "收费_水费", "合计").Last())
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub AuditListsChargesByGroupAndStateAndPostsTheCurrentOne()
         Run(Sub()
                 Dim rooms() As Integer = Charged()

@@ -180,13 +180,12 @@ Partial Public Module UserCode
 
 
 
-            ' With all years the filter keeps rows whose State is null. With one year it keeps
-            ' rows whose State is '正常'.
+            ' With all years, as with one year, the filter keeps rows whose State is '正常'.
             If nfcombo.Value = "全部年份" Then
                 If lfcombo.Value = "全部楼房" Then
-                    .Filter = "Houston = 1 and State Is Null"
+                    .Filter = "Houston = 1 and State = '正常'"
                 Else
-                    .Filter = "louID = " & LfRow("ID") & " and Houston = 1 and State Is Null"
+                    .Filter = "louID = " & LfRow("ID") & " and Houston = 1 and State = '正常'"
                 End If
             Else
                 If lfcombo.Value = "全部楼房" Then
