@@ -250,6 +250,23 @@ Public Class DailyTests
     End Sub
 
     <Fact>
+    Public Sub AMemoAddedOnToDoIsTypedAndSavedWithItsDateAndText()
+        Run(Sub()
+                Dim folder As String = OpenProject()
+                OO_00oOO.Forms("Top").Controls("Btn_待办提醒").PerformClick()
+                Control("待办提醒", "添加备忘").PerformClick()
+                Dim memos As Table = OO_00oOO.Tables("待办提醒_Tab_工作备忘")
+                Given.EditCell(memos, 0, "日期", Date.Today)
+                Given.EditCell(memos, 0, "内容", "催缴101房租")
+                CloseProject()
+                Dim saved As New System.Data.DataSet
+                saved.ReadXml(IO.Path.Combine(folder, "Source", "Data", "lorvedexData.mdb"), System.Data.XmlReadMode.ReadSchema)
+                Dim memo As System.Data.DataRow = saved.Tables("工作备忘").Rows.Cast(Of System.Data.DataRow).Single()
+                Assert.Equal({Date.Today, "催缴101房租"}, {memo("日期"), memo("内容")})
+            End Sub)
+    End Sub
+
+    <Fact>
     Public Sub ARoomTypePickedIsSearchedFor()
         Run(Sub()
                 OpenProject()
