@@ -198,6 +198,19 @@ Public Class RoomsTests
             End Sub)
     End Sub
 
+    <Fact>
+    Public Sub AFloorWithNoRoomsIsRenamedInTheTree()
+        Run(Sub()
+                OpenProject()
+                Dim top As Integer = Given.Floor(Given.Building("A座", 0), "三层")
+                MenuOn(top, "编辑楼层")
+                TypeLabel("顶层")
+                Assert.Equal("顶层", Rows("ID = " & top).Single()("fwName"))
+                Assert.Equal("顶层", Form("基础设置").Controls("fwLvw").Groups(0).Text)
+                CloseProject()
+            End Sub)
+    End Sub
+
     ''' <summary>
     ''' Clicks a cell of the grid (or, click False, presses F2 on it); where its editing starts, types
     ''' the value and ends the edit. False where no editing started.

@@ -328,7 +328,8 @@ Partial Public Module UserCode
     End Sub
     Public Sub RoomList_RefreshClick(ByVal e As Foxtable.ControlEventArgs)  '房间列表_刷新按钮_鼠标单击
         ' Lists the rooms of the building or floor selected in fwTree, a group per floor named by
-        ' its ID. Each item's Tag is the room's fangwuTable row, which 删除 reads.
+        ' its ID (a floor's own list has its group even with no rooms). Each item's Tag is the
+        ' room's fangwuTable row, which 删除 reads.
         Dim tree As Foxtable.WinForm.TreeView = e.Form.Controls("fwTree")
         Dim lvw As Foxtable.WinForm.ListView = e.Form.Controls("fwLvw")
         lvw.Groups.Clear()
@@ -336,6 +337,12 @@ Partial Public Module UserCode
         If tree.SelectedNode Is Nothing OrElse tree.SelectedNode.Level = 0 Then Exit Sub
         Dim key As String = If(tree.SelectedNode.Level = 1, "louID", "fuID")
         Dim floor As String = ""
+        If tree.SelectedNode.Level = 2 Then
+            floor = tree.SelectedNode.Name
+            Dim grp As Foxtable.WinForm.ListViewGroup = lvw.Groups.Add()
+            grp.Name = floor
+            grp.Text = tree.SelectedNode.Text
+        End If
         For Each room As Foxtable.DataRow In ThisApplication.DataTables("fangwuTable").Select("levelType = '房间' and usingState = 1 and " & key & " = " & tree.SelectedNode.Name, "fuID, ID")
             If floor <> CStr(room("fuID")) Then
                 floor = room("fuID")
