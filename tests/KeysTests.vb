@@ -18,9 +18,9 @@ Public Class KeysTests
         Return DirectCast(OO_00oOO.Forms(form).BaseForm.Controls.Find(name, True).Single(), DataGridView)
     End Function
 
-    ''' <summary>A user's action on a grid: the grid's protected On.. method with its event args.</summary>
-    Private Shared Sub Act(grid As DataGridView, method As String, e As EventArgs)
-        Dim m As MethodInfo = GetType(DataGridView).GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing)
+    ''' <summary>A user's action on a grid or tree: its protected On.. method with its event args.</summary>
+    Private Shared Sub Act(grid As Windows.Forms.Control, method As String, e As EventArgs)
+        Dim m As MethodInfo = grid.GetType().GetMethod(method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, {e.GetType()}, Nothing)
         m.Invoke(grid, {e})
     End Sub
 
@@ -97,6 +97,29 @@ Public Class KeysTests
                 Assert.Equal("正常", grid.Rows(1 - lost)("状态"))
                 Given.ClickCell(grid, lost, "回挂")
                 Assert.False(OO_00oOO.Forms("回挂管理").Opened)
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ATenantDoubleClickedInTheDropDownIsIssuedKeysAndTheDropDownClosesWithTheForm()
+        Run(Sub()
+                OpenProject()
+                Dim contract As Integer = Given.Tenant(Room(), "张三")
+                OO_00oOO.Forms("Top").Controls("Btn_门匙管理").PerformClick()
+                Control("门匙管理", "发放门匙").PerformClick()
+                Control("发放门匙", "DropBox1").OpenDropDown()
+                Dim tree As WinForm.TreeView = Control("选租客房间", "TreeView1")
+                tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(0)
+                Dim treeBase As Windows.Forms.TreeView = OO_00oOO.Forms("选租客房间").BaseForm.Controls.Find("TreeView1", True).Single()
+                Act(treeBase, "OnNodeMouseDoubleClick", New TreeNodeMouseClickEventArgs(treeBase.SelectedNode, MouseButtons.Left, 2, 0, 0))
+                Assert.False(Control("发放门匙", "DropBox1").DroppedDown)
+                Control("发放门匙", "btn_cf").PerformClick()
+                Assert.Equal(1, OO_00oOO.Tables("发放门匙_Table1").Rows.Count)
+                Answer(DialogResult.Yes)
+                Control("发放门匙", "确定").PerformClick()
+                Assert.Equal(contract, CInt(OO_00oOO.DataTables("门匙管理").DataRows(0)("合同ID")))
+                Assert.False(OO_00oOO.Forms("选租客房间").Opened)
                 CloseProject()
             End Sub)
     End Sub
@@ -189,7 +212,7 @@ Public Class KeysTests
                 Given.ClickCell(templates, 0, "moren")
                 Assert.True(CBool(templates.Rows(0)("moren")))
                 Act(templates.Grid, "OnCellDoubleClick", New DataGridViewCellEventArgs(0, 0))
-                Assert.False(OO_00oOO.Forms("短信模板").Opened)
+                Assert.False(Control("短信管理", "短信模板").DroppedDown)
                 Assert.Equal("收租提醒", Control("短信管理", "短信模板").Value)
                 Dim text As String = CStr(templates.DataTable.Find("paraName = '收租提醒'")("paraValue"))
                 Assert.Equal(text, Control("短信管理", "Txt_短信内容").Value)
@@ -203,6 +226,38 @@ Public Class KeysTests
                 CloseProject()
             End Sub)
     End Sub
+
+    ''' <summary>Equipment types as rows typed in the main window (增加行 on 设备参数): type, name, price, type ..</summary>
+    Private Shared Sub Types(ParamArray values() As String)
+        OO_00oOO.MainTable = OO_00oOO.Tables("设备参数")
+        Dim types As Table = OO_00oOO.Tables("设备参数")
+        For i As Integer = 0 To values.Length - 1 Step 3
+            DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
+            Given.EditCell(types, types.Position, "类型", values(i))
+            Given.EditCell(types, types.Position, "名称", values(i + 1))
+            Given.EditCell(types, types.Position, "价格", values(i + 2))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub EditParametersKeepsToItsRowWhenTheChosenTypeMovesIt()
+        Run(Sub()
+                OpenProject()
+                Types("家电", "冰箱", "1500", "家具", "书桌", "260")
+                OO_00oOO.Forms("Top").Controls("Btn_设备参数").PerformClick()
+                DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
+                Act(GridOf("设备参数", "Table1"), "OnDoubleClick", EventArgs.Empty)
+                Control("编辑参数", "ComboBox1").Value = "家电"
+                Assert.Null(Control("编辑参数", "TextBox2").Value)
+                Control("编辑参数", "TextBox2").Value = "电视机"
+                Control("编辑参数", "价格").Value = 2200
+                Control("编辑参数", "保存").PerformClick()
+                Dim rows = OO_00oOO.DataTables("设备参数").Select("", "价格")
+                Assert.Equal({"家具书桌260", "家电冰箱1500", "家电电视机2200"}, rows.Select(Function(r) CStr(r("类型")) & CStr(r("名称")) & CStr(r("价格"))))
+                CloseProject()
+            End Sub)
+    End Sub
+
     ''' <summary>A line of equipment for the room through 家具管理 (room menu): 新增, then type, name and quantity typed.</summary>
     Private Shared Sub Equip(room As Integer, type As String, name As String, quantity As Integer)
         Given.Pick(room)
@@ -222,14 +277,7 @@ Public Class KeysTests
                 Dim rooms() As Integer = Given.Rooms(a, Given.Floor(a, "1层"), 20, "单间", "101", "102")
                 Dim b As Integer = Given.Building("B栋", 0)
                 Dim other As Integer = Given.Rooms(b, Given.Floor(b, "1层"), 20, "单间", "201")(0)
-                OO_00oOO.MainTable = OO_00oOO.Tables("设备参数")
-                Dim types As Table = OO_00oOO.Tables("设备参数")
-                For Each t As String() In {New String() {"家具", "衣柜", "800"}, New String() {"家电", "空调", "2000"}}
-                    DirectCast(Host.MainWindow, Object).AddRow.PerformClick()
-                    Given.EditCell(types, types.Position, "类型", t(0))
-                    Given.EditCell(types, types.Position, "名称", t(1))
-                    Given.EditCell(types, types.Position, "价格", t(2))
-                Next
+                Types("家具", "衣柜", "800", "家电", "空调", "2000")
                 Equip(rooms(0), "家具", "衣柜", 2)
                 Equip(rooms(1), "家具", "衣柜", 1)
                 Equip(rooms(1), "家电", "空调", 1)
