@@ -737,6 +737,12 @@ Namespace Foxtable.WinForm
                                            SetBlank(False)
                                            CheckValue()
                                        End Sub
+            ' A blank box holds today, which picking today would not change: its calendar dropped down fills it with today.
+            AddHandler c.DropDown, Sub()
+                                      If Not blank Then Exit Sub
+                                      SetBlank(False)
+                                      CheckValue()
+                                  End Sub
             Return c
         End Function
 
