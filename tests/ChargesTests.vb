@@ -128,7 +128,7 @@ Public Class ChargesTests
                 Dim room As Integer = RentedRoom()
                 Dim building As Integer = CInt(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("louID"))
                 Dim free As Integer = Given.Rooms(building, CInt(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("fuID")), 30, "住宅", "102")(0)
-                OO_00oOO.Tables("fangwuTable").Position = OO_00oOO.Tables("fangwuTable").FindRow("ID = " & free)
+                Given.Pick(free)
                 Given.Menu("押金管理")
                 Assert.Equal("请先出租,再收取租户的押金", Messages.Last())
                 Assert.False(OO_00oOO.Forms("押金管理").Opened)
@@ -160,7 +160,6 @@ Public Class ChargesTests
                 Dim charges As Table = OO_00oOO.Tables("费用查询_freeTable")
                 Control("费用查询", "统计").Value = "合计所有"
                 Assert.Equal(1, Shown(charges))
-                OO_00oOO.Tables("Waterfee").Position = OO_00oOO.Tables("Waterfee").FindRow("Serial = '0000001'")
                 Control("费用查询", "收费详情").PerformClick()
                 Answer(DialogResult.Yes)
                 Control("收费详情", "作废").PerformClick()

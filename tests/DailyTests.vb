@@ -298,7 +298,6 @@ Public Class DailyTests
                 Given.EditCell(OO_00oOO.Tables("房间管理_freeTable"), 0, "paid", 1)
                 Assert.Equal(1000.0, CDbl(OO_00oOO.DataTables("Waterfee").Find("Serial = '0000001'")("paid")))
                 Control("房间管理", "统计").Value = "合计所有"
-                OO_00oOO.Tables("Waterfee").Position = OO_00oOO.Tables("Waterfee").FindRow("Serial = '0000001'")
                 Control("房间管理", "收费详情").PerformClick()
                 Answer(DialogResult.Yes)
                 Control("收费详情", "作废").PerformClick()
