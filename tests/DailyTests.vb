@@ -289,8 +289,7 @@ Public Class DailyTests
 
                 Given.Pick(rooms(0))
                 Dim due As Table = OO_00oOO.Tables("房间管理_Table_应收")
-                Dim doubleClick As Reflection.MethodInfo = GetType(Windows.Forms.DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-                doubleClick.Invoke(due.Grid, {New Windows.Forms.DataGridViewCellEventArgs(0, 1)})
+                Given.DoubleClickCell(due, 1, due.Grid.Columns(0).Name)
                 Assert.Equal("请按顺序收取费用", Messages.Last())
                 Assert.False(OO_00oOO.Forms("记账-收费").Opened)
 
@@ -349,8 +348,7 @@ Public Class DailyTests
                 ' 101, double-clicked on the table page: its contract and tenant, its charge, its receivables.
                 Dim table As Table = OO_00oOO.Tables("日常管理_房屋情况表")
                 table.Position = table.FindRow("房间ID = " & rooms(0))
-                Dim g As DataGridView = table.Grid
-                GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(0, table.Position)})
+                Given.DoubleClickCell(table, table.Position, "房屋名称")
                 Assert.Equal(rooms(0), CInt(OO_00oOO.Tables("fangwuTable").Current("ID")))
                 Assert.Equal("张三", OO_00oOO.Tables("customerInfo").Current("customerName"))
                 Assert.Equal(rooms(0), CInt(OO_00oOO.Tables("RentManagement").Current("roomID")))

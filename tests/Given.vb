@@ -147,6 +147,13 @@ Public Module Given
         m.Invoke(g, {New Windows.Forms.DataGridViewCellEventArgs(g.Columns(col).Index, row)})
     End Sub
 
+    ''' <summary>A user's double-click on a grid cell.</summary>
+    Public Sub DoubleClickCell(table As Table, row As Integer, col As String)
+        Dim g As Windows.Forms.DataGridView = table.Grid
+        Dim m As Reflection.MethodInfo = GetType(Windows.Forms.DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        m.Invoke(g, {New Windows.Forms.DataGridViewCellEventArgs(g.Columns(col).Index, row)})
+    End Sub
+
     ''' <summary>A user's edit of a grid cell: editing starts (PrepareEdit may refuse), the value is typed, the cell left.</summary>
     Public Sub EditCell(table As Table, row As Integer, col As String, value As Object)
         Dim g As Windows.Forms.DataGridView = table.Grid

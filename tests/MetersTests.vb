@@ -228,12 +228,6 @@ Public Class MetersTests
             End Sub)
     End Sub
 
-    ''' <summary>A user's double-click on a grid cell.</summary>
-    Private Shared Sub DoubleClickCell(t As Table, row As Integer, col As String)
-        Dim g As DataGridView = t.Grid
-        GetType(DataGridView).GetMethod("OnCellDoubleClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(g, {New DataGridViewCellEventArgs(g.Columns(col).Index, row)})
-    End Sub
-
     <Fact>
     Public Sub AReadingPickedForAMeteredChargeLineFillsItsQuantityDatesAndNote()
         Run(Sub()
@@ -265,7 +259,7 @@ Public Class MetersTests
                 Form("抄表调整").Controls("关闭").PerformClick()
 
                 ' Picking it fills the line: usage as quantity (so the amount), the period, both readings.
-                DoubleClickCell(picker, picker.FindRow("dushu = 130"), "dushu")
+                Given.DoubleClickCell(picker, picker.FindRow("dushu = 130"), "dushu")
                 Assert.False(Form("临时抄表").Opened)
                 Dim filled As Row = lines.Rows(line)
                 Assert.Equal({30.0, 60.0}, {CDbl(filled("shuliang")), CDbl(filled("xiaoji"))})
@@ -405,7 +399,7 @@ Public Class MetersTests
                 Assert.Equal("   抄表日期: " & Date.Today & "   读数: 165     " & vbCrLf, g.Rows(row).Cells(cell.ColumnIndex).ToolTipText)
 
                 stats.Position = row
-                DoubleClickCell(stats, row, "fwName")
+                Given.DoubleClickCell(stats, row, "fwName")
                 Assert.Equal("102", OO_00oOO.Tables("fangwuTable").Current("fwName"))
                 Assert.True(Form("临时抄表").Opened)
                 Dim picker As Table = OO_00oOO.Tables("临时抄表_Table1")
