@@ -161,6 +161,8 @@ Namespace Foxtable
                 dataTableValue = DirectCast(value, DataTable)
                 shown = Nothing
                 Binding.DataSource = New SD.DataView(dataTableValue.Base)
+                RemoveHandler dataTableValue.Base.ColumnChanging, AddressOf KeepEditedRow
+                AddHandler dataTableValue.Base.ColumnChanging, AddressOf KeepEditedRow
                 ' The grid makes the new source's columns only when bound again (Mono keeps the old ones).
                 Grid.DataSource = Nothing
                 Grid.DataSource = Binding
@@ -191,7 +193,10 @@ Namespace Foxtable
             End Get
             Set(value As String)
                 ClearSubtotal()
+                Dim kept As SD.DataRow = If(Current Is Nothing, Nothing, RowAt(Binding.Position))
                 Binding.Sort = value
+                ' The current row stays current under the new sort.
+                If kept IsNot Nothing Then Binding.Position = FindRow(New DataRow(kept, dataTableValue))
             End Set
         End Property
 
@@ -228,15 +233,27 @@ Namespace Foxtable
             Dim dr As DataRow = dataTableValue.AddNew()
             Dim i As Integer = FindRow(dr)
             If i < 0 AndAlso shown Is Nothing AndAlso Not String.IsNullOrEmpty(Binding.Filter) AndAlso dr.Base.Table.Columns.Contains("_Identify") Then
-                ' A row added stays shown, whatever the filter, until the filter is set again.
-                If filterBeforeAdd Is Nothing Then filterBeforeAdd = Binding.Filter
-                Binding.Filter = "(" & Binding.Filter & ") Or [_Identify] = " & CStr(dr.Base("_Identify"))
+                KeepShown(dr.Base)
                 i = FindRow(dr)
             End If
             If i < 0 Then Return New Row(Me, dr.Base)
             Position = i
             Return ShownRow(i)
         End Function
+
+        ''' <summary>A row added, or the current row edited, stays shown, whatever the filter, until the filter is set again.</summary>
+        Private Sub KeepShown(r As SD.DataRow)
+            If filterBeforeAdd Is Nothing Then filterBeforeAdd = Binding.Filter
+            Binding.Filter = "(" & Binding.Filter & ") Or [_Identify] = " & CStr(r("_Identify"))
+        End Sub
+
+        Private Sub KeepEditedRow(sender As Object, e As SD.DataColumnChangeEventArgs)
+            If sender IsNot dataTableValue.Base OrElse shown IsNot Nothing OrElse String.IsNullOrEmpty(Binding.Filter) OrElse Not e.Row.Table.Columns.Contains("_Identify") Then Exit Sub
+            If Current Is Nothing OrElse RowAt(Binding.Position) IsNot e.Row OrElse Binding.Filter.EndsWith("[_Identify] = " & CStr(e.Row("_Identify"))) Then Exit Sub
+            Dim i As Integer = Binding.Position
+            KeepShown(e.Row)
+            Binding.Position = i
+        End Sub
 
         ''' <summary>Computes over the rows the table shows.</summary>
         Public Function Compute(expression As String, Optional filter As String = "") As Object

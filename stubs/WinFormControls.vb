@@ -565,11 +565,15 @@ Namespace Foxtable.WinForm
                 Return DirectCast(Base, SWF.ListControl).SelectedIndex
             End Get
             Set(value As Integer)
-                ' A list over a table's rows shows them as they are now (rows added since it was made).
-                If source IsNot Nothing AndAlso Items.Count <> source.Rows().Count Then Items.Clear() : Fill()
+                Renew()
                 DirectCast(Base, SWF.ListControl).SelectedIndex = value
             End Set
         End Property
+
+        ''' <summary>A list over a table's rows shows them as they are now (rows added or renamed since it was made).</summary>
+        Friend Sub Renew()
+            If source IsNot Nothing AndAlso Not Items.Cast(Of Object).Select(Function(o) CStr(o)).SequenceEqual(source.Texts().Select(Function(o) CStr(o))) Then Items.Clear() : Fill()
+        End Sub
 
         ''' <summary>The selected item's text, or Nothing.</summary>
         Public Property SelectedValue As Object
@@ -577,12 +581,14 @@ Namespace Foxtable.WinForm
                 Return BoxItem
             End Get
             Set(value As Object)
+                Renew()
                 SelectedIndex = FindExact(CStr(value))
             End Set
         End Property
 
         ''' <summary>Selects the item of the value's text (none for Nothing), then checks the value.</summary>
         Friend Sub SelectText(value As Object)
+            Renew()
             SelectedIndex = If(value Is Nothing OrElse IsDBNull(value), -1, FindExact(CStr(value)))
             CheckValue()
         End Sub
@@ -651,6 +657,7 @@ Namespace Foxtable.WinForm
                 Return MyBase.Value
             End Get
             Set(value As Object)
+                Renew()
                 If Box.DropDownStyle = SWF.ComboBoxStyle.DropDownList Then
                     SelectText(value)
                 Else

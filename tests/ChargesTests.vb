@@ -199,6 +199,7 @@ Public Class ChargesTests
                 Given.Charge(room, "0000001", "租金", 2, "物业费", 3)
                 Control("房间管理", "收费详情").PerformClick()
                 Control("收费详情", "Button1").PerformClick()
+                Assert.Equal({"租金", "物业费"}, OO_00oOO.Tables("普通票据_Table1").Rows.Select(Function(r) CStr(r("freeName"))))
                 Control("普通票据", "打印").PerformClick()
                 Dim printed As String = IO.File.ReadAllText(IO.Directory.GetFiles(IO.Path.Combine(folder, "Print")).Single())
                 Assert.Contains("流水号: 0000001", printed)
@@ -209,7 +210,7 @@ Public Class ChargesTests
                 ' The bill (收费详情's 记账-水费账单): the room's first serial and the charge's lines.
                 Control("收费详情", "记账-水费账单").PerformClick()
                 Assert.Equal("NO . 0000001", Control("记账-水费账单", "NO").Text)
-                Assert.Equal(2, OO_00oOO.Tables("记账-水费账单_Table1").Rows.Count)
+                Assert.Equal({"租金", "物业费"}, OO_00oOO.Tables("记账-水费账单_Table1").Rows.Select(Function(r) CStr(r("freeName"))))
                 CloseProject()
             End Sub)
     End Sub
@@ -316,6 +317,13 @@ Public Class ChargesTests
                 Answer(DialogResult.Yes)
                 Control("收费详情", "进账").PerformClick()
                 Assert.Equal({True, False}, {"0000001", "0000002"}.Select(Function(s) CBool(OO_00oOO.DataTables("Waterfee").Find("Serial = '" & s & "'")("Houston"))))
+                ' With 批量审查打单 listing the unposted 0000002, 收费详情 opened again shows and acts on 0000001.
+                OO_00oOO.Forms("Top").Controls("Btn_批量审查打单").PerformClick()
+                OO_00oOO.Forms("收费详情").Close()
+                Control("费用查询", "收费详情").PerformClick()
+                Assert.Equal(1000.0, CDbl(Control("收费详情", "实收金额").Value))
+                Assert.Equal("0000001", OO_00oOO.Tables("Waterfee").Current("Serial"))
+                Assert.Contains("0000002", OO_00oOO.Tables("批量审查打单_Table_shenhe").Rows.Select(Function(r) CStr(r("Serial"))))
                 CloseProject()
             End Sub)
     End Sub
@@ -328,12 +336,16 @@ Public Class ChargesTests
                 Control("收费详情", "临时收费").PerformClick()
                 Control("临时收费", "添加一行").PerformClick()
                 Dim extra As Table = OO_00oOO.Tables("临时收费_ChTable")
-                Given.EditCell(extra, 0, "freeName", "清洁费")
-                Given.EditCell(extra, 0, "Price", 30)
-                Given.EditCell(extra, 0, "shuliang", 2)
+                Control("临时收费", "添加一行").PerformClick()
+                For Each line As Object() In {New Object() {0, "清洁费", 35, 2}, New Object() {1, "维修费", 120, 1}}
+                    Given.EditCell(extra, line(0), "freeName", line(1))
+                    Given.EditCell(extra, line(0), "Price", line(2))
+                    Given.EditCell(extra, line(0), "shuliang", line(3))
+                Next
+                Assert.Equal({190.0, 190.0}, {CDbl(Control("临时收费", "应收金额").Value), CDbl(Control("临时收费", "实收金额").Value)})
                 Control("临时收费", "提交收费").PerformClick()
                 Assert.Equal("收费成功!", Messages.Last())
-                Assert.Equal({"租金:1000", "清洁费:60"}, Lines("0000001").Select(Function(r) r("freeName") & ":" & r("xiaoji")))
+                Assert.Equal({"租金:1000", "清洁费:70", "维修费:120"}, Lines("0000001").Select(Function(r) r("freeName") & ":" & r("xiaoji")))
                 Assert.Equal(OO_00oOO.Tables("fangwuTable").Current("ID"), Lines("0000001").Last()("roomID"))
                 CloseProject()
             End Sub)

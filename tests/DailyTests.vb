@@ -345,6 +345,10 @@ Public Class DailyTests
                 Assert.Equal(rooms(1), CInt(OO_00oOO.Tables("fangwuTable").Current("ID")))
                 Assert.True(OO_00oOO.Tables("RentManagement").Current.IsNull("roomID"))
                 Assert.Empty(Charges())
+                ' Picked again, it takes the same blank contract and tenant: no second pair is written.
+                Given.Pick(rooms(1))
+                Assert.Single(OO_00oOO.DataTables("RentManagement").Select("roomID Is Null"))
+                Assert.Single(OO_00oOO.DataTables("customerInfo").Select("customerName Is Null"))
                 ' 101, double-clicked on the table page: its contract and tenant, its charge, its receivables.
                 Dim table As Table = OO_00oOO.Tables("日常管理_房屋情况表")
                 table.Position = table.FindRow("房间ID = " & rooms(0))

@@ -254,6 +254,16 @@ Public Class KeysTests
                 Control("编辑参数", "保存").PerformClick()
                 Dim rows = OO_00oOO.DataTables("设备参数").Select("", "价格")
                 Assert.Equal({"家具书桌260", "家电冰箱1500", "家电电视机2200"}, rows.Select(Function(r) CStr(r("类型")) & CStr(r("名称")) & CStr(r("价格"))))
+                ' A type's row retyped on the page of its old type stays shown and current: 书桌 is saved, not 衣柜.
+                Types("家具", "衣柜", "800")
+                OO_00oOO.Tables("设备参数").Position = OO_00oOO.Tables("设备参数").FindRow("名称 = '书桌'")
+                Act(GridOf("设备参数", "Table1"), "OnDoubleClick", EventArgs.Empty)
+                Control("编辑参数", "ComboBox1").Value = "家电"
+                Assert.Equal("书桌", Control("编辑参数", "TextBox2").Value)
+                Control("编辑参数", "价格").Value = 300
+                Control("编辑参数", "保存").PerformClick()
+                rows = OO_00oOO.DataTables("设备参数").Select("名称 In ('书桌', '衣柜')", "名称")
+                Assert.Equal({"家电书桌300", "家具衣柜800"}, rows.Select(Function(r) CStr(r("类型")) & CStr(r("名称")) & CStr(r("价格"))))
                 CloseProject()
             End Sub)
     End Sub

@@ -46,6 +46,9 @@ Public Class LeasingTests
                 OpenProject()
                 Dim room As Integer = FreeRoom()
                 Given.Pick(room)
+                ' A check-in cancelled once leaves the blank contract and tenant with their IDs for the next.
+                Given.Menu("出租管理", "入住登记")
+                Control("入住登记", "取消").PerformClick()
                 Given.Menu("出租管理", "入住登记")
                 Assert.True(OO_00oOO.Forms("入住登记").Opened)
 
@@ -64,6 +67,7 @@ Public Class LeasingTests
 
                 Dim contract As DataRow = OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)
                 Assert.Equal("在租", contract("ContractStatus"))
+                Assert.NotNull(contract("ID"))
                 Dim tenant As DataRow = OO_00oOO.DataTables("customerInfo").Find("ID = " & contract("customerID"))
                 Assert.Equal("张三", tenant("customerName"))
                 Assert.True(CBool(tenant("IsIn")))
@@ -160,7 +164,7 @@ Public Class LeasingTests
                 Dim room As Integer = FreeRoom()
                 Dim contract As Integer = Given.Tenant(room, "张三")
                 Given.Menu("出租管理", "退房管理")
-                Control("退房登记", "DateTimePicker1").Value = Date.Today
+                Control("退房登记", "DateTimePicker1").Value = Date.Today.AddDays(-5)
                 Control("退房登记", "退房方式").Checked = True
                 Assert.Equal("正常退房", Control("退房登记", "退房方式").Text)
                 Assert.Contains("该房间的押金还没退还,请先退费!", CStr(Control("退房登记", "记账情况").Text))
@@ -174,9 +178,12 @@ Public Class LeasingTests
                 Control("退房登记", "确认").PerformClick()
                 Assert.Equal("退房成功!", Messages.Last())
                 Assert.Equal("退房", rent("ContractStatus"))
-                Assert.Equal(Date.Today, rent("outDate"))
+                Assert.Equal(Date.Today.AddDays(-5), rent("outDate"))
                 Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("rentalState")))
                 Assert.False(OO_00oOO.Forms("退房登记").Opened)
+                ' Picked again, the room counts its vacancy from the move-out.
+                Given.Pick(room)
+                Assert.Equal("该房间已空置了5天", Control("房间管理", "空置管理").Text)
                 CloseProject()
             End Sub)
     End Sub
@@ -291,7 +298,7 @@ Public Class LeasingTests
                 fee("OKfree") = True
                 Dim contract As Integer = Given.Tenant(room, "张三")
                 Given.Menu("出租管理", "退房管理")
-                Control("退房登记", "DateTimePicker1").Value = Date.Today
+                Control("退房登记", "DateTimePicker1").Value = Date.Today.AddDays(-5)
                 Control("退房登记", "退房方式").Checked = True
                 Assert.StartsWith("您还有费用未记账,请先记账!", CStr(Control("退房登记", "记账情况").Text))
                 Control("退房登记", "确认").PerformClick()

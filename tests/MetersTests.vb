@@ -213,6 +213,20 @@ Public Class MetersTests
                 one.Controls("btn_save").PerformClick()
                 Assert.Equal({"5", "换表", CStr(Date.Today)}, {CStr(of101().Last()("dushu")), CStr(of101().Last()("gl")), CStr(of101().Last()("addDate"))})
 
+                ' A back-filled reading with only the base before it: 水电管理's usage and cost are its difference.
+                one = OneReading("102", "补录")
+                one.Controls("dushu").Value = 165
+                one.Controls("btn_save").PerformClick()
+                MeterManagement().Close()
+                Dim f As WinForm.Form = MeterManagement()
+                f.Controls("comb_xnf").Value = CStr(Date.Today.Year)
+                Dim cost = Function(kind As String)
+                               f.Controls("comb_xlx").Value = kind
+                               f.Controls("btn_cx").PerformClick()
+                               Return CDbl(OO_00oOO.Tables("水电管理_抄表统计").DataTable.Find("fwName = '102'")(CStr(Date.Today.Month)))
+                           End Function
+                Assert.Equal({45.0, 90.0}, {cost("用量"), cost("金额")})
+
                 ' 抄表调整: the kind of the reading picked in its list.
                 Given.Pick(rooms(1))
                 Given.Menu("临时抄表")
@@ -256,6 +270,11 @@ Public Class MetersTests
                 edit.Controls("endate").Value = Date.Today
                 edit.Controls("确定").PerformClick()
                 Assert.Equal("保存成功!", Messages.Last())
+                ' 录入 closed (its closing sorts the readings anew) and opened again edits the same reading.
+                edit.Close()
+                Form("抄表调整").Controls("修改").PerformClick()
+                Assert.Equal("130", edit.Controls("dushu").Value)
+                edit.Close()
                 Form("抄表调整").Controls("关闭").PerformClick()
 
                 ' Picking it fills the line: usage as quantity (so the amount), the period, both readings.

@@ -194,6 +194,14 @@ Public Class RoomsTests
                 Assert.Equal("已经有相同名称的楼房了", Messages.Last())
                 Assert.Equal("A座", Tree().Nodes(0).Nodes(0).Text)
                 Assert.Equal("A座", Rows("ID = " & a).Single()("fwName"))
+                ' A new name is taken, also by 日常管理 showing that building.
+                Form("Top").Controls("Btn_日常管理").PerformClick()
+                Form("日常管理").Controls("fwLouFang").Value = "A座"
+                MenuOn(a, "编辑楼房")
+                TypeLabel("A栋")
+                Assert.Equal("A栋", Tree().Nodes(0).Nodes(0).Text)
+                Assert.Equal("A栋", Rows("ID = " & a).Single()("fwName"))
+                Assert.Equal("A栋", Form("日常管理").Controls("fwLouFang").Value)
                 CloseProject()
             End Sub)
     End Sub

@@ -254,8 +254,12 @@ Partial Public Module UserCode
         房间表.Position = 房间表.FindRow("ID = " & 房屋表.Current("房间ID"))
         Dim 合同 As Foxtable.DataRow = 租赁管理表.DataTable.Find("roomID = " & 房屋表.Current("房间ID") & " and ContractStatus in ('在租', '预订', '延期')")
         If 合同 Is Nothing Then
-            租赁管理表.AddNew()
-            客户表.AddNew()
+            ' The blank contract (no room) and tenant (no name) already in the tables are taken; new
+            ' ones are added only where there are none.
+            Dim 空合同 As Foxtable.DataRow = 租赁管理表.DataTable.Find("roomID Is Null")
+            Dim 空客户 As Foxtable.DataRow = 客户表.DataTable.Find("customerName Is Null")
+            If 空合同 Is Nothing Then 租赁管理表.AddNew() Else 租赁管理表.Position = 租赁管理表.FindRow(空合同)
+            If 空客户 Is Nothing Then 客户表.AddNew() Else 客户表.Position = 客户表.FindRow(空客户)
         Else
             租赁管理表.Position = 租赁管理表.FindRow(合同)
             客户表.Position = 客户表.FindRow("ID = " & 合同("customerID"))

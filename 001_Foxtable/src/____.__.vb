@@ -119,8 +119,12 @@ Partial Public Module UserCode
                                             End If
                                         Case "补录"
                                             ' A back-filled reading is compared with the third
-                                            ' newest, skipping the second.
-                                            yongliang = rowglr.Item("dushu") - Rows_yb.Item(2).Item("dushu")
+                                            ' newest, skipping the second; with no third, with the second.
+                                            If Rows_yb.Count > 2 Then
+                                                yongliang = rowglr.Item("dushu") - Rows_yb.Item(2).Item("dushu")
+                                            Else
+                                                yongliang = rowglr.Item("dushu") - rowqyzd.Item("dushu")
+                                            End If
                                         Case Else
                                             yongliang = (rowglr.Item("dushu") - rowqyzd.Item("dushu"))
                                     End Select

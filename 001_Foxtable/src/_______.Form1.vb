@@ -67,7 +67,9 @@ Partial Public Module UserCode
         ElseIf Forms("房间管理").Opened = True Then
             serial = Tables("房间管理_freeTable").Current.Item("Serial")
         End If
-        ' The charge picked becomes Waterfee's current row, which the bound fields, 进账, 作废 and 刷新 act on.
+        ' The charge picked becomes Waterfee's current row, which the bound fields, 进账, 作废 and 刷新 act on;
+        ' where another form's filter hides it, that filter is widened to it.
+        If Tables("Waterfee").FindRow("Serial = '" & serial & "'") < 0 Then Tables("Waterfee").Filter = "(" & Tables("Waterfee").Filter & ") Or Serial = '" & serial & "'"
         Tables("Waterfee").Position = Tables("Waterfee").FindRow("Serial = '" & serial & "'")
         Dim tab As Foxtable.Table
         tab = Tables(e.Form.Name & "_xqTable")
@@ -334,7 +336,7 @@ Partial Public Module UserCode
                 If Dr Is Nothing Then
                     _fdate = fanws.Current.Item("addDate")
                 Else
-                    If RM.Current.IsNull("outDate") Then
+                    If Dr.IsNull("outDate") Then
                         _fdate = fanws.Current.Item("addDate")
                     Else
                         _fdate = Dr.Item("outDate")

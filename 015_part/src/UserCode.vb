@@ -110,11 +110,12 @@ Sub BeforeAddDataRow(ByVal e As DataRowEventArgs)
 End Sub
 
 Sub DataRowAdded(ByVal e As DataRowEventArgs)
-	' The row is saved before _identify is copied into ID; tables without an ID column are only
-	' saved.
+	' The row is saved, then _identify is copied into ID and saved too; tables without an ID column
+	' are only saved.
 	e.DataTable.Save()
 	If e.DataTable.DataCols.Contains("ID") Then
 		e.DataRow("ID") = e.DataRow("_identify")
+		e.DataRow.Save()
 	End If
 End Sub
 
