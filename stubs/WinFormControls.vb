@@ -582,14 +582,14 @@ Namespace Foxtable.WinForm
             End Get
             Set(value As Object)
                 Renew()
-                SelectedIndex = FindExact(CStr(value))
+                DirectCast(Base, SWF.ListControl).SelectedIndex = FindExact(CStr(value))
             End Set
         End Property
 
         ''' <summary>Selects the item of the value's text (none for Nothing), then checks the value.</summary>
         Friend Sub SelectText(value As Object)
             Renew()
-            SelectedIndex = If(value Is Nothing OrElse IsDBNull(value), -1, FindExact(CStr(value)))
+            DirectCast(Base, SWF.ListControl).SelectedIndex = If(value Is Nothing OrElse IsDBNull(value), -1, FindExact(CStr(value)))
             CheckValue()
         End Sub
     End Class
@@ -657,10 +657,10 @@ Namespace Foxtable.WinForm
                 Return MyBase.Value
             End Get
             Set(value As Object)
-                Renew()
                 If Box.DropDownStyle = SWF.ComboBoxStyle.DropDownList Then
                     SelectText(value)
                 Else
+                    Renew()
                     MyBase.Value = value
                 End If
             End Set
