@@ -34,10 +34,14 @@ Public Class FinanceTests
     ''' <summary>
     ''' Building A座, floor 1层, rooms 101 (张三) and 102 (李四), fees 租金 1000 and 水费 3;
     ''' posted charges 1001 (101: 租金 1, 水费 10 = 1030) and 1002 (102: 租金 1 = 1000), and 1003 (102: 租金 1)
-    ''' not posted. 财务中心 is opened from Top.
+    ''' not posted. 财务中心 is opened from Top (with ledgerFirst, before the building, on 房间流水).
     ''' </summary>
-    Private Shared Function Charged() As Integer()
+    Private Shared Function Charged(Optional ledgerFirst As Boolean = False) As Integer()
         OpenProject()
+        If ledgerFirst Then
+            OO_00oOO.Forms("Top").Controls("Btn_财务中心").PerformClick()
+            Control("TabControl1").SelectedIndex = 6
+        End If
         Dim b As Integer = Given.Building("A座", 0)
         Dim rooms() As Integer = Given.Rooms(b, Given.Floor(b, "1层"), 20, "单间", "101", "102")
         Given.Tenant(rooms(0), "张三")
@@ -114,6 +118,18 @@ Public Class FinanceTests
                 tree.SelectedNode = tree.Nodes(0).Nodes(0).Nodes(1)
                 Assert.Equal({"收费日期=" & Convert.ToString(Date.Today) & " 流水号=1002 合计=1000", "收费日期=" & m & " 流水号= 合计=1000", "收费日期=总计 流水号= 合计=1000"},
                              Shown(Grid("房间流水"), "收费日期", "流水号", "合计"))
+                CloseProject()
+            End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub RoomLedgerOfATypedBuildingListsItsReceiptsWithNoTreeNodeChosen()
+        Run(Sub()
+                Charged(True)
+                Dim box As Windows.Forms.ComboBox = OO_00oOO.Forms("财务中心").BaseForm.Controls.Find("Comb_fjlslf", True).Single()
+                box.Text = "A座"
+                Control("btn_房间流水查询").PerformClick()
+                Assert.Equal({"流水号=1001", "流水号=1002", "流水号=", "流水号="}, Shown(Grid("房间流水"), "流水号"))
                 CloseProject()
             End Sub)
     End Sub

@@ -38,13 +38,13 @@ Sub 房间流水查询Click(ByVal e As Foxtable.ControlEventArgs)
     Dim comboJzlx As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_jzlx")
     Dim treelist As Foxtable.WinForm.TreeView = e.Form.Controls("TreeView_房间流水")
     If rowLou IsNot Nothing Then
-        Select Case treelist.SelectedNode.Level
+        Select Case If(treelist.SelectedNode Is Nothing, 0, treelist.SelectedNode.Level)
             Case 0
                 Select Case comboJzlx.Value
                     Case "全部"
-                        ' Date bounds are inclusive and use # date delimiters. Level 0 selects by
-                        ' building (louID), level 1 by every room whose fuID is the node, and
-                        ' level 2 by the single room.
+                        ' Date bounds are inclusive and use # date delimiters. Level 0 (or no node)
+                        ' selects by building (louID), level 1 by every room whose fuID is the
+                        ' node, and level 2 by the single room.
                         listwater = tabWater.DataTable.Select("payDate > = #" & dtbegin.Value & "# and payDate <= #" & dtover.Value & "# and Houston = 1 and State = '正常' and louID = " & rowLou("ID"), "payDate ,louID")
                     Case "收入"
                         listwater = tabWater.DataTable.Select("payDate > = #" & dtbegin.Value & "# and payDate <= #" & dtover.Value & "# and Houston = 1 and State = '正常' and opType = '收费' and louID = " & rowLou("ID"), "payDate ,louID")
