@@ -447,6 +447,11 @@ Public Class MetersTests
                 f.Controls("新增").PerformClick()
                 Dim record As Row = OO_00oOO.Tables("公摊管理").Current
                 Assert.Equal({"电费", "2"}, {CStr(record("仪表名称")).Trim(), CStr(record("费用ID"))})
+                ' B座 renamed in the main table: a fee chosen then finds no building and changes nothing.
+                Dim rooms As Table = OO_00oOO.Tables("fangwuTable"), filter As String = OO_00oOO.Tables("公摊管理").Filter
+                Given.EditCell(rooms, rooms.FindRow("fwName = 'B座'"), "fwName", "B栋")
+                f.Controls("comb_xyb").SelectedIndex = 0
+                Assert.Equal(filter, OO_00oOO.Tables("公摊管理").Filter)
                 CloseProject()
             End Sub)
     End Sub

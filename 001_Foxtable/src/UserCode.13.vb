@@ -493,6 +493,7 @@ Partial Public Module UserCode
             cxbz = cxbz.Split("|")(e.Sender.SelectedIndex + 1)
         End If
         Dim loudong As Foxtable.DataRow = cbx.SelectedItem
+        If loudong Is Nothing Then Exit Sub
 
 
         r = t.Find("louID = " & loudong("ID") & "and 费用ID = " & cxbz, "记录日期")
