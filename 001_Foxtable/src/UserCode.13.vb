@@ -283,7 +283,7 @@ Partial Public Module UserCode
                 ' to the 29th.
                 StartDate = New Date(x, y, 1) '循环开始日期，即每个月的第一天
                 EndDate = New Date(x, y, Date.DaysInMonth((x), y)) '循环结束日期，即每个月的最后一天
-                dr = OO_00oOO.DataTables("Waterfee").Find("payDate >= #" & StartDate & "# and payDate <= #" & EndDate & "#") '查找收费记录，条件—日期范围,
+                dr = OO_00oOO.DataTables("Waterfee").Find("louID = " & row("ID") & " and payDate >= #" & StartDate & "# and payDate <= #" & EndDate & "#") '查找收费记录，条件—日期范围,
                 If dr IsNot Nothing Then '如果找到，则为月份创建一个新节点
                     tmNode = tNode.Nodes.Add(y, y & " 月份") '增加月份作为子节点
                     ' Only today's month is preselected, and only if it has payments.
