@@ -61,9 +61,9 @@ Partial Public Module UserCode
 
         Else
             Dim ts As Foxtable.DataRow = OO_00oOO.DataTables("fangwuTable").Find("fwName = '" & Replace(cob.Value & "", "'", "''") & "'")
-            ' With an empty filter, sorting by payDate returns the earliest payment. The DESC sort
-            ' below returns the latest.
-            dr = myTable.Find("", "payDate")
+            ' Sorting by payDate returns the building's earliest payment (every building's for
+            ' 全部楼房). The DESC sort below returns the latest.
+            dr = myTable.Find(If(ts Is Nothing, "", "louID = " & ts("ID")), "payDate")
 
             If dr IsNot Nothing Then
                 Dim t As Date = dr("payDate")
@@ -72,7 +72,7 @@ Partial Public Module UserCode
                 MinYear = 0
             End If
 
-            dr = myTable.Find("", "payDate DESC")
+            dr = myTable.Find(If(ts Is Nothing, "", "louID = " & ts("ID")), "payDate DESC")
 
             If dr IsNot Nothing Then
                 Dim t As Date = dr("payDate")
