@@ -140,11 +140,12 @@ Sub 房间流水查询Click(ByVal e As Foxtable.ControlEventArgs)
     roomTab.GroupAboveData = e.Form.Controls("IsAbove_房间流水").Checked '分组行在上面
     roomTab.TreeVisible = True
     roomTab.SpillNode = True
-    ' The first group subtotals per 收费日期 value, and {0} in the caption is replaced by that group's
-    ' value.
+    ' The first group subtotals per month of 收费日期, and {0} in the caption is replaced by that
+    ' month.
     group = New SubtotalGroup()
     group.Aggregate = AggregateEnum.Sum
     group.GroupOn = "收费日期"
+    group.DateGroup = DateGroupEnum.Month
     group.TotalOn = ComString
     group.Caption = "{0}月 小计"
     roomTab.SubtotalGroups.Add(group)
