@@ -423,6 +423,11 @@ Public Class MetersTests
                 Assert.True(Form("临时抄表").Opened)
                 Dim picker As Table = OO_00oOO.Tables("临时抄表_Table1")
                 Assert.Equal({120.0, 165.0}, Enumerable.Range(0, picker.Rows.Count).Select(Function(i) CDbl(picker.Rows(i)("dushu"))).OrderBy(Function(v) v))
+                ' With the main window on yibiao, 刷新 there shows the room's readings (no meter node is picked).
+                OO_00oOO.MainTable = OO_00oOO.Tables("yibiao")
+                Form("临时抄表").Controls("btn_sx").PerformClick()
+                Assert.Contains(165.0, OO_00oOO.Tables("yibiao").Rows.Select(Function(r) CDbl(r("dushu"))))
+                Assert.DoesNotContain(130.0, OO_00oOO.Tables("yibiao").Rows.Select(Function(r) CDbl(r("dushu"))))
                 CloseProject()
             End Sub)
     End Sub

@@ -21,10 +21,11 @@ Partial Public Module UserCode
                 startdate = New Date(ComboBox1.Value, 1, 1) '年初(1月1号)
                 enddate = New Date(ComboBox1.Value, 12, DateTime.DaysInMonth(ComboBox1.Value, 12)) '年末（判断是否是闰年）
                 dd = " and [addDate] >= #" & startdate & "# And [addDate] <= #" & enddate & "#"
-                tb.Filter = "roomID = " & Tables("水电管理_抄表统计").Current("roomID") & " and senID = " & tv.SelectedNode.Name & dd
+                ' With no meter node selected, the room's readings of every meter are shown.
+                tb.Filter = "roomID = " & Tables("水电管理_抄表统计").Current("roomID") & If(tv.SelectedNode Is Nothing, "", " and senID = " & tv.SelectedNode.Name) & dd
             Else
                 ' With no year chosen, readings from all years are shown.
-                tb.Filter = "roomID = " & Tables("水电管理_抄表统计").Current("roomID") & " and senID = " & tv.SelectedNode.Name
+                tb.Filter = "roomID = " & Tables("水电管理_抄表统计").Current("roomID") & If(tv.SelectedNode Is Nothing, "", " and senID = " & tv.SelectedNode.Name)
             End If
 
             Dim Combo_选楼房 As ComboBox = [Forms]("水电管理").Controls("Comb_选楼房")
