@@ -402,6 +402,28 @@ Public Class MetersTests
                 Assert.Equal(1, Batch.Rows.Count)
                 EditCell(Batch, 0, "dushu", 999)
                 Assert.Equal(130.0, CDbl(Batch.Rows(0)("dushu")))
+
+                ' Once a reading below the newest is deleted, new ones (batch, single) still take IDs of their own.
+                Dim unique As Action = Sub() Assert.Equal(Readings.Select("").Count, Readings.Select("").Select(Function(r) r("ID")).Distinct().Count)
+                Dim delete101 As Action = Sub()
+                                              batchForm.Controls("抄表状态").Value = "本月已抄表"
+                                              batchForm.Controls("btn_sx").PerformClick()
+                                              Answer(DialogResult.Yes)
+                                              OneReading("101", "删除").Controls("btn_save").PerformClick()
+                                              batchForm.Controls("抄表状态").Value = "本月未抄表"
+                                              batchForm.Controls("btn_sx").PerformClick()
+                                          End Sub
+                batchForm.Controls("抄表状态").Value = "本月未抄表"
+                ReadMeters(Date.Today, 60)
+                delete101()
+                ReadMeters(Date.Today, 131)
+                unique()
+                delete101()
+                Dim one As WinForm.Form = OneReading("101", "单个录入")
+                one.Controls("dushu").Value = 132
+                one.Controls("btn_save").PerformClick()
+                unique()
+
                 CloseProject()
             End Sub)
     End Sub

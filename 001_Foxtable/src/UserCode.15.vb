@@ -102,7 +102,7 @@ Partial Public Module UserCode
 
                 Dim rowNew As Foxtable.Row
                 rowNew = table_yibiao.AddNew()
-                rowNew("ID") = table_yibiao.DataTable.DataRows.Count
+                rowNew("ID") = rowNew("_Identify")
                 rowNew("roomID") = rowChat("roomID")
                 rowNew("lfID") = rowChat("lfID")
                 rowNew("freeID") = rowChat("freeID")
@@ -434,7 +434,7 @@ Partial Public Module UserCode
         ' single Save call below.
         For Each row_ChaoBiao In myTable_chaobiaoTable.Select("xuan = 1")
             rowNew = myTable_yibiao.AddNew()
-            rowNew("ID") = myTable_yibiao.DataRows.Count
+            rowNew("ID") = rowNew("_Identify")
             rowNew("roomID") = row_ChaoBiao("roomID")
             rowNew("senID") = row_ChaoBiao("senID")
             rowNew("rentID") = row_ChaoBiao("rentID")

@@ -422,8 +422,8 @@ Partial Public Module UserCode
                 If dr_CostSetting IsNot Nothing Then
                     Dim row As Foxtable.Row
                     row = table.AddNew
-                    ' The new ID is the table's row count taken after AddNew.
-                    row("ID") = table.DataTable.DataRows.Count
+                    ' The new ID is the row's own _Identify counter (unique, never reused).
+                    row("ID") = row("_Identify")
                     row("roomID") = dr_CostSetting("roomID")
                     row("lfID") = dr_CostSetting("lfID")
                     row("freeID") = dr_CostSetting("ID")
