@@ -424,6 +424,12 @@ Public Class MetersTests
                 one.Controls("btn_save").PerformClick()
                 unique()
 
+                ' The first row's date goes to the room's second meter of the fee too.
+                delete101()
+                SharedMeterFees("A座", "水费")
+                OpenBatch()
+                EditCell(Batch, 0, "riqi", Date.Today.AddDays(-1))
+                Assert.Equal({Date.Today.AddDays(-1), Date.Today.AddDays(-1)}, Batch.DataTable.Select("").Select(Function(r) CDate(r("riqi"))))
                 CloseProject()
             End Sub)
     End Sub

@@ -75,11 +75,11 @@ Public Module UserCode
     Sub AfterEdit(ByVal e As Foxtable.RowColEventArgs)
         Select Case e.Table.Name
             Case e.Form.Name + "_chaobiaoTable"
-                ' Only the first row's date is copied, to every row whose roomID differs from the
-                ' first row's.
+                ' Only the first row's date is copied, to every other row (each row is one fee
+                ' setting, freeID), the room's other meters too.
                 If e.Col.Name = "riqi" And e.Row.Index = 0 Then
                     '如果修改的是抄表表的第一行日期，则直接更改抄表表本次抄表的其他日期（整整换行了，用直接赋值法，用代码效率太低）
-                    e.Table.DataTable.ReplaceFor("riqi", e.Row("riqi"), "roomID <> " & e.Row("roomID"))
+                    e.Table.DataTable.ReplaceFor("riqi", e.Row("riqi"), "freeID <> " & e.Row("freeID"))
                 End If
         End Select
     End Sub
