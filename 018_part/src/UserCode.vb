@@ -18,11 +18,9 @@ Public Module UserCode
         ' Every cell gets the wheat background, even columns the check below returns on.
         e.Graphics.FillRectangle(Brushes.Wheat, e.X, e.Y, e.Width - 1, e.Height - 1)
 
-        ' Only month columns go on: numeric ones or those named by a number.
-        If Not e.Col.IsNumeric Then
-            If Not IsNumeric(e.Col.Name) Then
-                Return
-            End If
+        ' Only month columns go on: numeric ones named by a number, not the numeric ID columns.
+        If Not e.Col.IsNumeric OrElse Not IsNumeric(e.Col.Name) Then
+            Return
         End If
 
         Dim cmx_xnf As ComboBox = e.Form.Controls("comb_xnf")
@@ -65,10 +63,8 @@ Public Module UserCode
 
     Sub MouseEnterCell(ByVal e As Foxtable.RowColEventArgs)
 
-        If Not e.Col.IsNumeric Then
-            If Not IsNumeric(e.Col.Name) Then
-                Return
-            End If
+        If Not e.Col.IsNumeric OrElse Not IsNumeric(e.Col.Name) Then
+            Return
         End If
 
         Dim tstr As String
