@@ -254,7 +254,8 @@ Sub 创建订单表Click(ByVal e As Foxtable.ControlEventArgs)
         End If
     Next
     Dim table As ADOXTable
-    ' The 订单 table is created only when absent; otherwise the existing one receives the columns.
+    ' The 订单 table is created only when absent, and only a new one receives the columns: an
+    ' existing one has them already.
     If cc = False Then
         table = builder.NewTable("订单")
         builder.AddTable(table, True, True)
@@ -262,17 +263,19 @@ Sub 创建订单表Click(ByVal e As Foxtable.ControlEventArgs)
         table = builder.Tables("订单")
     End If
 
-    With table
-        .AddColumn("日期", ADOXType.DateTime, 16) 'DateTime类型，长度字段可以省略
+    If cc = False Then
+        With table
+            .AddColumn("日期", ADOXType.DateTime, 16) 'DateTime类型，长度字段可以省略
 
-        '文本列要制定长度
-        '如果指定长度为0，将创建备注列
-        .AddColumn("产品", ADOXType.Text, 12)
-        .AddColumn("客户", ADOXType.Text, 20)
+            '文本列要制定长度
+            '如果指定长度为0，将创建备注列
+            .AddColumn("产品", ADOXType.Text, 12)
+            .AddColumn("客户", ADOXType.Text, 20)
 
-        .AddColumn("数量", ADOXType.Long, 16) '长度字段对数字等列可以省略
-        .AddColumn("备注", ADOXType.Memo, 16) '长度字段对备注等列可以省略
-    End With
+            .AddColumn("数量", ADOXType.Long, 16) '长度字段对数字等列可以省略
+            .AddColumn("备注", ADOXType.Memo, 16) '长度字段对备注等列可以省略
+        End With
+    End If
     builder.Close()
 End Sub
 
