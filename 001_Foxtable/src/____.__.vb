@@ -96,9 +96,9 @@ Partial Public Module UserCode
                                     End If
                                     Dim addDate As Date = Rows_yb.Item(0).Item("addDate")
                                     ' If the newest reading up to month end falls in an earlier
-                                    ' month, nothing was read this month and the cell is left
-                                    ' empty.
-                                    If addDate.Month <> col.Name Then
+                                    ' month (or this month of an earlier year), nothing was read
+                                    ' this month and the cell is left empty.
+                                    If addDate.Month <> col.Name OrElse addDate.Year <> comb_nqz.Value Then
                                         Continue For
                                     End If
 
@@ -209,8 +209,8 @@ Partial Public Module UserCode
         End If
     End Sub
     Sub AkeOZF7hXGlih8oHw(ByVal e As Foxtable.ControlEventArgs)
-        MessageBox.Show("保持成功!", "提示")
         DataTables("公摊管理").Save()
+        MessageBox.Show("保持成功!", "提示")
         e.Form.Close()
     End Sub
 
