@@ -402,6 +402,34 @@ Public Class MetersTests
                 Assert.Equal(1, Batch.Rows.Count)
                 EditCell(Batch, 0, "dushu", 999)
                 Assert.Equal(130.0, CDbl(Batch.Rows(0)("dushu")))
+
+                ' Once a reading below the newest is deleted, new ones (batch, single) still take IDs of their own.
+                Dim unique As Action = Sub() Assert.Equal(Readings.Select("").Count, Readings.Select("").Select(Function(r) r("ID")).Distinct().Count)
+                Dim delete101 As Action = Sub()
+                                              batchForm.Controls("抄表状态").Value = "本月已抄表"
+                                              batchForm.Controls("btn_sx").PerformClick()
+                                              Answer(DialogResult.Yes)
+                                              OneReading("101", "删除").Controls("btn_save").PerformClick()
+                                              batchForm.Controls("抄表状态").Value = "本月未抄表"
+                                              batchForm.Controls("btn_sx").PerformClick()
+                                          End Sub
+                batchForm.Controls("抄表状态").Value = "本月未抄表"
+                ReadMeters(Date.Today, 60)
+                delete101()
+                ReadMeters(Date.Today, 131)
+                unique()
+                delete101()
+                Dim one As WinForm.Form = OneReading("101", "单个录入")
+                one.Controls("dushu").Value = 132
+                one.Controls("btn_save").PerformClick()
+                unique()
+
+                ' The first row's date goes to the room's second meter of the fee too.
+                delete101()
+                SharedMeterFees("A座", "水费")
+                OpenBatch()
+                EditCell(Batch, 0, "riqi", Date.Today.AddDays(-1))
+                Assert.Equal({Date.Today.AddDays(-1), Date.Today.AddDays(-1)}, Batch.DataTable.Select("").Select(Function(r) CDate(r("riqi"))))
                 CloseProject()
             End Sub)
     End Sub
@@ -423,6 +451,11 @@ Public Class MetersTests
                 Assert.True(Form("临时抄表").Opened)
                 Dim picker As Table = OO_00oOO.Tables("临时抄表_Table1")
                 Assert.Equal({120.0, 165.0}, Enumerable.Range(0, picker.Rows.Count).Select(Function(i) CDbl(picker.Rows(i)("dushu"))).OrderBy(Function(v) v))
+                ' With the main window on yibiao, 刷新 there shows the room's readings (no meter node is picked).
+                OO_00oOO.MainTable = OO_00oOO.Tables("yibiao")
+                Form("临时抄表").Controls("btn_sx").PerformClick()
+                Assert.Contains(165.0, OO_00oOO.Tables("yibiao").Rows.Select(Function(r) CDbl(r("dushu"))))
+                Assert.DoesNotContain(130.0, OO_00oOO.Tables("yibiao").Rows.Select(Function(r) CDbl(r("dushu"))))
                 CloseProject()
             End Sub)
     End Sub
