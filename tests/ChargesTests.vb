@@ -246,6 +246,10 @@ Public Class ChargesTests
                 OpenProject()
                 Dim room As Integer = RentedRoom("102")
                 Dim other As Integer = CInt(OO_00oOO.DataTables("fangwuTable").Find("fwName = '102'")("ID"))
+                ' 103, ticked as rented in the main table with no contract, is left off the sheet.
+                Dim r101 As DataRow = OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)
+                Given.Rooms(r101("louID"), r101("fuID"), 50, "住宅", "103")
+                OO_00oOO.Tables("fangwuTable").Current("rentalState") = True
                 OO_00oOO.Forms("Top").Controls("Btn_批量收房租").PerformClick()
                 Control("批量收房租", "Comb_lf").Value = "A栋"
                 Dim sheet As Table = OO_00oOO.Tables("批量收房租_Table1")

@@ -124,6 +124,9 @@ Partial Public Module UserCode
                 Continue For
             End If
             tenantcurlow = tenantTable.datatable.find("ContractStatus = '在租'" & " and roomID = " & dr1("ID") )
+            If tenantcurlow Is Nothing Then  '排除没有在租合同的房间
+                Continue For
+            End If
             ' A payment record for this contract dated inside the current month means the room is
             ' already billed, so it is left off.
             waterCurrow = waterTable.datatable.find("rentID = " & tenantcurlow("ID") & " and payDate >= #" & staday & "# and payDate <= #" & endday & "#")
@@ -138,7 +141,7 @@ Partial Public Module UserCode
             row("房间ID") = dr1("ID")
             ' tenantrow first holds the parent floor row (fuID), later the customer row.
             tenantrow = fwtable.datatable.find("ID = " & dr1("fuID"))
-            row("楼层") = tenantrow("fwName")
+            If tenantrow IsNot Nothing Then row("楼层") = tenantrow("fwName")
             row("房间名称") = dr1("fwName")
             row("收费日期") = today
             If tenantrow IsNot Nothing Then
