@@ -292,6 +292,7 @@ Public Class ChargesTests
                 Assert.Equal({"0000001", "0000002"}, review.Rows.Select(Function(r) CStr(r("Serial"))))
                 Answer(DialogResult.Yes)
                 Control("批量审查打单", "进账").PerformClick()
+                Assert.False(OO_00oOO.DataTables("Waterfee").HasChanges)
                 Assert.All(review.Rows, Sub(r) Assert.True(CBool(r("Houston"))))
                 Assert.All(Lines("0000001").Concat(Lines("0000002")), Sub(r) Assert.True(CBool(r("Houston"))))
                 Control("批量审查打单", "进账").PerformClick()

@@ -37,7 +37,6 @@ Public Module UserCode
                         btn = Forms("日常管理").Controls("Btn_状态检查")
                         btn.PerformClick()
                     End If
-                    e.DataRow.Save()
                     DataTables("ChargeDetails").Save()
                     If Forms("收费详情").Opened Then
                         Forms("收费详情").Controls("beizhu").Enabled = False
@@ -64,5 +63,9 @@ Public Module UserCode
                 DataTables("ChargeDetails").Save()
         End Select
 
+    End Sub
+    Sub DataColChanged(ByVal e As Foxtable.DataColEventArgs)
+        ' A charge being posted is saved once its new flag applies (DataColChanging still sees the old one).
+        If e.DataCol.Name = "Houston" AndAlso e.OldValue = False Then e.DataRow.Save()
     End Sub
 End Module
