@@ -279,6 +279,12 @@ Public Class LeasingTests
                 Assert.True(CBool(r("rentalState")))
                 Assert.False(CBool(r("IsBook")))
                 Assert.Equal(0, OO_00oOO.Tables("订房管理_Table1").Rows.Count)
+                ' With no 押金 fee set for the room, 订金转押金 leaves the booking fee as it is.
+                Given.Pick(room)
+                Given.Menu("押金管理")
+                Answer(DialogResult.Yes)
+                Control("押金管理", "订金转押金").PerformClick()
+                Assert.Equal("订金", OO_00oOO.DataTables("Waterfee").Find("roomID = " & room)("ChargeType"))
                 CloseProject()
             End Sub)
     End Sub

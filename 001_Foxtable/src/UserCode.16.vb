@@ -302,8 +302,8 @@ Partial Public Module UserCode
             bp = bpTable.DataTable.Find("roomID = " & Tables("fangwuTable").Current.Item("ID") & "and rentID = " & rmTable.Current.Item("ID") & " and ChargeType  = '订金' and opType = '收费'")
 
             ' Nothing changes unless a booking-fee charge exists for this room and the current
-            ' lease; no message is shown in that case.
-            If Not bp Is Nothing Then
+            ' lease and the room has that deposit setting; no message is shown in that case.
+            If Not bp Is Nothing AndAlso Not drRm Is Nothing Then
                 bp.Item("ChargeType") = "押金"
                 bp.Item("Receivable") = drRm.Item("Price") ' 应收金额
                 bp.Item("paid") = drRm.Item("Price") ' 实收金额
