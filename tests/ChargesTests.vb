@@ -148,6 +148,19 @@ Public Class ChargesTests
                 Assert.Equal({"收费:500", "退费:-500"}, rows.Select(Function(r) r("opType") & ":" & r("paid")))
                 Assert.Equal({"500", "-500"}, OO_00oOO.DataTables("ChargeDetails").Select("freeType = '押金'", "ID").Select(Function(r) CStr(r("xiaoji"))))
                 Assert.Equal("已退押金", OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)("yajin"))
+                ' Deleting the voided deposit clears and saves its contract's mark; the rows added after keep unique IDs.
+                Control("日常管理", "查费用").PerformClick()
+                Dim charges As Table = OO_00oOO.Tables("费用查询_freeTable")
+                charges.Position = charges.FindRow("Serial = '0000001'")
+                Control("费用查询", "收费详情").PerformClick()
+                Answer(DialogResult.Yes)
+                Control("收费详情", "作废").PerformClick()
+                Control("费用查询", "统计").Value = "回收站"
+                charges.Position = 0
+                Answer(DialogResult.Yes)
+                Control("费用查询", "删除作废").PerformClick()
+                Assert.Null(OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)("yajin"))
+                Assert.False(OO_00oOO.DataTables("RentManagement").HasChanges)
                 CloseProject()
             End Sub)
     End Sub

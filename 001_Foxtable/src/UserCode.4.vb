@@ -400,9 +400,11 @@ Partial Public Module UserCode
         If result = DialogResult.No Then '.No答案是否
             Exit Sub
         End If
-        '删除前判断费用类型为押金,把合同表押金字段设为空
+        '删除前判断费用类型为押金,把该费用的合同的押金字段设为空并保存
         If table.Current("ChargeType") = "押金" Then
-            Tables("RentManagement").Current("yajin") = Nothing
+            Dim rentRow As DataRow = DataTables("RentManagement").Find("ID = " & table.Current("rentID"))
+            rentRow("yajin") = Nothing
+            rentRow.Save()
         End If
         table.Current.Delete()
         table.DataTable.Save()
