@@ -161,6 +161,10 @@ Public Class ChargesTests
                 Control("费用查询", "删除作废").PerformClick()
                 Assert.Null(OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)("yajin"))
                 Assert.False(OO_00oOO.DataTables("RentManagement").HasChanges)
+                Control("押金管理", "收取").PerformClick()
+                Given.Charge(room, "0000009", "租金", 1)
+                Dim ids As List(Of Object) = OO_00oOO.DataTables("Waterfee").Select("").Select(Function(r) r("ID")).ToList()
+                Assert.Equal(ids.Count, ids.Distinct().Count())
                 CloseProject()
             End Sub)
     End Sub

@@ -258,9 +258,8 @@ Partial Public Module UserCode
         Dim waterRow As Row = waterfeeTable.AddNew
 
         waterRow("Serial") = formTable.Current("Serial")
-        ' The ID is the row count taken after AddNew, so it counts the new row itself. For
-        ' example, 10 existing rows give ID 11.
-        waterRow("ID") = waterRow.Table.DataTable.DataRows.Count
+        ' The ID is the row's own _Identify counter, which no other row has or had.
+        waterRow("ID") = waterRow("_Identify")
         waterRow("louID") = bangdinTable.Current("louID")
         waterRow("roomID") = bangdinTable.Current("ID")
         waterRow("rentID") = rentTable.Current("ID")
@@ -279,7 +278,7 @@ Partial Public Module UserCode
         waterRow("Houston") = bangdinTable.Current("IsCheck")
 
         Dim cdRow As Row = chargeDetailsTable.AddNew
-        cdRow("ID") = chargeDetailsTable.DataTable.DataRows.Count
+        cdRow("ID") = cdRow("_Identify")
         cdRow("louID") = bangdinTable.Current("louID")
         cdRow("roomID") = bangdinTable.Current("ID")
         cdRow("rentID") = rentTable.Current("ID")

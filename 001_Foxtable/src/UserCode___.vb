@@ -118,9 +118,9 @@ Partial Public Module UserCode
             Dim ttable As Table = ThisApplication.Tables("RentManagement")
             Dim tr As Row = table.AddNew()
 
-            ' The ID is the row count read after AddNew. The header row and each detail row are
-            ' numbered from their own table's count.
-            tr.Item("ID") = tr.Table.DataTable.DataRows.Count   '公用部分
+            ' The ID is the row's own _Identify counter, which no other row has or had. The
+            ' header row and each detail row are numbered from their own table's counter.
+            tr.Item("ID") = tr.Item("_Identify")   '公用部分
             tr.Item("louID") = 房间表.Current("louID")
             tr.Item("roomID") = 房间表.Current("ID")
             tr.Item("rentID") = 租赁管理表.Current("ID")
@@ -152,7 +152,7 @@ Partial Public Module UserCode
 
                 Dim ToTran = 收费详情表.AddNew()  '明细部分
 
-                ToTran.Item("ID") = 收费详情表.DataTable.DataRows.Count
+                ToTran.Item("ID") = ToTran.Item("_Identify")
                 ToTran.Item("louID") = 房间表.Current("louID")
                 ToTran.Item("roomID") = dr("roomID")
                 ToTran.Item("rentID") = 租赁管理表.Current("ID")
@@ -175,7 +175,7 @@ Partial Public Module UserCode
             ' the subtotal equal the balance, e.g. 150 × 1 = 150.
             If e.Form.Controls("本次余额").Value <> 0 Then
                 Dim ToTran = 收费详情表.AddNew()  '明细部分
-                ToTran.Item("ID") = 收费详情表.DataTable.DataRows.Count
+                ToTran.Item("ID") = ToTran.Item("_Identify")
                 ToTran.Item("louID") = 房间表.Current("louID")
                 ToTran.Item("roomID") = 房间表.Current("ID")
                 ToTran.Item("rentID") = 租赁管理表.Current("ID")
