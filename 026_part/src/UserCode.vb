@@ -23,10 +23,11 @@ Partial Public Module UserCode
             Return Nothing
         End If
         Dim fileText As String = OO_00oOO.FileSys.ReadAllText(filePath, Encoding.Default)
-        ' Each CR ends a record, so a CRLF file gives one record per line. The character from
-        ' Chr(-23636) becomes a comma, which the String length split below depends on.
+        ' Each CR ends a record, so a CRLF file gives one record per line (a final line break gives
+        ' no empty one). The character from Chr(-23636) becomes a comma, which the String length
+        ' split below depends on.
         fileText = fileText.Replace(vbLf, "").Replace(vbCr, ";").Replace(Chr(-23636), ",")
-        Dim txt() As String = fileText.Split(";"c)
+        Dim txt() As String = fileText.Split(New Char() {";"c}, System.StringSplitOptions.RemoveEmptyEntries)
         For i As Integer = 0 To txt.Length - 1
             ' Each record has the form Table/Col(Type)|Col(String,len)|..., with the table name
             ' before the slash and the columns after it.
@@ -47,7 +48,7 @@ Partial Public Module UserCode
                 OO_00oOO.DataTables.Load(dotTextl(0))
             End If
             MessageBox.Show(2)
-            tab = New ADOXBuilder
+            tab = New ADOXBuilder("lorvedexData")
             tab.Open()
             Dim arrCOl() As String = dotTextl(1).Split("|"c)
             Dim addtabl As ADOXTable = tab.Tables(dotTextl(0))
@@ -210,8 +211,8 @@ Partial Public Module UserCode
                 iselected = True
             End If
         Next
-        If iselected = False Then
-            ' This needs at least one active top-level row, because Nodes(0).Nodes(0) must exist.
+        ' With no active top-level row the root has no child, and nothing is selected.
+        If iselected = False AndAlso tree1.Nodes(0).Nodes.Count > 0 Then
             tree1.SelectedNode = tree1.Nodes(0).Nodes(0)
             tree1.Nodes(0).Nodes(0).ExpandAll()
         End If
