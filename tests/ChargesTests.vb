@@ -148,6 +148,23 @@ Public Class ChargesTests
                 Assert.Equal({"收费:500", "退费:-500"}, rows.Select(Function(r) r("opType") & ":" & r("paid")))
                 Assert.Equal({"500", "-500"}, OO_00oOO.DataTables("ChargeDetails").Select("freeType = '押金'", "ID").Select(Function(r) CStr(r("xiaoji"))))
                 Assert.Equal("已退押金", OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)("yajin"))
+                ' Deleting the voided deposit clears and saves its contract's mark; the rows added after keep unique IDs.
+                Control("日常管理", "查费用").PerformClick()
+                Dim charges As Table = OO_00oOO.Tables("费用查询_freeTable")
+                charges.Position = charges.FindRow("Serial = '0000001'")
+                Control("费用查询", "收费详情").PerformClick()
+                Answer(DialogResult.Yes)
+                Control("收费详情", "作废").PerformClick()
+                Control("费用查询", "统计").Value = "回收站"
+                charges.Position = 0
+                Answer(DialogResult.Yes)
+                Control("费用查询", "删除作废").PerformClick()
+                Assert.Null(OO_00oOO.DataTables("RentManagement").Find("roomID = " & room)("yajin"))
+                Assert.False(OO_00oOO.DataTables("RentManagement").HasChanges)
+                Control("押金管理", "收取").PerformClick()
+                Given.Charge(room, "0000009", "租金", 1)
+                Dim ids As List(Of Object) = OO_00oOO.DataTables("Waterfee").Select("").Select(Function(r) r("ID")).ToList()
+                Assert.Equal(ids.Count, ids.Distinct().Count())
                 CloseProject()
             End Sub)
     End Sub
@@ -246,6 +263,10 @@ Public Class ChargesTests
                 OpenProject()
                 Dim room As Integer = RentedRoom("102")
                 Dim other As Integer = CInt(OO_00oOO.DataTables("fangwuTable").Find("fwName = '102'")("ID"))
+                ' 103, ticked as rented in the main table with no contract, is left off the sheet.
+                Dim r101 As DataRow = OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)
+                Given.Rooms(r101("louID"), r101("fuID"), 50, "住宅", "103")
+                OO_00oOO.Tables("fangwuTable").Current("rentalState") = True
                 OO_00oOO.Forms("Top").Controls("Btn_批量收房租").PerformClick()
                 Control("批量收房租", "Comb_lf").Value = "A栋"
                 Dim sheet As Table = OO_00oOO.Tables("批量收房租_Table1")
@@ -288,6 +309,7 @@ Public Class ChargesTests
                 Assert.Equal({"0000001", "0000002"}, review.Rows.Select(Function(r) CStr(r("Serial"))))
                 Answer(DialogResult.Yes)
                 Control("批量审查打单", "进账").PerformClick()
+                Assert.False(OO_00oOO.DataTables("Waterfee").HasChanges)
                 Assert.All(review.Rows, Sub(r) Assert.True(CBool(r("Houston"))))
                 Assert.All(Lines("0000001").Concat(Lines("0000002")), Sub(r) Assert.True(CBool(r("Houston"))))
                 Control("批量审查打单", "进账").PerformClick()

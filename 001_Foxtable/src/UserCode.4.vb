@@ -258,9 +258,8 @@ Partial Public Module UserCode
         Dim waterRow As Row = waterfeeTable.AddNew
 
         waterRow("Serial") = formTable.Current("Serial")
-        ' The ID is the row count taken after AddNew, so it counts the new row itself. For
-        ' example, 10 existing rows give ID 11.
-        waterRow("ID") = waterRow.Table.DataTable.DataRows.Count
+        ' The ID is the row's own _Identify counter, which no other row has or had.
+        waterRow("ID") = waterRow("_Identify")
         waterRow("louID") = bangdinTable.Current("louID")
         waterRow("roomID") = bangdinTable.Current("ID")
         waterRow("rentID") = rentTable.Current("ID")
@@ -279,7 +278,7 @@ Partial Public Module UserCode
         waterRow("Houston") = bangdinTable.Current("IsCheck")
 
         Dim cdRow As Row = chargeDetailsTable.AddNew
-        cdRow("ID") = chargeDetailsTable.DataTable.DataRows.Count
+        cdRow("ID") = cdRow("_Identify")
         cdRow("louID") = bangdinTable.Current("louID")
         cdRow("roomID") = bangdinTable.Current("ID")
         cdRow("rentID") = rentTable.Current("ID")
@@ -400,9 +399,11 @@ Partial Public Module UserCode
         If result = DialogResult.No Then '.No答案是否
             Exit Sub
         End If
-        '删除前判断费用类型为押金,把合同表押金字段设为空
+        '删除前判断费用类型为押金,把该费用的合同的押金字段设为空并保存
         If table.Current("ChargeType") = "押金" Then
-            Tables("RentManagement").Current("yajin") = Nothing
+            Dim rentRow As DataRow = DataTables("RentManagement").Find("ID = " & table.Current("rentID"))
+            rentRow("yajin") = Nothing
+            rentRow.Save()
         End If
         table.Current.Delete()
         table.DataTable.Save()
