@@ -178,6 +178,7 @@ Public Class RoomsTests
                 Answer(DialogResult.Yes)
                 MenuOn(f2, "删除楼层")
                 Assert.Equal("删除成功!", Messages.Last())
+                Assert.False(OO_00oOO.DataTables("fangwuTable").HasChanges)
                 Answer(DialogResult.Yes)
                 MenuOn(b, "删除楼房")
                 Assert.Equal("删除成功!", Messages.Last())

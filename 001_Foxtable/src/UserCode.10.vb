@@ -211,6 +211,7 @@ Partial Public Module UserCode
                     End IF
                     dt.DataTable.REplaceFor ("usingState",False,"ID = " & tree.SelectedNode.Name  )
                     dt.DataTable.REplaceFor ("usingState",False,"fuID = " & tree.SelectedNode.Name  )
+                    dt.DataTable .Save   
                     tree.SelectedNode.Delete    
                     MessageBox.Show("删除成功!","提示")
                 End If
