@@ -129,6 +129,10 @@ Public Class SystemTests
                 Assert.Equal("secret", OO_00oOO.DataTables("Login").Find("用户名称 = 'admin'")("登录密码"))
                 Host.ModifierKeysOverride = Keys.Control
                 Try
+                    Control("Login", "ComboBox1").Value = Nothing
+                    Control("Login", "btn_cz").PerformClick()
+                    Assert.Equal(0, Messages.Count)
+                    Control("Login", "ComboBox1").Value = "admin"
                     Control("Login", "btn_cz").PerformClick()
                 Finally
                     Host.ModifierKeysOverride = Nothing

@@ -372,6 +372,7 @@ Partial Public Module UserCode
             ' Single quotes are doubled so the name stays one string literal in the filter, e.g.
             ' a'b becomes 'a''b'.
             row = dt.Find("用户名称 = '" & Replace(CB.Value, "'", "''") & "'")
+            If row Is Nothing Then Exit Sub
             row("登录密码") = "888"
             row.Save()
             MessageBox.Show("登录密码已经重置为:888,请重新登录!", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
