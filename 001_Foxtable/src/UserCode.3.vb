@@ -114,14 +114,14 @@ Partial Public Module UserCode
         Dim roomTree As Foxtable.WinForm.TreeView               '构建变量用于操作窗口里的树控件
         roomTree = CType(e.Form.Controls("fwTree"), Foxtable.WinForm.TreeView)   '获取窗口里的树控件
         If roomTree.SelectedNode IsNot Nothing Then
-            If roomTree.SelectedNode.Level = 2 Then             '只有房间信息才能添加 所以 Level属性为2
+            If roomTree.SelectedNode.Level = 2 Then             '只有楼层下才能添加房间 所以 Level属性为2
                 Dim xzfc As Foxtable.WinForm.Button             '构建变量操作 新增房间根本的控件 , 设置其名称为 新增房间
                 xzfc = CType(e.Form.Controls("btn_sx"), Foxtable.WinForm.Button)
                 xzfc.Text = "新增房间"
                 Forms("编辑房间").Open()  '打开编辑窗口
             Else
                 MessageBox.Show("请选择要新增房间的楼层!", "提示")
-                '楼层信息的Level属性为1，  项目信息为 0
+                '楼层信息的Level属性为2，楼房为1，根节点为 0
             End If
         End If
     End Sub
