@@ -28,9 +28,8 @@ Partial Public Module UserCode
                 mNode.ExpandAll()
             End If
         Next
-        If e.Sender.Text = "刷新树" Then
-            ' Needs at least one active top-level building, since Nodes(0).Nodes(0) is the first
-            ' one.
+        If e.Sender.Text = "刷新树" AndAlso tv.Nodes(0).Nodes.Count > 0 Then
+            ' Selects the first active top-level building, Nodes(0).Nodes(0), where there is one.
             tv.SelectedNode = tv.Nodes(0).Nodes(0)
             tv.Nodes(0).Nodes(0).Expand()
         End If
