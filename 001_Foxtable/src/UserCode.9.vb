@@ -147,7 +147,8 @@ Partial Public Module UserCode
                 Tables("基础设置_FreeTable").Cols("房型").Visible = False
             End If
             .SetColVisibleWidth("roomID|110|freeName|110|Price|110|chargeCycle|80")
-            For Each row As Row In .Rows
+            For i As Integer = .Rows.Count - 1 To 0 Step -1 ' Backwards, so a deleted row shifts none still to come.
+                Dim row As Row = .Rows(i)
                 ' Every roomID is expected to have a matching fangwuTable row, because the result
                 ' is used without a check.
                 FangRow = DataTables("fangwuTable").Find("ID = " & row.Item("roomID"), "", 0)
