@@ -272,7 +272,7 @@ Partial Public Module UserCode
             Exit Sub
         End If
         Dim listfiles = FileSys.GetFiles(ProjectPath & "soure\ht")
-        Dim htSoure As String
+        Dim htSoure As String = ""
         For Each fileName As String In listfiles
             Dim htFile = New Foxtable.FileInfo(fileName)
             ' Only html files without "-" in the name are templates. The part before the first dot
@@ -282,7 +282,7 @@ Partial Public Module UserCode
             End If
         Next
         combxt.ComboList = htSoure.Trim("|")
-        combxt.SelectedIndex = 0
+        If htSoure <> "" Then combxt.SelectedIndex = 0
 
         Dim dr = DataTables("contract").Find("Name = '字体样式'", "", 0)
         If dr IsNot Nothing Then
