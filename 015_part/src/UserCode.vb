@@ -27,7 +27,6 @@ Sub BeforeConnectOuterDataSource(ByVal e As Foxtable.BeforeConnectOuterDataSourc
              If Connections.TryConnect(S,"")  Then '调用TryConnect并不会弹出Access密码窗口
                  e.ConnectionString="" & S & ""                 
              Else
-                 e.EditConnectionString()
                  Ok =False
              End If              
             Else
