@@ -57,6 +57,16 @@ Public Class RoomsTests
                 Assert.Equal("已经存在相同名称的楼层了,请使用其他名字!", Messages.Last())
                 edit.Close()
                 Assert.Equal(3, Rows("").Count)
+
+                ' 新增楼层's 确定 refuses a node picked meanwhile that is no building (here the root).
+                Form("基础设置").Controls("新增楼层").PerformClick()
+                Tree().SelectedNode = Tree().Nodes(0)
+                edit.Controls("TextName").Value = "3层"
+                edit.Controls("确定").PerformClick()
+                Assert.Equal("请选择要新增楼层的楼房", Messages.Last())
+                Given.SelectNode(CInt(building("ID")))
+                edit.Controls("确定").PerformClick()
+                Assert.Equal(3, Rows("fuID = " & building("ID")).Count)
                 CloseProject()
             End Sub)
     End Sub

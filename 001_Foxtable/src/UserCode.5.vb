@@ -226,7 +226,7 @@ Partial Public Module UserCode
         '*****新增楼房 /楼层代码
         If e.Form.Text = "新增楼房" Then '判断弹出添加窗体的时原始屏幕状态
             ' A building name only has to be unique among top-level rows (fuID = 0).
-            r1 = ftable.DataTable.Find("fwName = '" & textname.Value & "' and fuID = 0")
+            r1 = ftable.DataTable.Find("fwName = '" & Replace(textname.Value, "'", "''") & "' and fuID = 0")
             If r1 Is Nothing = False Then
                 MessageBox.Show("已经存在相同名称的楼房了,请使用其他名字!", "提示")
                 Exit Sub
@@ -255,9 +255,13 @@ Partial Public Module UserCode
             Next
 
         ElseIf e.Form.Text = "新增楼层" Then '判断弹出添加窗体的时原始屏幕状态
-            ' A floor name only has to be unique within the selected building, so a node must be
-            ' selected.
-            r1 = ftable.DataTable.Find("fwName = '" & textname.Value & "' and fuID = " & fw_tree.SelectedNode.Name)
+            ' A floor name only has to be unique within the selected building, so a building's node
+            ' must be selected.
+            If fw_tree.SelectedNode Is Nothing OrElse fw_tree.SelectedNode.Level <> 1 Then
+                MessageBox.Show("请选择要新增楼层的楼房", "提示")
+                Exit Sub
+            End If
+            r1 = ftable.DataTable.Find("fwName = '" & Replace(textname.Value, "'", "''") & "' and fuID = " & fw_tree.SelectedNode.Name)
             If r1 Is Nothing = False Then
                 MessageBox.Show("已经存在相同名称的楼层了,请使用其他名字!", "提示")
                 Exit Sub
