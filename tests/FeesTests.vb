@@ -205,6 +205,8 @@ Public Class FeesTests
                 Assert.True(CanEdit(main, main.FindRow("paraName = '房屋用途'"), "paraName"))
                 main.Rows(main.FindRow("paraName = '房屋用途'"))("paraValue") = "--商铺-住宅-"
                 Assert.Equal("商铺-住宅", OO_00oOO.DataTables("parameter").Find("paraName = '房屋用途'")("paraValue"))
+                main.Rows(main.FindRow("paraName = '房屋用途'"))("paraValue") = Nothing
+                Assert.Null(OO_00oOO.DataTables("parameter").Find("paraName = '房屋用途'")("paraValue"))
                 CloseProject()
             End Sub)
     End Sub

@@ -59,8 +59,8 @@ Public Module UserCode
                 If e.DataRow("paraName") = "房屋用途" Then
                     Dim a As String = e.NewValue
                     ' Trim removes dashes only at both ends and keeps inner ones, so "--shop-a-"
-                    ' becomes "shop-a".
-                    e.NewValue = a.Trim("-"c)
+                    ' becomes "shop-a". A cleared cell stays empty.
+                    If a IsNot Nothing Then e.NewValue = a.Trim("-"c)
                 End If
         End Select
     End Sub
