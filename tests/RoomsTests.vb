@@ -67,6 +67,11 @@ Public Class RoomsTests
                 Given.SelectNode(CInt(building("ID")))
                 edit.Controls("确定").PerformClick()
                 Assert.Equal(3, Rows("fuID = " & building("ID")).Count)
+                ' 新增费用 numbers on from the building's own three items.
+                Form("基础设置").Controls("TabControl1").SelectedIndex = 2
+                Answer(DialogResult.Yes)
+                Form("基础设置").Controls("新增费用").PerformClick()
+                Assert.Equal(4, CInt(OO_00oOO.DataTables("CostSetting").Compute("max(senID)")))
                 CloseProject()
             End Sub)
     End Sub

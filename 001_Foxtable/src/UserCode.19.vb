@@ -23,11 +23,11 @@ Partial Public Module UserCode
         ' IDs are assigned here by counting up from the current table maximum, one per added row,
         ' not by the database.
         Dim costid As Integer = costtable.Compute("max(ID)")
-        ' senID and sortID are the maxima over this building's room rows (lfID = building ID) plus
-        ' one. For example, if those rows top out at senID 3, the building row and every room row
-        ' all get 4, which ties them into one fee item.
-        Dim senID As Integer = costtable.Compute("max(senID)", "lfID = " & selectRow("ID")) + 1
-        Dim sortID As Integer = costtable.Compute("max(sortID)", "lfID = " & selectRow("ID")) + 1
+        ' senID and sortID are the maxima over this building's rows (its own, roomID = building ID,
+        ' and its rooms', lfID = building ID) plus one. For example, if those rows top out at senID
+        ' 3, the building row and every room row all get 4, which ties them into one fee item.
+        Dim senID As Integer = costtable.Compute("max(senID)", "lfID = " & selectRow("ID") & " or roomID = " & selectRow("ID")) + 1
+        Dim sortID As Integer = costtable.Compute("max(sortID)", "lfID = " & selectRow("ID") & " or roomID = " & selectRow("ID")) + 1
         ' The building-level row stores the building ID in roomID and 0 in lfID. Room rows below
         ' store the room ID in roomID and the building ID in lfID.
         Dim newrow As Foxtable.Row = Tables("CostSetting").AddNew
