@@ -147,6 +147,18 @@ Public Class FeesTests
                 OO_00oOO.Forms("基础设置").Controls("Txt_limit").Value = "100"
                 OO_00oOO.Forms("基础设置").Controls("btn_baocun").PerformClick()
                 Assert.Equal("10|100", Master.Current("Formula"))
+
+                ' A deleted room's fee rows go as 按房型设置单价 opens; a new building's fee items still take IDs of their own.
+                Dim basic As WinForm.Form = OO_00oOO.Forms("基础设置")
+                basic.Controls("TabControl1").SelectedIndex = 0
+                Given.SelectNode(CInt(OO_00oOO.DataTables("fangwuTable").Find("ID = " & rooms(0))("fuID")))
+                DirectCast(basic.BaseForm.Controls.Find("fwLvw", True).Single(), ListView).Items(0).Selected = True
+                basic.Controls("新增房间").PerformClick()
+                Answer(DialogResult.Yes)
+                OO_00oOO.Forms("编辑房间").Controls("删除").PerformClick()
+                basic.Controls("按房型设置单价").PerformClick()
+                Given.Building("B座", 0, 1)
+                Assert.Equal(Fees.Select("").Count, Fees.Select("").Select(Function(r) r("ID")).Distinct().Count())
                 CloseProject()
             End Sub)
     End Sub

@@ -251,7 +251,7 @@ Partial Public Module UserCode
                 rr("senID") = chang
                 rr("lfID") = 0
                 rr("sortID") = chang
-                rr("ID") = DataTables("CostSetting").DataRows.Count
+                rr("ID") = rr("_Identify")
             Next
 
         ElseIf e.Form.Text = "新增楼层" Then '判断弹出添加窗体的时原始屏幕状态
