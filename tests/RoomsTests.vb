@@ -57,6 +57,21 @@ Public Class RoomsTests
                 Assert.Equal("已经存在相同名称的楼层了,请使用其他名字!", Messages.Last())
                 edit.Close()
                 Assert.Equal(3, Rows("").Count)
+
+                ' 新增楼层's 确定 refuses a node picked meanwhile that is no building (here the root).
+                Form("基础设置").Controls("新增楼层").PerformClick()
+                Tree().SelectedNode = Tree().Nodes(0)
+                edit.Controls("TextName").Value = "3层"
+                edit.Controls("确定").PerformClick()
+                Assert.Equal("请选择要新增楼层的楼房", Messages.Last())
+                Given.SelectNode(CInt(building("ID")))
+                edit.Controls("确定").PerformClick()
+                Assert.Equal(3, Rows("fuID = " & building("ID")).Count)
+                ' 新增费用 numbers on from the building's own three items.
+                Form("基础设置").Controls("TabControl1").SelectedIndex = 2
+                Answer(DialogResult.Yes)
+                Form("基础设置").Controls("新增费用").PerformClick()
+                Assert.Equal(4, CInt(OO_00oOO.DataTables("CostSetting").Compute("max(senID)")))
                 CloseProject()
             End Sub)
     End Sub
@@ -178,6 +193,7 @@ Public Class RoomsTests
                 Answer(DialogResult.Yes)
                 MenuOn(f2, "删除楼层")
                 Assert.Equal("删除成功!", Messages.Last())
+                Assert.False(OO_00oOO.DataTables("fangwuTable").HasChanges)
                 Answer(DialogResult.Yes)
                 MenuOn(b, "删除楼房")
                 Assert.Equal("删除成功!", Messages.Last())
@@ -210,11 +226,19 @@ Public Class RoomsTests
     Public Sub AFloorWithNoRoomsIsRenamedInTheTree()
         Run(Sub()
                 OpenProject()
-                Dim top As Integer = Given.Floor(Given.Building("A座", 0), "三层")
+                Dim a As Integer = Given.Building("A座", 0)
+                Dim top As Integer = Given.Floor(a, "三层")
                 MenuOn(top, "编辑楼层")
                 TypeLabel("顶层")
                 Assert.Equal("顶层", Rows("ID = " & top).Single()("fwName"))
                 Assert.Equal("顶层", Form("基础设置").Controls("fwLvw").Groups(0).Text)
+                ' With every building deleted, 刷新树 shows the root alone.
+                Answer(DialogResult.Yes)
+                MenuOn(top, "删除楼层")
+                Answer(DialogResult.Yes)
+                MenuOn(a, "删除楼房")
+                Form("基础设置").Controls("btn_tree").PerformClick()
+                Assert.Empty(Tree().Nodes(0).Nodes)
                 CloseProject()
             End Sub)
     End Sub

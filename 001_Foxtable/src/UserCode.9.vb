@@ -147,7 +147,8 @@ Partial Public Module UserCode
                 Tables("基础设置_FreeTable").Cols("房型").Visible = False
             End If
             .SetColVisibleWidth("roomID|110|freeName|110|Price|110|chargeCycle|80")
-            For Each row As Row In .Rows
+            For i As Integer = .Rows.Count - 1 To 0 Step -1 ' Backwards, so a deleted row shifts none still to come.
+                Dim row As Row = .Rows(i)
                 ' Every roomID is expected to have a matching fangwuTable row, because the result
                 ' is used without a check.
                 FangRow = DataTables("fangwuTable").Find("ID = " & row.Item("roomID"), "", 0)
@@ -271,7 +272,7 @@ Partial Public Module UserCode
             Exit Sub
         End If
         Dim listfiles = FileSys.GetFiles(ProjectPath & "soure\ht")
-        Dim htSoure As String
+        Dim htSoure As String = ""
         For Each fileName As String In listfiles
             Dim htFile = New Foxtable.FileInfo(fileName)
             ' Only html files without "-" in the name are templates. The part before the first dot
@@ -281,7 +282,7 @@ Partial Public Module UserCode
             End If
         Next
         combxt.ComboList = htSoure.Trim("|")
-        combxt.SelectedIndex = 0
+        If htSoure <> "" Then combxt.SelectedIndex = 0
 
         Dim dr = DataTables("contract").Find("Name = '字体样式'", "", 0)
         If dr IsNot Nothing Then
