@@ -154,6 +154,9 @@ Public Class DailyTests
                 Control("入住登记", "Term").Value = 1
                 Control("入住登记", "outDay").Value = Date.Today.AddMonths(-1)
                 Control("入住登记", "Btn_Save").PerformClick()
+                ' 101's meter, unread this month, before a fee by area.
+                Fee(rooms(0), "水费", 2, "用量计费")
+                Fee(rooms(0), "管理费", 2, "面积计费")
                 ' 102 marked through 标记备注.
                 Given.Pick(rooms(1))
                 Given.Menu("标记备注")
@@ -169,6 +172,7 @@ Public Class DailyTests
                 Assert.Equal("rentalState,chargeState,IsHouston", flags(rooms(0)))
                 Assert.Equal("flagState", flags(rooms(1)))
                 Assert.Equal("rentalState,contractStatus", flags(more(0)))
+                Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & rooms(0))("Ischaobiao")))
                 Assert.Equal({"101:Houston", "102:wz_bj", "103:dq"}, Listed())
                 CloseProject()
             End Sub)

@@ -52,7 +52,7 @@ Partial Public Module UserCode
             costRows = CostSetting.DataTable.Select("roomID = " & QCRow.Item("ID") & " and OKfree = 1 and selected = 1 and freeType <> '滞纳金'")
             amount = costRows.Count
             For Each costRow In costRows
-                QCRow.Item("Ischaobiao") = 1 '是否超表
+                If costRow Is costRows(0) Then QCRow.Item("Ischaobiao") = 1 '是否超表
                 If costRow.Item("freeType") = "用量计费" OrElse costRow.Item("freeType") = "阶梯计费" Then
                     '2 用量,阶梯
                 ElseIf costRow.Item("freeType") = "限额计费" Then
@@ -66,7 +66,7 @@ Partial Public Module UserCode
 
                 '算连接租户管理获取信息
                 RentManRow = RentManagement_lv.DataTable.Find("[roomID] = " & costRow.Item("roomID") & " and [freeName] = '" & costRow.Item("freeName") & "'and rentID =  " & RoomRentManagement.Item("ID") & " and [addDate] >= #" & monthstart & "# And [addDate] <= #" & monthend & "#", " addDate DESC")
-                QCRow.Item("Ischaobiao") = IIf(RentManRow IsNot Nothing, 1, 0) '本月是否已抄表
+                If RentManRow Is Nothing Then QCRow.Item("Ischaobiao") = 0 '本月未抄表
 
                 '算水费流水
 Fist:
