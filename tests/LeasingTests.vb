@@ -261,6 +261,28 @@ Public Class LeasingTests
             End Sub)
     End Sub
     <Fact>
+    Public Sub TheStatusCheckTakesTheRoomsLiveContractNotAnEndedOne()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = FreeRoom()
+                Given.Tenant(room, "张三", , 1, Date.Today.AddMonths(-3))
+                Given.Menu("出租管理", "退房管理")
+                Answer(DialogResult.Yes)
+                Control("退房登记", "确认").PerformClick()
+                Given.Tenant(room, "李四")
+                Given.Menu("出租管理", "入住登记")
+                Control("合同管理", "Term").Value = 24
+                Control("合同管理", "修改租期").PerformClick()
+                Control("房间管理", "费用查询").PerformClick()
+                Control("费用查询", "DropDownBox").OpenDropDown()
+                Control("费用查询", "DropDownBox").CloseDropdown()
+                Control("日常管理", "Btn_状态检查").PerformClick()
+                ' 李四's contract, not 张三's ended and expired one, tells whether the room's has run out.
+                Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("contractStatus")))
+                CloseProject()
+            End Sub)
+    End Sub
+    <Fact>
     Public Sub CheckingInABookedRoomTurnsTheBookingIntoATenancy()
         Run(Sub()
                 OpenProject()

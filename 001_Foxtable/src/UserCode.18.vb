@@ -120,7 +120,7 @@ Fist:
             ChargeRow = ChargeDetails.DataTable.Find("[roomID] = " & QCRow.Item("ID") & " and [Houston] = 0 and rentID = " & RoomRentManagement.Item("ID") & "and  State = '正常' ", " addDate DESC")
             QCRow.Item("IsHouston") = IIf(ChargeRow IsNot Nothing, True, False) '欠费
 
-            RentManRow = DataTables("RentManagement").Find("roomID = " & QCRow.Item("ID"), "", 0)
+            RentManRow = DataTables("RentManagement").Find("roomID = " & QCRow.Item("ID") & " and ContractStatus = '在租'", "", 0)
             '租客状态查询
             If RentManRow IsNot Nothing Then
                 addcostDate = RentManRow.Item("CheckInDate")
