@@ -188,6 +188,14 @@ Public Class KeysTests
                 Act(grid, "OnCellClick", delete)
                 Assert.Equal("删除成功!", Messages.Last())
                 Assert.Equal(0, OO_00oOO.DataTables("shebei").DataRows.Count)
+                ' Two lines, the first deleted, then another: each keeps an ID of its own.
+                Control("家具管理", "新增").PerformClick()
+                Control("家具管理", "新增").PerformClick()
+                items.Position = 0
+                Answer(DialogResult.Yes)
+                Act(grid, "OnCellClick", delete)
+                Control("家具管理", "新增").PerformClick()
+                Assert.Equal(2, OO_00oOO.DataTables("shebei").DataRows.Select(Function(x) CInt(x("ID"))).Distinct().Count())
                 CloseProject()
             End Sub)
     End Sub

@@ -391,7 +391,7 @@ Fist:
         Dim Table2 As Table = Tables("shebei")
         Dim Table4 As Table = Tables("fangwuTable")
         Dim Row1 As Row = Table2.AddNew
-        Row1.Item("ID") = Table2.DataTable.DataRows.Count
+        Row1.Item("ID") = Row1.Item("_Identify")
         Row1.Item("roomID") = Table4.Current.Item("ID")
 
     End Sub
