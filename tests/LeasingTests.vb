@@ -283,6 +283,30 @@ Public Class LeasingTests
             End Sub)
     End Sub
     <Fact>
+    Public Sub ABookingAfterADeletedChargeTakesNewIDs()
+        Run(Sub()
+                OpenProject()
+                Dim building As Integer = Given.Building("A栋", 0)
+                Dim rooms As Integer() = Given.Rooms(building, Given.Floor(building, "1层"), 20, "单间", "101", "102", "103")
+                BookTheFirstRoom()
+                BookTheFirstRoom()
+                ' 101's deposit voided, then deleted from 房间管理's 回收站.
+                Given.Pick(rooms(0))
+                Control("房间管理", "统计").Value = "合计所有"
+                Control("房间管理", "收费详情").PerformClick()
+                Answer(DialogResult.Yes)
+                Control("收费详情", "作废").PerformClick()
+                OO_00oOO.Forms("收费详情").Close()
+                Control("房间管理", "统计").Value = "回收站"
+                Answer(DialogResult.Yes)
+                Control("房间管理", "删除作废").PerformClick()
+                BookTheFirstRoom()
+                Dim ids = OO_00oOO.DataTables("Waterfee").DataRows.Select(Function(w) CInt(w("ID")))
+                Assert.Equal(2, ids.Distinct().Count())
+                CloseProject()
+            End Sub)
+    End Sub
+    <Fact>
     Public Sub CheckingInABookedRoomTurnsTheBookingIntoATenancy()
         Run(Sub()
                 OpenProject()

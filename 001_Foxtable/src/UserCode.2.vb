@@ -42,9 +42,8 @@ Partial Public Module UserCode
             tfT.DataTable.ReplaceFor("IsBook", 1, "ID = " & tree.SelectedNode.Name)
             tfT.DataTable.Save()
             kr = kht.AddNew
-            ' The new ID is the table's row count read right after AddNew, so IDs follow the row
-            ' count and not a separate sequence.
-            kr.Item("ID") = kht.DataTable.DataRows.Count
+            ' The new ID is the row's own _Identify counter, which is never reused.
+            kr.Item("ID") = kr.Item("_Identify")
             kr.Item("customerName") = e.Form.Controls.Item("客户名称").Value
             kr.Item("IDnumber") = e.Form.Controls.Item("身份证号").Value
             kr.Item("sex") = e.Form.Controls.Item("性别").Value
@@ -57,7 +56,7 @@ Partial Public Module UserCode
 
             '保存预订信息
             kr = zjT.AddNew
-            kr.Item("ID") = zjT.DataTable.DataRows.Count
+            kr.Item("ID") = kr.Item("_Identify")
             kr.Item("roomID") = tree.SelectedNode.Name
             kr.Item("customerID") = kht.Current.Item("ID")
             kr.Item("CheckInDate") = e.Form.Controls.Item("入住日期").Value
@@ -74,7 +73,7 @@ Partial Public Module UserCode
             '保存订金信息
             Dim djT As Table = OO_00oOO.Tables.Item("Waterfee")
             fyr = djT.AddNew
-            fyr.Item("ID") = djT.DataTable.DataRows.Count
+            fyr.Item("ID") = fyr.Item("_Identify")
             fyr.Item("roomID") = tree.SelectedNode.Name
             fyr.Item("rentID") = zjT.Current.Item("ID")
             fyr.Item("ChargeType") = "订金"
@@ -94,7 +93,7 @@ Partial Public Module UserCode
 
 
             fyr = fyct.AddNew
-            fyr.Item("ID") = fyct.DataTable.DataRows.Count
+            fyr.Item("ID") = fyr.Item("_Identify")
             fyr.Item("Serial") = djT.Current.Item("Serial")
             fyr.Item("freeName") = "订金"
             fyr.Item("price") = e.Form.Controls.Item("订金").Value
