@@ -230,6 +230,12 @@ Public Class LeasingTests
                 Answer(DialogResult.Yes)
                 Control("退房登记", "确认").PerformClick()
                 Dim second As Integer = Given.Tenant(room, "李四")
+                ' 102 rented to 王五, his contract marked 延期 in the main window: its node names no tenant.
+                Dim at As DataRow = OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)
+                Dim other As Integer = Given.Rooms(at("louID"), at("fuID"), 20, "单间", "102")(0)
+                Given.Tenant(other, "王五")
+                Given.EditCell(OO_00oOO.Tables("RentManagement"), OO_00oOO.Tables("RentManagement").Position, "ContractStatus", "延期")
+                Given.Pick(room)
 
                 OO_00oOO.Forms("Top").Controls("Btn_门匙管理").PerformClick()
                 Control("门匙管理", "发放门匙").PerformClick()
@@ -237,6 +243,7 @@ Public Class LeasingTests
                 Dim node As WinForm.TreeNode = Control("选租客房间", "TreeView1").Nodes(0).Nodes(0).Nodes(0)
                 Assert.Equal("101 |李四", node.Text)
                 Assert.Equal(room & "|" & second & "|" & OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("louID"), node.Name)
+                Assert.Equal("102 |", node.ParentNode.Nodes(1).Text)
 
                 Control("房间管理", "费用查询").PerformClick()
                 Dim box As WinForm.DropDownBox = Control("费用查询", "DropDownBox")

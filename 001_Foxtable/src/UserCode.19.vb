@@ -93,8 +93,8 @@ Partial Public Module UserCode
                 '添加房间
                 For Each drRoom As Foxtable.DataRow In table.DataTable.Select("[fuID] = " & drFloor.Item("ID") & " and usingState = 1 and IsBook = 0" & " and rentalState = 1")
                     Dim dr_Contract As Foxtable.DataRow = DataTables("RentManagement").Find("roomID = " & drRoom("ID") & " and ContractStatus = '在租'")
-                    Dim RentID As String
-                    Dim CustomerName As String
+                    Dim RentID As String = ""
+                    Dim CustomerName As String = ""
                     If dr_Contract IsNot Nothing Then
                         RentID = dr_Contract("ID")
                         Dim dr_rowCuntomer As Foxtable.DataRow = DataTables("customerInfo").Find("ID = " & dr_Contract("customerID"))
