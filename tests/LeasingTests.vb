@@ -371,9 +371,12 @@ Public Class LeasingTests
                 Assert.Equal("退还押金成功!", Messages.Last())
                 Assert.Contains("押金已退还!", CStr(Control("退房登记", "记账情况").Text))
 
+                ' With 房间管理 closed, the check-out itself saves the tenant's move-out.
+                OO_00oOO.Forms("房间管理").Close()
                 Answer(DialogResult.Yes)
                 Control("退房登记", "确认").PerformClick()
                 Assert.Equal("退房成功!", Messages.Last())
+                Assert.False(OO_00oOO.DataTables("customerInfo").HasChanges)
                 Dim rent As DataRow = OO_00oOO.DataTables("RentManagement").Find("ID = " & contract)
                 Assert.Equal({"退房", "已退押金"}, {rent("ContractStatus"), rent("yajin")})
                 Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("rentalState")))

@@ -277,7 +277,7 @@ Partial Public Module UserCode
 			Dim btnStatusCheck As Foxtable.WinForm.Button
 			Dim dtpOutDate As Foxtable.WinForm.DateTimePicker
 			' The room is marked as unrented and the customer as moved out. The rent record is
-			' then closed and saved, before the cost and room tables are saved.
+			' then closed and saved, before the customer and room tables are saved.
 			roomRow.Item("rentalState") = 0
 			Foxtable.OO_00oOO.Tables("customerInfo").Current.Item("IsIn") = False
 
@@ -290,7 +290,7 @@ Partial Public Module UserCode
 				.Current.Item("outDate") =  dtpOutDate.Value
 				.Current.Save()
 			End With
-			Foxtable.OO_00oOO.DataTables("CostSetting").Save()
+			Foxtable.OO_00oOO.DataTables("customerInfo").Save()
 			Foxtable.OO_00oOO.DataTables("fangwuTable").Save()
 			btnStatusCheck = Foxtable.OO_00oOO.Forms("日常管理").Controls("Btn_状态检查")
 			' Room statuses are rechecked after the save.
