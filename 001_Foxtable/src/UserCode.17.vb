@@ -16,7 +16,7 @@ Partial Module UserCode
         End If
 
         With dt
-            .AddDef("lf", GetType(String), "", "楼层")
+            .AddDef("lf", GetType(String), "", "楼房")
             .AddDef("lc", GetType(String), "", "楼层")
             .AddDef("roomN", GetType(String), "", "房间")
             .AddDef("shebeiType", GetType(String), "", "设备类型")

@@ -10,9 +10,9 @@ Public Module UserCode
     '表控件的绘制单元格的事件
     Sub DrawCell(ByVal e As DrawCellEventArgs)
         If e.Col.Caption.Contains("操作") Then
-            ' Inset by one pixel so the fill stays inside the cell and leaves its left and top
+            ' Inset by one pixel on each side so the fill stays inside the cell and leaves its
             ' grid lines unpainted.
-            e.Graphics.FillRectangle(Brushes.WhiteSmoke, e.X + 1, e.Y + 1, e.Width - 1, e.Height - 1)
+            e.Graphics.FillRectangle(Brushes.WhiteSmoke, e.X + 1, e.Y + 1, e.Width - 2, e.Height - 2)
         End If
     End Sub
 
