@@ -230,6 +230,12 @@ Public Class LeasingTests
                 Answer(DialogResult.Yes)
                 Control("退房登记", "确认").PerformClick()
                 Dim second As Integer = Given.Tenant(room, "李四")
+                ' 102 rented to 王五, his contract marked 延期 in the main window: its node names no tenant.
+                Dim at As DataRow = OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)
+                Dim other As Integer = Given.Rooms(at("louID"), at("fuID"), 20, "单间", "102")(0)
+                Given.Tenant(other, "王五")
+                Given.EditCell(OO_00oOO.Tables("RentManagement"), OO_00oOO.Tables("RentManagement").Position, "ContractStatus", "延期")
+                Given.Pick(room)
 
                 OO_00oOO.Forms("Top").Controls("Btn_门匙管理").PerformClick()
                 Control("门匙管理", "发放门匙").PerformClick()
@@ -237,6 +243,7 @@ Public Class LeasingTests
                 Dim node As WinForm.TreeNode = Control("选租客房间", "TreeView1").Nodes(0).Nodes(0).Nodes(0)
                 Assert.Equal("101 |李四", node.Text)
                 Assert.Equal(room & "|" & second & "|" & OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("louID"), node.Name)
+                Assert.Equal("102 |", node.ParentNode.Nodes(1).Text)
 
                 Control("房间管理", "费用查询").PerformClick()
                 Dim box As WinForm.DropDownBox = Control("费用查询", "DropDownBox")
@@ -257,6 +264,52 @@ Public Class LeasingTests
                 Control("房间历史租客", "当前租客").PerformClick()
                 Assert.Equal("李四", box.Value)
                 Assert.Equal(second, CInt(OO_00oOO.Tables("RentManagement").Current("ID")))
+                CloseProject()
+            End Sub)
+    End Sub
+    <Fact>
+    Public Sub TheStatusCheckTakesTheRoomsLiveContractNotAnEndedOne()
+        Run(Sub()
+                OpenProject()
+                Dim room As Integer = FreeRoom()
+                Given.Tenant(room, "张三", , 1, Date.Today.AddMonths(-3))
+                Given.Menu("出租管理", "退房管理")
+                Answer(DialogResult.Yes)
+                Control("退房登记", "确认").PerformClick()
+                Given.Tenant(room, "李四")
+                Given.Menu("出租管理", "入住登记")
+                Control("合同管理", "Term").Value = 24
+                Control("合同管理", "修改租期").PerformClick()
+                Control("房间管理", "费用查询").PerformClick()
+                Control("费用查询", "DropDownBox").OpenDropDown()
+                Control("费用查询", "DropDownBox").CloseDropdown()
+                Control("日常管理", "Btn_状态检查").PerformClick()
+                ' 李四's contract, not 张三's ended and expired one, tells whether the room's has run out.
+                Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("contractStatus")))
+                CloseProject()
+            End Sub)
+    End Sub
+    <Fact>
+    Public Sub ABookingAfterADeletedChargeTakesNewIDs()
+        Run(Sub()
+                OpenProject()
+                Dim building As Integer = Given.Building("A栋", 0)
+                Dim rooms As Integer() = Given.Rooms(building, Given.Floor(building, "1层"), 20, "单间", "101", "102", "103")
+                BookTheFirstRoom()
+                BookTheFirstRoom()
+                ' 101's deposit voided, then deleted from 房间管理's 回收站.
+                Given.Pick(rooms(0))
+                Control("房间管理", "统计").Value = "合计所有"
+                Control("房间管理", "收费详情").PerformClick()
+                Answer(DialogResult.Yes)
+                Control("收费详情", "作废").PerformClick()
+                OO_00oOO.Forms("收费详情").Close()
+                Control("房间管理", "统计").Value = "回收站"
+                Answer(DialogResult.Yes)
+                Control("房间管理", "删除作废").PerformClick()
+                BookTheFirstRoom()
+                Dim ids = OO_00oOO.DataTables("Waterfee").DataRows.Select(Function(w) CInt(w("ID")))
+                Assert.Equal(2, ids.Distinct().Count())
                 CloseProject()
             End Sub)
     End Sub
@@ -324,9 +377,12 @@ Public Class LeasingTests
                 Assert.Equal("退还押金成功!", Messages.Last())
                 Assert.Contains("押金已退还!", CStr(Control("退房登记", "记账情况").Text))
 
+                ' With 房间管理 closed, the check-out itself saves the tenant's move-out.
+                OO_00oOO.Forms("房间管理").Close()
                 Answer(DialogResult.Yes)
                 Control("退房登记", "确认").PerformClick()
                 Assert.Equal("退房成功!", Messages.Last())
+                Assert.False(OO_00oOO.DataTables("customerInfo").HasChanges)
                 Dim rent As DataRow = OO_00oOO.DataTables("RentManagement").Find("ID = " & contract)
                 Assert.Equal({"退房", "已退押金"}, {rent("ContractStatus"), rent("yajin")})
                 Assert.False(CBool(OO_00oOO.DataTables("fangwuTable").Find("ID = " & room)("rentalState")))

@@ -52,7 +52,7 @@ Partial Public Module UserCode
             costRows = CostSetting.DataTable.Select("roomID = " & QCRow.Item("ID") & " and OKfree = 1 and selected = 1 and freeType <> '滞纳金'")
             amount = costRows.Count
             For Each costRow In costRows
-                QCRow.Item("Ischaobiao") = 1 '是否超表
+                If costRow Is costRows(0) Then QCRow.Item("Ischaobiao") = 1 '是否超表
                 If costRow.Item("freeType") = "用量计费" OrElse costRow.Item("freeType") = "阶梯计费" Then
                     '2 用量,阶梯
                 ElseIf costRow.Item("freeType") = "限额计费" Then
@@ -66,7 +66,7 @@ Partial Public Module UserCode
 
                 '算连接租户管理获取信息
                 RentManRow = RentManagement_lv.DataTable.Find("[roomID] = " & costRow.Item("roomID") & " and [freeName] = '" & costRow.Item("freeName") & "'and rentID =  " & RoomRentManagement.Item("ID") & " and [addDate] >= #" & monthstart & "# And [addDate] <= #" & monthend & "#", " addDate DESC")
-                QCRow.Item("Ischaobiao") = IIf(RentManRow IsNot Nothing, 1, 0) '本月是否已抄表
+                If RentManRow Is Nothing Then QCRow.Item("Ischaobiao") = 0 '本月未抄表
 
                 '算水费流水
 Fist:
@@ -120,7 +120,7 @@ Fist:
             ChargeRow = ChargeDetails.DataTable.Find("[roomID] = " & QCRow.Item("ID") & " and [Houston] = 0 and rentID = " & RoomRentManagement.Item("ID") & "and  State = '正常' ", " addDate DESC")
             QCRow.Item("IsHouston") = IIf(ChargeRow IsNot Nothing, True, False) '欠费
 
-            RentManRow = DataTables("RentManagement").Find("roomID = " & QCRow.Item("ID"), "", 0)
+            RentManRow = DataTables("RentManagement").Find("roomID = " & QCRow.Item("ID") & " and ContractStatus = '在租'", "", 0)
             '租客状态查询
             If RentManRow IsNot Nothing Then
                 addcostDate = RentManRow.Item("CheckInDate")
@@ -391,7 +391,7 @@ Fist:
         Dim Table2 As Table = Tables("shebei")
         Dim Table4 As Table = Tables("fangwuTable")
         Dim Row1 As Row = Table2.AddNew
-        Row1.Item("ID") = Table2.DataTable.DataRows.Count
+        Row1.Item("ID") = Row1.Item("_Identify")
         Row1.Item("roomID") = Table4.Current.Item("ID")
 
     End Sub
