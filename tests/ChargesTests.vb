@@ -163,8 +163,17 @@ Public Class ChargesTests
                 Assert.False(OO_00oOO.DataTables("RentManagement").HasChanges)
                 Control("押金管理", "收取").PerformClick()
                 Given.Charge(room, "0000009", "租金", 1)
-                Dim ids As List(Of Object) = OO_00oOO.DataTables("Waterfee").Select("").Select(Function(r) r("ID")).ToList()
-                Assert.Equal(ids.Count, ids.Distinct().Count())
+                Answer(DialogResult.Yes)
+                Control("押金管理", "退押金").PerformClick()
+                Given.Menu("退费记账")
+                Control("记账-退费", "增加").PerformClick()
+                Given.EditCell(OO_00oOO.Tables("记账-退费_tfTable"), 0, "freeName", "租金")
+                Given.EditCell(OO_00oOO.Tables("记账-退费_tfTable"), 0, "xiaoji", 100)
+                Control("记账-退费", "退费").PerformClick()
+                For Each t As String In {"Waterfee", "ChargeDetails"}
+                    Dim ids As List(Of Object) = OO_00oOO.DataTables(t).Select("").Select(Function(r) r("ID")).ToList()
+                    Assert.Equal(ids.Count, ids.Distinct().Count())
+                Next
                 CloseProject()
             End Sub)
     End Sub

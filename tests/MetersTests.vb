@@ -480,6 +480,14 @@ Public Class MetersTests
                 f.Controls("新增").PerformClick()
                 Dim record As Row = OO_00oOO.Tables("公摊管理").Current
                 Assert.Equal({"电费", "2"}, {CStr(record("仪表名称")).Trim(), CStr(record("费用ID"))})
+                ' A record added after one was deleted takes an ID of its own.
+                f.Controls("新增").PerformClick()
+                OO_00oOO.Tables("公摊管理").Position = 0
+                Answer(DialogResult.Yes)
+                f.Controls("删除").PerformClick()
+                f.Controls("新增").PerformClick()
+                Dim ids As List(Of Object) = OO_00oOO.DataTables("公摊管理").Select("").Select(Function(r) r("ID")).ToList()
+                Assert.Equal({2, 2}, {ids.Count, ids.Distinct().Count()})
                 ' B座 renamed in the main table: a fee chosen then finds no building and changes nothing.
                 Dim rooms As Table = OO_00oOO.Tables("fangwuTable"), filter As String = OO_00oOO.Tables("公摊管理").Filter
                 Given.EditCell(rooms, rooms.FindRow("fwName = 'B座'"), "fwName", "B栋")

@@ -170,7 +170,7 @@ Partial Public Module UserCode
         Dim r As Row
         With rental
             r = .AddNew
-            r.Item("ID") = r.Table.DataTable.DataRows.Count
+            r.Item("ID") = r.Item("_Identify")
             r.Item("louID") = tfT.Current.Item("louID")
             r.Item("roomID") = tfT.Current.Item("ID")
             r.Item("rentID") = zjT.Current.Item("ID")
@@ -196,7 +196,7 @@ Partial Public Module UserCode
         With fyct
             For Each ro As Foxtable.DataRow In tfTab.DataTable.Select("")
                 r = .AddNew
-                r.Item("ID") = .DataTable.DataRows.Count
+                r.Item("ID") = r.Item("_Identify")
                 r.Item("louID") = tfT.Current.Item("louID")
                 r.Item("roomID") = ro.Item("roomID")
                 r.Item("rentID") = zjT.Current.Item("ID")

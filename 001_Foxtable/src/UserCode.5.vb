@@ -202,6 +202,7 @@ Partial Public Module UserCode
             Dim sgf As New SubtotalGroup '设置月度合计
             sgf.Aggregate = AggregateEnum.SUM
             sgf.GroupOn = "收费日期"
+            sgf.DateGroup = DateGroupEnum.Month
             sgf.TotalOn = cell_name
             sgf.Caption = "{0}月 小计"
             .SubtotalGroups.Add(sgf)
@@ -234,8 +235,8 @@ Partial Public Module UserCode
             End If
 
             Dim row As Row = ftable.AddNew
-            ' The ID comes from the current row count of fangwuTable, not from a stored sequence.
-            row("ID") = DataTables("fangwuTable").DataRows.Count
+            ' The ID is the row's own _Identify counter, not the current row count of fangwuTable.
+            row("ID") = row("_Identify")
             row("louID") = 0
             row("fuID") = 0
             row("fwName") = textname.Value
@@ -269,7 +270,7 @@ Partial Public Module UserCode
             End If
 
             Dim row As Row = ftable.AddNew
-            row("ID") = DataTables("fangwuTable").DataRows.Count
+            row("ID") = row("_Identify")
             ' A floor points to its building through both fuID and louID.
             row("fuID") = fw_tree.SelectedNode.Name
             row("louID") = fw_tree.SelectedNode.Name

@@ -172,6 +172,7 @@ Partial Public Module UserCode
         Else
             Exit Sub
         End If
+        If dr_lf Is Nothing Then Exit Sub
         If e.Sender.Value = "全部" Then
             ' Ascending addDate gives the earliest reading. The descending search below gives the
             ' latest.

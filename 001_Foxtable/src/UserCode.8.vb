@@ -615,9 +615,9 @@ Partial Public Module UserCode
                 t2row = T2.Rows(t2rowindex)
                 t2row = t2row.Clone
 
-                ' The new ID and Serial both come from the Waterfee row count at this point; with
-                ' 57 rows the Serial is "0000057", padded to seven digits.
-                t2row("ID") = DataTables("Waterfee").DataRows.Count
+                ' The new ID is the row's own _Identify counter; the Serial comes from the Waterfee
+                ' row count at this point: with 57 rows it is "0000057", padded to seven digits.
+                t2row("ID") = t2row("_Identify")
                 t2row("Serial") = Format(DataTables("Waterfee").DataRows.Count, "0000000")
                 ' Amounts are negated so that the charge and its refund sum to zero, for example
                 ' 1000 and -1000.
@@ -640,7 +640,7 @@ Partial Public Module UserCode
                     t3rowindex = T3.FindRow(r1)
                     t3row = T3.Rows(t3rowindex)
                     t3row = t3row.Clone
-                    t3row("ID") = T3.Rows.Count
+                    t3row("ID") = t3row("_Identify")
                     ' The detail reversal reuses the Waterfee reversal's Serial so the two refund
                     ' records can be paired.
                     t3row("Serial") = t2row("Serial")

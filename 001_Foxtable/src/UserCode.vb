@@ -200,7 +200,7 @@ Partial Public Module UserCode
         Dim imena_z As String
         ROOms_r = ROOms_t.AddNew
         imena_z = itemxyb.Value
-        ROOms_r("ID") = ROOms_t.DataTable.DataRows.Count + 1
+        ROOms_r("ID") = ROOms_r("_Identify")
         ROOms_r("louID") = palzfc_d("ID")
         ROOms_r("费用ID") = feiyongIds
         ROOms_r("仪表名称") = imena_z.Split("(")(0)
@@ -250,7 +250,7 @@ Partial Public Module UserCode
                 ' 正常.
                 For Each row As Row In table1_t.Rows
                     imeye_r = tImeye_t.AddNew
-                    imeye_r("ID") = tImeye_t.DataTable.DataRows.Count
+                    imeye_r("ID") = imeye_r("_Identify")
                     imeye_r("louID") = row("louID")
                     imeye_r("房间ID") = row("房间ID")
                     imeye_r("合同ID") = row("合同ID")
