@@ -487,7 +487,7 @@ Partial Public Module UserCode
     Public Sub A2uCXHdmo7EqoUEvM(ByVal e As Foxtable.TreeViewEventArgs)
 
 
-        Tables("设备参数").Filter = "类型 = '" & CType(e.Node, CustomTreeNodeProperty).Name & "'"
+        Tables("设备参数").Filter = "类型 = '" & e.Node.Name & "'"
         Tables("设备参数").Sort = "类型"
     End Sub
 #End Region

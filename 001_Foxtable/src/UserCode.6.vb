@@ -95,7 +95,7 @@ Partial Public Module UserCode
             ' Only level-2 nodes are used here. Their Name is "roomID|contractID|louID", split
             ' below in that order.
             If TreeView.SelectedNode.Level = 2 Then
-                Dim id As String = CType(TreeView.SelectedNode, CustomTreeNodeProperty).Name
+                Dim id As String = TreeView.SelectedNode.Name
                 Dim dt As Table = Tables("门匙设置")
                 Dim Table As Table = Tables(e.Form.Name & "_Table1")
                 ' Needs a 热水卡 row in 门匙设置. Its price is copied as it stands on the issue date.
@@ -131,7 +131,7 @@ Partial Public Module UserCode
                 Exit Sub
             End If
             If TreeView.SelectedNode.Level = 2 Then
-                Dim id As String = CType(TreeView.SelectedNode, CustomTreeNodeProperty).Name
+                Dim id As String = TreeView.SelectedNode.Name
                 Dim dt As Table = Tables("门匙设置")
                 Dim Table As Table = Tables(e.Form.Name & "_Table1")
                 ' Same as the hot-water card, but uses the 电子钥匙 settings row.

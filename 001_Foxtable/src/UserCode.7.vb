@@ -173,7 +173,7 @@ Sub 确定发放门匙Click(ByVal e As Foxtable.ControlEventArgs)
             If treeList.SelectedNode.Level = 2 Then
                 ' The node name holds "roomID|contractID|louID", split on "|". Only level 2 nodes
                 ' carry this key, which is why other levels show the prompt.
-                Dim key As String = CType(treeList.SelectedNode, CustomTreeNodeProperty).Name '房间ID
+                Dim key As String = treeList.SelectedNode.Name '房间ID
                 Dim tabket As Table = Tables("门匙设置")
                 Dim tabsend As Table = Tables(e.Form.Name & "_Table1")
                 ' The price is copied from the first 门禁IC卡 setting at issue time. Later price
@@ -309,7 +309,7 @@ Sub 确定发放电卡Click(ByVal e As Foxtable.ControlEventArgs)
         Dim treeList As Foxtable.WinForm.TreeView = Forms("选租客房间").Controls("TreeView1")
         If treeList.SelectedNode IsNot Nothing Then
             If treeList.SelectedNode.Level = 2 Then
-                Dim key As String = CType(treeList.SelectedNode, CustomTreeNodeProperty).Name '房间ID
+                Dim key As String = treeList.SelectedNode.Name '房间ID
                 Dim tabket As Table = Tables("门匙设置")
                 Dim tabsend As Table = Tables(e.Form.Name & "_Table1")
                 ' This is the same flow as the access card, but it uses the 电卡 setting row.

@@ -270,7 +270,7 @@ Partial Public Module UserCode
                     Dim roomzshu As Foxtable.WinForm.TreeView = Forms("选租客房间").Controls("TreeView1")
                     ' The room text is the second "|" field of the node selected in 选租客房间. For
                     ' example, "A栋|101" gives "101".
-                    roomtextBox.Value = CType(roomzshu.SelectedNode, CustomTreeNodeProperty).Text.Split("|")(1)
+                    roomtextBox.Value = roomzshu.SelectedNode.Text.Split("|")(1)
 
                 End If
                 e.Form.Close()
