@@ -352,7 +352,6 @@ Sub 打开退费记账Click(ByVal e As Foxtable.ControlEventArgs)
 End Sub
 
 Sub 选择性质Changed(ByVal e As Foxtable.ControlEventArgs)
-    Dim xzxz As Foxtable.DataRow = e.Sender.SelectedItem
     Dim comxyb As Foxtable.WinForm.ComboBox = e.Form.Controls("comb_xyb")
     Dim tabCost As Foxtable.DataTable = DataTables("CostSetting")
     Dim FZ As Foxtable.DataRow = e.Sender.SelectedItem
