@@ -32,15 +32,15 @@ Partial Public Module UserCode
         End With
         ' One history row per contract of the current room.
         For Each rentRow As Foxtable.DataRow In rentTable.DataTable.Select("roomID = " & fwTable.Current.Item("ID"))
-            Dim requiredTable As Row = currentTable.AddNew()
-            requiredTable.Item("合同ID") = rentRow.Item("ID")
+            Dim historyRow As Row = currentTable.AddNew()
+            historyRow.Item("合同ID") = rentRow.Item("ID")
             ' Each contract is expected to have at least one related customerInfo row; the first
             ' one is used.
-            requiredTable.Item("客户姓名") = rentRow.GetChildRows("customerInfo")(0).Item("customerName")
-            requiredTable.Item("联系电话") = rentRow.GetChildRows("customerInfo")(0).Item("Tell")
-            requiredTable.Item("入住日期") = rentRow.Item("CheckInDate")
-            requiredTable.Item("退房日期") = rentRow.Item("modifyDate")
-            requiredTable.Item("状态") = rentRow.Item("ContractStatus")
+            historyRow.Item("客户姓名") = rentRow.GetChildRows("customerInfo")(0).Item("customerName")
+            historyRow.Item("联系电话") = rentRow.GetChildRows("customerInfo")(0).Item("Tell")
+            historyRow.Item("入住日期") = rentRow.Item("CheckInDate")
+            historyRow.Item("退房日期") = rentRow.Item("modifyDate")
+            historyRow.Item("状态") = rentRow.Item("ContractStatus")
 
         Next
         ' The first row is selected so code that reads Current finds a row.
@@ -130,7 +130,7 @@ Partial Public Module UserCode
         Dim txt_房间名称 As Foxtable.WinForm.TextBox  '构建变量, 操作房间名称输入框
         txt_房间名称 = e.Sender
         Dim CurrentTable As Table = Tables(e.Form.Name & "_Table1")
-        Dim rentValue As Object                         '构建变量, 用于暂存出组合控件里 被选择的种类状态, 因为要保证统计方式设置为 不统计
+        Dim tongjiValue As Object                       '构建变量, 用于暂存出组合控件里 被选择的种类状态, 因为要保证统计方式设置为 不统计
         If txt_房间名称.Text = "" Then
             CurrentTable.Filter = ""
         ElseIf txt_房间名称.Text = "输入房间名称查找" Then              '如果 房间名称输入框的 文本为 "输入房间名称查找"
@@ -142,11 +142,11 @@ Partial Public Module UserCode
         End If
         Dim tongji As Foxtable.WinForm.ComboBox
         tongji = CType(e.Form.Controls("tonji"), Foxtable.WinForm.ComboBox)
-        rentValue = tongji.Value
+        tongjiValue = tongji.Value
         ' Assigning the saved value straight back would not be a change, so the combo goes through
         ' "不统计" first and its value handling runs again against the new filter.
         tongji.Value = "不统计"
-        tongji.Value = rentValue
+        tongji.Value = tongjiValue
     End Sub
 
     Public Sub AQl2iVLauGascEz8Q(ByVal e As Foxtable.ControlEventArgs)
@@ -191,7 +191,7 @@ Partial Public Module UserCode
         Dim chargDetailTable As Foxtable.DataTable = DataTables("ChargeDetails")
         Dim rowList As New List(Of String())
         rowList = chargDetailTable.GetValues("opType|freeName")
-        Dim moneyFree, moneyfields As String
+        Dim monthList, moneyfields As String
         Dim combbylf, combbynf, combbyyf As Foxtable.WinForm.ComboBox
         Dim tjTableBuilder As New Foxtable.DataTableBuilder("统计")
         With tjTableBuilder
@@ -236,12 +236,12 @@ Partial Public Module UserCode
         combbylf = e.Form.Controls("Comb_bylf")
 
         For i As Integer = 1 To 12
-            moneyFree += "|" & CStr(i)
+            monthList += "|" & CStr(i)
         Next
 
         ' The string starts as "|1|2…", so trimming the bar leaves "1|2|…|12" for the month list.
-        moneyFree = moneyFree.Trim("|"c)
-        combbyyf.ComboList = moneyFree
+        monthList = monthList.Trim("|"c)
+        combbyyf.ComboList = monthList
         If combbylf.Items.Count > 0 Then
             combbylf.SelectedIndex = 0
         End If

@@ -94,10 +94,10 @@ Partial Public Module UserCode
         Dim lfDbcombo As WinForm.ComboBox
         lfDbcombo = Forms("日常管理").Controls("fwLouFang")
         '选中的行，综合楼房 
-        Dim rentRow As DataRow
-        rentRow = lfDbcombo.SelectedItem
+        Dim louRow As DataRow
+        louRow = lfDbcombo.SelectedItem
         ' With no building selected, the list is left as it was.
-        If rentRow Is Nothing Then '没选择楼房
+        If louRow Is Nothing Then '没选择楼房
             Exit Sub '退出不做任何操作
         End If
 
@@ -106,7 +106,7 @@ Partial Public Module UserCode
         form1Table.DataTable.DeleteFor("")
 
         ' Only contracts with status 预订 or 延期 for the selected building are listed.
-        For Each LfcxRow As DataRow In RentManagement.Select("(ContractStatus = '预订' or ContractStatus = '延期') and louID = " & rentRow("ID"))
+        For Each LfcxRow As DataRow In RentManagement.Select("(ContractStatus = '预订' or ContractStatus = '延期') and louID = " & louRow("ID"))
             Dim formRow As Row = form1Table.AddNew
 
 

@@ -48,8 +48,8 @@ Partial Public Module UserCode
     Public Sub AXpZfcwlWxdbuutTP(ByVal e As Foxtable.ControlEventArgs)
         ' Each statistics tab refreshes by clicking its own query button. A tab title not listed
         ' here does nothing.
-        Dim roomState As Object = e.Sender.SelectedPage.Text
-        Select Case roomState
+        Dim pageTitle As Object = e.Sender.SelectedPage.Text
+        Select Case pageTitle
             Case "审核进账"
                 Dim audtBtn_button As Foxtable.WinForm.Button = e.Form.controls("Btn_审核进账")
                 audtBtn_button.PerformClick()
