@@ -210,9 +210,9 @@ Sub 任务管理操作Click(ByVal e As Foxtable.ControlEventArgs)
             ' The list is refreshed first so the filter below uses the Waterfee current row as it
             ' stands after the refresh.
             btnup.PerformClick()
-            Dim goods As Table = Tables("临时收费_waterTab")
-            goods.Filter = "ID = " & Tables("Waterfee").Current("ID")
-            goods.ExtendLastCol = True
+            Dim tempFeeTable As Table = Tables("临时收费_waterTab")
+            tempFeeTable.Filter = "ID = " & Tables("Waterfee").Current("ID")
+            tempFeeTable.ExtendLastCol = True
     End Select
 End Sub
 

@@ -172,17 +172,17 @@ Partial Public Module UserCode
 
     Public Sub AMTvYVtGp8lb4rEFs(ByVal e As Foxtable.ControlEventArgs)
         Dim Fframe_t As DataTable = DataTables("fangwuTable")
-        Dim ROOms_t As Table = Tables("公摊管理")
+        Dim gongTanTable As Table = Tables("公摊管理")
         Dim rentedcount As Integer
         ' Every room with rentalState = 1 counts, and that number becomes the household count the
         ' shared cost is split across.
         rentedcount = Fframe_t.Compute("count([fwName])", "rentalState = 1")
-        Dim palzfc_d As DataRow
+        Dim louRow As DataRow
         Dim frame_cbx As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_选楼房")
         Dim itemxyb As Foxtable.WinForm.ComboBox = e.Form.controls("comb_xyb")
-        palzfc_d = frame_cbx.SelectedItem
+        louRow = frame_cbx.SelectedItem
         Dim feiyongIds As String
-        If palzfc_d Is Nothing Then
+        If louRow Is Nothing Then
             MessageBox.Show("未选择楼房信息", "提示")
             Exit Sub
         End If
@@ -196,19 +196,19 @@ Partial Public Module UserCode
         Else
             Exit Sub
         End If
-        Dim ROOms_r As Row
-        Dim imena_z As String
-        ROOms_r = ROOms_t.AddNew
-        imena_z = itemxyb.Value
-        ROOms_r("ID") = ROOms_r("_Identify")
-        ROOms_r("louID") = palzfc_d("ID")
-        ROOms_r("费用ID") = feiyongIds
-        ROOms_r("仪表名称") = imena_z.Split("(")(0)
+        Dim gongTanRow As Row
+        Dim meterText As String
+        gongTanRow = gongTanTable.AddNew
+        meterText = itemxyb.Value
+        gongTanRow("ID") = gongTanRow("_Identify")
+        gongTanRow("louID") = louRow("ID")
+        gongTanRow("费用ID") = feiyongIds
+        gongTanRow("仪表名称") = meterText.Split("(")(0)
         ' The meter text must read as "name(price元...)". For example, "电表(1.2元/度)" gives the name
         ' "电表" and the price "1.2". Text without "(" makes the index 1 lookup throw.
-        ROOms_r("费用单价") = imena_z.Split("(")(1).Split("元")(0)
-        ROOms_r("公摊户数") = rentedcount
-        ROOms_r("记录日期") = Date.Today
+        gongTanRow("费用单价") = meterText.Split("(")(1).Split("元")(0)
+        gongTanRow("公摊户数") = rentedcount
+        gongTanRow("记录日期") = Date.Today
         Forms("公摊记录").Open
 
     End Sub
@@ -236,7 +236,7 @@ Partial Public Module UserCode
 
     Public Sub AajqmpxB94UEn1Bbz(ByVal e As Foxtable.ControlEventArgs)
         Dim table1_t As Table = Tables(e.Form.Name & "_Table1")
-        Dim tImeye_t As Table = Tables("门匙管理")
+        Dim keyTable As Table = Tables("门匙管理")
         ' With no rows there is nothing to issue, so no confirmation is asked.
         If table1_t.Rows.Count = 0 Then
             MessageBox.Show("没有数据!", "提示")
@@ -245,21 +245,21 @@ Partial Public Module UserCode
             Dim queding As DialogResult
             queding = MessageBox.Show("您确认发放吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             If queding = DialogResult.Yes Then
-                Dim imeye_r As Row
+                Dim keyRow As Row
                 ' One key record is added per row of the issue table, and each starts with status
                 ' 正常.
                 For Each row As Row In table1_t.Rows
-                    imeye_r = tImeye_t.AddNew
-                    imeye_r("ID") = imeye_r("_Identify")
-                    imeye_r("louID") = row("louID")
-                    imeye_r("房间ID") = row("房间ID")
-                    imeye_r("合同ID") = row("合同ID")
-                    imeye_r("门匙类型") = row("类型")
-                    imeye_r("数量") = row("数量")
-                    imeye_r("价格") = row("价格")
-                    imeye_r("发放日期") = row("发放日期")
-                    imeye_r("门匙状态") = "正常"
-                    imeye_r("备注") = ""
+                    keyRow = keyTable.AddNew
+                    keyRow("ID") = keyRow("_Identify")
+                    keyRow("louID") = row("louID")
+                    keyRow("房间ID") = row("房间ID")
+                    keyRow("合同ID") = row("合同ID")
+                    keyRow("门匙类型") = row("类型")
+                    keyRow("数量") = row("数量")
+                    keyRow("价格") = row("价格")
+                    keyRow("发放日期") = row("发放日期")
+                    keyRow("门匙状态") = "正常"
+                    keyRow("备注") = ""
                 Next
                 MessageBox.Show("发放成功!", "提示")
                 ' The key form is refreshed only if it is already open.
@@ -277,7 +277,7 @@ Partial Public Module UserCode
             End If
             ' This save runs after the confirmation branch, so it also runs when the user answers
             ' No. Nothing has been added in that case.
-            tImeye_t.DataTable.Save()
+            keyTable.DataTable.Save()
         End If
     End Sub
 
