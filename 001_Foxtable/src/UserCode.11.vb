@@ -306,7 +306,7 @@ Partial Public Module UserCode
                     ' The node Name packs three IDs separated by "|", in the order room, contract,
                     ' building. For example "12|34|5" gives 房间ID 12, 合同ID 34 and louID 5, so the
                     ' indexes below must keep that order.
-                    Dim strID As String = CType(Tree.SelectedNode, CustomTreeNodeProperty).Name
+                    Dim strID As String = Tree.SelectedNode.Name
                     Dim table As Table
                     Dim tb As Table
                     Dim row As Foxtable.DataRow

@@ -154,7 +154,7 @@ Partial Public Module UserCode
         tabControl = OO_00oOO.Forms("日常管理").Controls("TabControl1")
         ' Only the page that is showing is refreshed. Pages with any other text trigger no
         ' refresh.
-        Select Case DirectCast(tabControl.SelectedPage, C1.Win.C1Command.C1DockingTabPage).Text
+        Select Case tabControl.SelectedPage.Text
             Case "图形"
                 Dim btn = OO_00oOO.Forms("日常管理").Controls("fw_sx_cz")
                 btn.PerformClick()
