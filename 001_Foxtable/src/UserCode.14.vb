@@ -171,11 +171,10 @@ Partial Public Module UserCode
                         highdu = 0
                         newLowdu = 0
                         newHighdu = 0
-                        Dim stadate As date = New date(today.Year,today.month,DateTime.DaysInMonth(today.year, today.month))
                         ' Readings up to month end, newest first; ID DESC orders readings taken on
                         ' the same date, so (0) is the latest entry.
                         yibiao = yibiaoTable.datatable.select("roomID = " & dr1("ID") & " and rentID = " & tenantcurlow("ID") & "and senID = " & drBiao("senID") & _
-                            " And [addDate] <= #" & stadate & "#", "addDate" & " DESC , " & "ID" & " DESC")
+                            " And [addDate] <= #" & endday & "#", "addDate" & " DESC , " & "ID" & " DESC")
                         Dim HuanBiao As Date = tenantcurlow("CheckInDate")
                         Select Case True
                             Case yibiao.count = 0
@@ -224,12 +223,10 @@ Partial Public Module UserCode
                                     row("公式_" & mySens(i)) = "换表用量   新表: " & lowdu - highdu & "     旧表: " & newLowdu - newHighdu
                                 End If
                         End Select
-                        Dim DuLiang as Double
                         ' The second term is 0 unless the meter was replaced. Example: plain
                         ' readings 1350 and 1280 give 70; the replacement case above gives 35+80 =
                         ' 115.
-                        DuLiang = lowdu - highdu + (newLowdu - newHighdu)
-                        row("本月用量_" & mySens(i)) = DuLiang   '本月度用量
+                        row("本月用量_" & mySens(i)) = lowdu - highdu + (newLowdu - newHighdu)   '本月度用量
                         ' All three metered types are priced here as usage × Price, e.g. 70 × 1.5
                         ' = 105.
                         row("费用金额_" & mySens(i)) = row("本月用量_" & mySens(i)) * drBiao("Price")  '用量金额

@@ -205,7 +205,6 @@ Partial Public Module UserCode
         series.Length = 13
         curRow = Tables("水电管理_抄表统计").Current
         If curRow IsNot Nothing Then
-            Dim headerFont As Font
             Dim cmbBuilding As WinForm.ComboBox
             For month As Integer = 1 To 12
                 series.X(month) = month
@@ -219,8 +218,7 @@ Partial Public Module UserCode
             Else
                 chart.HeaderText = "还没有抄表数据,请先抄表!"
             End If
-            headerFont = New Font("微软雅黑", 12.0F)
-            chart.HeaderFont = headerFont
+            chart.HeaderFont = New Font("微软雅黑", 12.0F)
             series.DataLabelText = "{#YVAL}"
             chart.VisualEffect = True
         End If
@@ -312,9 +310,7 @@ Partial Public Module UserCode
     Public Sub InsertCode_StripItemClick(ByVal e As Foxtable.StripItemEventArgs)
         Dim tools As WinForm.Button
         Dim strs As String
-        Dim strname As String
-        strname = e.Strip.Name
-        Select Case strname
+        Select Case e.Strip.Name
             Case "打印方式"
                 tools = CType(e.Form.Controls("打印操作"), WinForm.Button)
                 tools.Text = e.StripItem.Text
