@@ -256,7 +256,6 @@ Partial Public Module UserCode
         Dim label1 As Foxtable.WinForm.Label = CType(e.Form.Controls("费用senID"), Foxtable.WinForm.Label)   '动态label(senid)
         Dim dt As Foxtable.DataTable = OO.DataTables("CostSetting")
         Dim drl As List(Of DataRow)
-        drl = New List(Of DataRow)
         label1.Text = ""
         combo2.ComboList = ""
         ' combo2 and label1 are built in step. Item i of combo2 and segment i of label1 come from

@@ -15,7 +15,7 @@ Partial Public Module UserCode
         Dim cmb As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_lf")
         Dim dr As Foxtable.DataRow = cmb.selecteditem
         Dim CostSettingTable As Foxtable.Table = Tables("CostSetting")
-        Dim drsArr As new List(Of Foxtable.DataRow)
+        Dim drsArr As List(Of Foxtable.DataRow)
         drsArr = CostSettingTable.datatable.select("roomID = " & dr("ID") & "and OKfree = 1 and selected = 1 and freeType <> '押金'")
         Dim FeeBuilder as Foxtable.DataTableBuilder
         Dim secTitle as String
@@ -85,7 +85,7 @@ Partial Public Module UserCode
         End With
 
         dim fwtable as foxtable.table = tables("fangwuTable")
-        dim drsFang as new list(of foxtable.datarow)
+        dim drsFang as list(of foxtable.datarow)
          drsFang = fwtable.datatable.select("louID = " & dr("ID") & "and levelType = '房间' and rentalState = 1" )
         Dim tenantTable As Foxtable.Table = Tables("RentManagement")
         dim CustomerTable as foxtable.table = tables("customerInfo")

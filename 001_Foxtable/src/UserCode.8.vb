@@ -388,7 +388,7 @@ Partial Public Module UserCode
 
         Dim DT1 As DataTable = DataTables("ChargeDetails")
 
-        Dim valueList As List(Of String()) = New List(Of String())()
+        Dim valueList As List(Of String())
         Dim value() As String
         Dim value1() As String
         Dim filter As String

@@ -293,7 +293,6 @@ Partial Public Module UserCode
             prtfont1.Value = dr.Item("HTValue")
         End If
         Dim list As List(Of DataRow)
-        list = New List(Of DataRow)
         ' Ordering by ID keeps the menu in the same order on every open.
         list = DataTables("contract").Select("Type = '用户设置'", "ID")
         '动态添加菜单
