@@ -305,8 +305,8 @@ Partial Public Module UserCode
         ' The button text decides the action: 作废 voids the payment, and any other text restores
         ' it.
         If e.Sender.Text = "作废" Then
-            Dim aa As DialogResult = MessageBox.Show("您确认该收费作废吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-            If aa = DialogResult.Yes Then
+            Dim result As DialogResult = MessageBox.Show("您确认该收费作废吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+            If result = DialogResult.Yes Then
                 row("State") = "作废"
                 row.Save()
                 ' Voiding a deposit payment clears the tenant's deposit mark. Restoring it at the
@@ -320,8 +320,8 @@ Partial Public Module UserCode
                 btn.PerformClick()
             End If
         Else
-            Dim aa As DialogResult = MessageBox.Show("您确认该收费恢复吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-            If aa = DialogResult.Yes Then
+            Dim result As DialogResult = MessageBox.Show("您确认该收费恢复吗?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+            If result = DialogResult.Yes Then
                 row("State") = "正常"
                 If row("ChargeType") = "押金" Then
                     OO_00oOO.Tables("RentManagement").Current("yajin") = "已收押金"

@@ -110,12 +110,12 @@ Partial Public Module UserCode
         Dim rowyibiao As Foxtable.DataRow
         dim row as foxtable.row             
         Dim today As Date = Date.Today
-        Dim daysmonth As Integer = today.Year
+        Dim yearOfToday As Integer = today.Year
         Dim monthoftoday As Integer = today.Month
         ' staday and endday bound the current calendar month; in a 30-day month endday is the
         ' 30th.
-        Dim staday As New Date(daysmonth, monthoftoday, 1)
-        Dim endday As New Date(daysmonth, monthoftoday, Date.DaysInMonth(daysmonth, monthoftoday))
+        Dim staday As New Date(yearOfToday, monthoftoday, 1)
+        Dim endday As New Date(yearOfToday, monthoftoday, Date.DaysInMonth(yearOfToday, monthoftoday))
 
         ' Redraw stays off until every row is added.
         FeeTable.StopRedraw
@@ -175,7 +175,7 @@ Partial Public Module UserCode
                         ' the same date, so (0) is the latest entry.
                         yibiao = yibiaoTable.datatable.select("roomID = " & dr1("ID") & " and rentID = " & tenantcurlow("ID") & "and senID = " & drBiao("senID") & _
                             " And [addDate] <= #" & endday & "#", "addDate" & " DESC , " & "ID" & " DESC")
-                        Dim HuanBiao As Date = tenantcurlow("CheckInDate")
+                        Dim checkInDate As Date = tenantcurlow("CheckInDate")
                         Select Case True
                             Case yibiao.count = 0
                                 row("公式_" & mySens(i)) = "未录入表底"
@@ -185,7 +185,7 @@ Partial Public Module UserCode
                                 ' With one reading, a check-in before this month means this
                                 ' month's reading is missing, otherwise last month's is. Usage is
                                 ' 0 either way.
-                                If HuanBiao.Year < daysmonth Or (HuanBiao.Year = daysmonth And HuanBiao.Month < monthoftoday) Then
+                                If checkInDate.Year < yearOfToday Or (checkInDate.Year = yearOfToday And checkInDate.Month < monthoftoday) Then
                                     row("本月读数_" & mySens(i)) = 0
                                     row("上月读数_" & mySens(i)) = 0 
                                     row("公式_" & mySens(i)) = "表底 : " & yibiao(0)("dushu") & " , 本月未抄表!"
