@@ -15,7 +15,7 @@ Partial Public Module UserCode
         Dim cmb As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_lf")
         Dim dr As Foxtable.DataRow = cmb.selecteditem
         Dim CostSettingTable As Foxtable.Table = Tables("CostSetting")
-        Dim drsArr As new List(Of Foxtable.DataRow)
+        Dim drsArr As List(Of Foxtable.DataRow)
         drsArr = CostSettingTable.datatable.select("roomID = " & dr("ID") & "and OKfree = 1 and selected = 1 and freeType <> '押金'")
         Dim FeeBuilder as Foxtable.DataTableBuilder
         Dim secTitle as String
@@ -85,7 +85,7 @@ Partial Public Module UserCode
         End With
 
         dim fwtable as foxtable.table = tables("fangwuTable")
-        dim drsFang as new list(of foxtable.datarow)
+        dim drsFang as list(of foxtable.datarow)
          drsFang = fwtable.datatable.select("louID = " & dr("ID") & "and levelType = '房间' and rentalState = 1" )
         Dim tenantTable As Foxtable.Table = Tables("RentManagement")
         dim CustomerTable as foxtable.table = tables("customerInfo")
@@ -110,12 +110,12 @@ Partial Public Module UserCode
         Dim rowyibiao As Foxtable.DataRow
         dim row as foxtable.row             
         Dim today As Date = Date.Today
-        Dim daysmonth As Integer = today.Year
+        Dim yearOfToday As Integer = today.Year
         Dim monthoftoday As Integer = today.Month
         ' staday and endday bound the current calendar month; in a 30-day month endday is the
         ' 30th.
-        Dim staday As New Date(daysmonth, monthoftoday, 1)
-        Dim endday As New Date(daysmonth, monthoftoday, Date.DaysInMonth(daysmonth, monthoftoday))
+        Dim staday As New Date(yearOfToday, monthoftoday, 1)
+        Dim endday As New Date(yearOfToday, monthoftoday, Date.DaysInMonth(yearOfToday, monthoftoday))
 
         ' Redraw stays off until every row is added.
         FeeTable.StopRedraw
@@ -171,12 +171,11 @@ Partial Public Module UserCode
                         highdu = 0
                         newLowdu = 0
                         newHighdu = 0
-                        Dim stadate As date = New date(today.Year,today.month,DateTime.DaysInMonth(today.year, today.month))
                         ' Readings up to month end, newest first; ID DESC orders readings taken on
                         ' the same date, so (0) is the latest entry.
                         yibiao = yibiaoTable.datatable.select("roomID = " & dr1("ID") & " and rentID = " & tenantcurlow("ID") & "and senID = " & drBiao("senID") & _
-                            " And [addDate] <= #" & stadate & "#", "addDate" & " DESC , " & "ID" & " DESC")
-                        Dim HuanBiao As Date = tenantcurlow("CheckInDate")
+                            " And [addDate] <= #" & endday & "#", "addDate" & " DESC , " & "ID" & " DESC")
+                        Dim checkInDate As Date = tenantcurlow("CheckInDate")
                         Select Case True
                             Case yibiao.count = 0
                                 row("公式_" & mySens(i)) = "未录入表底"
@@ -186,7 +185,7 @@ Partial Public Module UserCode
                                 ' With one reading, a check-in before this month means this
                                 ' month's reading is missing, otherwise last month's is. Usage is
                                 ' 0 either way.
-                                If HuanBiao.Year < daysmonth Or (HuanBiao.Year = daysmonth And HuanBiao.Month < monthoftoday) Then
+                                If checkInDate.Year < yearOfToday Or (checkInDate.Year = yearOfToday And checkInDate.Month < monthoftoday) Then
                                     row("本月读数_" & mySens(i)) = 0
                                     row("上月读数_" & mySens(i)) = 0 
                                     row("公式_" & mySens(i)) = "表底 : " & yibiao(0)("dushu") & " , 本月未抄表!"
@@ -224,12 +223,10 @@ Partial Public Module UserCode
                                     row("公式_" & mySens(i)) = "换表用量   新表: " & lowdu - highdu & "     旧表: " & newLowdu - newHighdu
                                 End If
                         End Select
-                        Dim DuLiang as Double
                         ' The second term is 0 unless the meter was replaced. Example: plain
                         ' readings 1350 and 1280 give 70; the replacement case above gives 35+80 =
                         ' 115.
-                        DuLiang = lowdu - highdu + (newLowdu - newHighdu)
-                        row("本月用量_" & mySens(i)) = DuLiang   '本月度用量
+                        row("本月用量_" & mySens(i)) = lowdu - highdu + (newLowdu - newHighdu)   '本月度用量
                         ' All three metered types are priced here as usage × Price, e.g. 70 × 1.5
                         ' = 105.
                         row("费用金额_" & mySens(i)) = row("本月用量_" & mySens(i)) * drBiao("Price")  '用量金额
