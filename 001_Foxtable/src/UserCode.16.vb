@@ -101,11 +101,11 @@ Partial Public Module UserCode
         Dim cb_yibiao As ComboBox = e.Form.Controls("仪表选择")
         ' The save button is set before the building check so its state follows the reading mode
         ' even when the method returns early.
-        Dim chk_all As Button = e.Form.Controls("btn_save")
+        Dim btn_save As Button = e.Form.Controls("btn_save")
         If e.Form.Controls("抄表状态").Value = "本月未抄表" Then
-            chk_all.Enabled = True
+            btn_save.Enabled = True
         Else
-            chk_all.Enabled = False
+            btn_save.Enabled = False
         End If
         Dim cb_lf As ComboBox = e.Form.Controls("cbloufang") ' 楼房下拉框
         ' SelectedItem is only a building row once a real building is chosen, and its ID is used
@@ -280,15 +280,15 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub ADGwOcgJAair05YvK(e As Foxtable.ControlEventArgs)
-        Dim strRes As DialogResult '确认弹窗
-        strRes = MessageBox.Show("您确定将订单转为押金吗 ?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-        Dim drRm As DataRow
+        Dim result As DialogResult '确认弹窗
+        result = MessageBox.Show("您确定将订单转为押金吗 ?", "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+        Dim drSet As DataRow
         Dim rmTable As Table
         Dim bpTable As Table
         Dim bp As DataRow
         Dim drCh As DataRow
         Dim chTable As Table
-        If strRes = DialogResult.Yes Then
+        If result = DialogResult.Yes Then
 
             rmTable = Tables("RentManagement") '租约表
             bpTable = Tables("Waterfee")
@@ -298,15 +298,15 @@ Partial Public Module UserCode
 
             ' The deposit amount comes from the room's fee setting whose name and type are both
             ' 押金.
-            drRm = setTable.DataTable.Find("roomID = " & Tables("fangwuTable").Current.Item("ID") & "and freeName = '押金' and freeType = '押金'")
+            drSet = setTable.DataTable.Find("roomID = " & Tables("fangwuTable").Current.Item("ID") & "and freeName = '押金' and freeType = '押金'")
             bp = bpTable.DataTable.Find("roomID = " & Tables("fangwuTable").Current.Item("ID") & "and rentID = " & rmTable.Current.Item("ID") & " and ChargeType  = '订金' and opType = '收费'")
 
             ' Nothing changes unless a booking-fee charge exists for this room and the current
             ' lease and the room has that deposit setting; no message is shown in that case.
-            If Not bp Is Nothing AndAlso Not drRm Is Nothing Then
+            If Not bp Is Nothing AndAlso Not drSet Is Nothing Then
                 bp.Item("ChargeType") = "押金"
-                bp.Item("Receivable") = drRm.Item("Price") ' 应收金额
-                bp.Item("paid") = drRm.Item("Price") ' 实收金额
+                bp.Item("Receivable") = drSet.Item("Price") ' 应收金额
+                bp.Item("paid") = drSet.Item("Price") ' 实收金额
                 '缴费时间
                 bp.Item("payDate") = Date.Today
                 ' The deposit covers the lease period from check-in to move-out.
@@ -317,7 +317,7 @@ Partial Public Module UserCode
                 drCh = chTable.DataTable.Find("roomID = " & Tables("fangwuTable").Current.Item("ID") & "and rentID = " & rmTable.Current.Item("ID") & " and freeName  = '订金' and opType = '收费'")
                 If Not drCh Is Nothing Then
                     drCh.Item("freeType") = "押金"
-                    drCh.Item("price") = drRm.Item("Price") '金额
+                    drCh.Item("price") = drSet.Item("Price") '金额
                     drCh.Item("freeName") = "押金"
                     drCh.Item("addDate") = Date.Today '时间
                 End If

@@ -17,7 +17,7 @@ Partial Public Module UserCode
         Dim CostSetting As Table = Tables("CostSetting")
         Dim ChargeDetails As Table = Tables("ChargeDetails")
         Dim RentManagement As Table = Tables("RentManagement")
-        Dim RentManagement_lv As Table = Tables("yibiao")
+        Dim yibiao As Table = Tables("yibiao")
 
         Dim QCRows As New List(Of DataRow)
         Dim costRows As New List(Of DataRow)
@@ -65,7 +65,7 @@ Partial Public Module UserCode
                 monthend = New Date(Date.Today.Year, Date.Today.Month, Date.DaysInMonth(Date.Today.Year, Date.Today.Month))
 
                 '算连接租户管理获取信息
-                RentManRow = RentManagement_lv.DataTable.Find("[roomID] = " & costRow.Item("roomID") & " and [freeName] = '" & costRow.Item("freeName") & "'and rentID =  " & RoomRentManagement.Item("ID") & " and [addDate] >= #" & monthstart & "# And [addDate] <= #" & monthend & "#", " addDate DESC")
+                RentManRow = yibiao.DataTable.Find("[roomID] = " & costRow.Item("roomID") & " and [freeName] = '" & costRow.Item("freeName") & "'and rentID =  " & RoomRentManagement.Item("ID") & " and [addDate] >= #" & monthstart & "# And [addDate] <= #" & monthend & "#", " addDate DESC")
                 If RentManRow Is Nothing Then QCRow.Item("Ischaobiao") = 0 '本月未抄表
 
                 '算水费流水
@@ -89,7 +89,7 @@ Fist:
                                 Continue For
                             End If
 
-                            chargeRows = RentManagement_lv.DataTable.Select("[roomID] = " & costRow.Item("roomID") & " and [freeName] = '" & costRow.Item("freeName") & "'and rentID =  " & RoomRentManagement.Item("ID"), " addDate DESC") '通过房间获取该费用的抄表记录
+                            chargeRows = yibiao.DataTable.Select("[roomID] = " & costRow.Item("roomID") & " and [freeName] = '" & costRow.Item("freeName") & "'and rentID =  " & RoomRentManagement.Item("ID"), " addDate DESC") '通过房间获取该费用的抄表记录
                             If chargeRows.Count <= 1 Then '如果抄表记录数<=1
                                 amount -= 1
                             End If
@@ -168,12 +168,12 @@ Fist:
     Public Sub AV9Mo7OOvArD6wvNl(ByVal e As Foxtable.ControlEventArgs)
         '14.【切换房间】['导航按钮'（uz里）]
         Dim btnss As WinForm.Button
-        Dim [declare] As WinForm.Button
+        Dim btnFind As WinForm.Button
 
 
         Tables("批量收房租_Table1").Position += 1
-        [declare] = Forms("批量收房租").Controls("查找记录")
-        [declare].PerformClick()
+        btnFind = Forms("批量收房租").Controls("查找记录")
+        btnFind.PerformClick()
 
         '收租
         btnss = e.Form.Controls("btn_sx")

@@ -78,10 +78,10 @@ Partial Public Module UserCode
     Public Sub RoomMenu_MenuOpening(ByVal e As Foxtable.StripItemEventArgs)    '房间管理菜单_打开菜单时
 
         If e.Strip.Name = "房间管理菜单" Then
-            Dim isak As Boolean = ThisApplication.Tables("fangwuTable").Current("rentalState")
+            Dim isRented As Boolean = ThisApplication.Tables("fangwuTable").Current("rentalState")
             ' Only the menu text changes; the item keeps the Name 入住登记. That is why the click
             ' handler tells 合同管理 from 入住登记 by Text.
-            e.Form.Strips("房间管理菜单").Items("出租管理").Items("入住登记").Text = IIf(isak, "合同管理", "入住登记")
+            e.Form.Strips("房间管理菜单").Items("出租管理").Items("入住登记").Text = IIf(isRented, "合同管理", "入住登记")
         End If
     End Sub
     Public Sub LoginForm_LoginClick(ByVal e As Foxtable.ControlEventArgs)    '登录窗体_登录按钮_鼠标单击

@@ -3,11 +3,11 @@ Imports System.Windows.Forms
 
 Partial Public Module UserCode
     Public Sub AuQ8miw6oiXtzR8vF(ByVal e As Foxtable.ControlEventArgs)
-        Dim fanws As Foxtable.DataTable = DataTables.Item("ChargeDetails")
+        Dim chargeDetails As Foxtable.DataTable = DataTables.Item("ChargeDetails")
         Dim collist As New List(Of String())
         ' Each entry is one distinct pair from ChargeDetails: item(0) is the opType and item(1) is
         ' the freeName.
-        collist = fanws.GetValues("opType|freeName", "", "")
+        collist = chargeDetails.GetValues("opType|freeName", "", "")
         '开始建表
         Dim tb As New Foxtable.DataTableBuilder("统计")
         tb.AddDef("收费日期", GetType(System.DateTime), "", "")
