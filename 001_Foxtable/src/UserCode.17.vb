@@ -371,8 +371,7 @@ Partial Module UserCode
     End Sub
 
     Public Sub A9zgnGbp4ZWElZYBy(ByVal e As Foxtable.StripItemEventArgs)
-        Dim StripItemName As String = e.StripItem.Name
-        Select Case StripItemName
+        Select Case e.StripItem.Name
             Case "水电分析"
 
                 Forms("单房水电分析").Open()

@@ -154,9 +154,7 @@ Fist:
     End Sub
 
     Public Sub AK2mFm6r4hZ6jm9zS(ByVal e As Foxtable.ControlEventArgs)
-        Dim SourceButton As Object
-        SourceButton = e.Sender
-        SourceButton.ReadOnly = BooleanEnum.True
+        e.Sender.ReadOnly = BooleanEnum.True
 
     End Sub
 
@@ -196,7 +194,6 @@ Fist:
         Dim QCRows As New List(Of DataRow)
 
         Dim Sub_Test As SubtotalGroup
-        Dim Formfilnm As String
         Dim FuJu As String
 
         Dim Row As Row
@@ -271,8 +268,7 @@ Fist:
             FuJu = FuJu & "合计"
             时段房间.ResumeRedraw()
 
-            Formfilnm = IIf(e.Form.Controls("Check_时段筛选").Checked, "合计 <> 0", "")
-            Tables("财务中心_Table_时段").Filter = Formfilnm
+            Tables("财务中心_Table_时段").Filter = IIf(e.Form.Controls("Check_时段筛选").Checked, "合计 <> 0", "")
 
             Table1 = Tables("财务中心_Table_时段")
             Table1.SubtotalGroups.Clear()

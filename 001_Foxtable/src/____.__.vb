@@ -106,8 +106,7 @@ Partial Public Module UserCode
                                     Dim rowqyzd As DataRow = Rows_yb.Item(1)
 
                                     Dim yongliang As Double
-                                    Dim sgr = rowglr.Item("gl")
-                                    Select Case sgr
+                                    Select Case rowglr.Item("gl")
                                         ' On a meter change the old meter's last stretch is added
                                         ' to the new meter's usage; readings 30, 0, 500, 450
                                         ' (newest first) give (30 - 0) + (500 - 450) = 80.

@@ -171,8 +171,7 @@ Partial Public Module UserCode
             Dim t As Foxtable.DataTable = DataTables("fangwuTable")
             Dim Dr As Foxtable.DataRow = t.Find("ID = " & CType(e.Node, Foxtable.CustomTreeNodeProperty).Name, "", 0)
             Dim tab As Foxtable.Table = Tables("fangwuTable")
-            Dim ind As Integer = tab.FindRow(Dr)
-            tab.Position = ind
+            tab.Position = tab.FindRow(Dr)
         End If
 
         Dim tb As Foxtable.WinForm.TabControl = e.Form.Controls("Tab_loufang")
