@@ -344,7 +344,7 @@ Partial Public Module UserCode
         Dim ps As String
         ' Users of type 0 toggle captions directly. Other users must hold only Ctrl and pass the
         ' password prompt.
-        If Foxtable.User.Type = 0 Then
+        If Foxtable.User.Type = Foxtable.UserTypeEnum.Developer Then
             Foxtable.TableCaptionVisible = Not Foxtable.TableCaptionVisible  '隐藏列表标题
         ElseIf Foxtable.ModifierKey = Keys.Control Then
             If Foxtable.InputPassword(ps, "提示", "请输入密码:") Then

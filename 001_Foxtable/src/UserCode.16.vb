@@ -267,7 +267,7 @@ Partial Public Module UserCode
         If (e.Form.Controls("询问").Checked = True) Then
             Tables("批量审查打单_Table_shenhe").Current.Item("Houston") = True
         Else
-            Dim strMessage As String = "您确认该收费进账吗?" & Chr(13) & Chr(10) & "确认进账后,该费用将不可修改!"
+            Dim strMessage As String = "您确认该收费进账吗?" & vbCrLf & "确认进账后,该费用将不可修改!"
             Dim r As DialogResult = MessageBox.Show(strMessage, "提示", MessageBoxButtons.YesNo, MessageBoxIcon.Question)
             If r = DialogResult.Yes Then
                 Tables("批量审查打单_Table_shenhe").Current.Item("Houston") = True
