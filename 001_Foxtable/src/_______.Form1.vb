@@ -169,7 +169,7 @@ Partial Public Module UserCode
         ' current so the other views follow it.
         If e.Node.Level <> 0 Then
             Dim t As Foxtable.DataTable = DataTables("fangwuTable")
-            Dim Dr As Foxtable.DataRow = t.Find("ID = " & CType(e.Node, Foxtable.CustomTreeNodeProperty).Name, "", 0)
+            Dim Dr As Foxtable.DataRow = t.Find("ID = " & e.Node.Name, "", 0)
             Dim tab As Foxtable.Table = Tables("fangwuTable")
             tab.Position = tab.FindRow(Dr)
         End If
@@ -218,12 +218,12 @@ Partial Public Module UserCode
                         e.Cancel = True
                     Else
 
-                        dt.ReplaceFor("fwName", e.NewText, "[ID] = " & DirectCast(e.Node, Foxtable.CustomTreeNodeProperty).Name)
+                        dt.ReplaceFor("fwName", e.NewText, "[ID] = " & e.Node.Name)
 
                         If Forms("日常管理").Opened = True Then
                             ' This compares with the node's Text, not NewText, so it matches the
                             ' old name shown in 日常管理.
-                            If DirectCast(e.Node, Foxtable.CustomTreeNodeProperty).Text = Forms("日常管理").Controls("fwLouFang").Value Then
+                            If e.Node.Text = Forms("日常管理").Controls("fwLouFang").Value Then
                                 Forms("日常管理").Controls("fwLouFang").Value = e.NewText
                             End If
                         End If
@@ -232,18 +232,18 @@ Partial Public Module UserCode
 
                 Case 2
                     ' A floor name only has to be unique under its own parent building.
-                    If Not dt.Find("[fwName] = '" & Replace(e.NewText, "'", "''") & "' and [fuID] =  " & CType(e.Node.ParentNode, Foxtable.CustomTreeNodeProperty).Name, "", 0) Is Nothing Then
+                    If Not dt.Find("[fwName] = '" & Replace(e.NewText, "'", "''") & "' and [fuID] =  " & e.Node.ParentNode.Name, "", 0) Is Nothing Then
                         MessageBox.Show("已经有相同名称的楼层了", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         e.Cancel = True
                     Else
                         ' The list view's first group is taken to be the floor being renamed.
                         fwlvw.Groups(0).Text = e.NewText
-                        dt.ReplaceFor("fwName", e.NewText, "[ID] = " & DirectCast(e.Node, Foxtable.CustomTreeNodeProperty).Name)
+                        dt.ReplaceFor("fwName", e.NewText, "[ID] = " & e.Node.Name)
 
                         If Forms("日常管理").Opened = True Then
                             Dim cmbloufang As Foxtable.WinForm.ComboBox = Forms("日常管理").Controls("fwLouFang")
                             Dim cmbloucend As Foxtable.WinForm.ComboBox = Forms("日常管理").Controls("fwLouCeng")
-                            If DirectCast(e.Node, Foxtable.CustomTreeNodeProperty).Text = cmbloucend.Value Then
+                            If e.Node.Text = cmbloucend.Value Then
                                 cmbloucend.Value = e.NewText
                             Else
                                 ' When another floor was shown, the floor list is rebuilt for the
