@@ -3,11 +3,11 @@ Imports System.Windows.Forms
 
 Partial Public Module UserCode
     Public Sub AuQ8miw6oiXtzR8vF(ByVal e As Foxtable.ControlEventArgs)
-        Dim fanws As Foxtable.DataTable = DataTables.Item("ChargeDetails")
+        Dim chargeDetails As Foxtable.DataTable = DataTables.Item("ChargeDetails")
         Dim collist As New List(Of String())
         ' Each entry is one distinct pair from ChargeDetails: item(0) is the opType and item(1) is
         ' the freeName.
-        collist = fanws.GetValues("opType|freeName", "", "")
+        collist = chargeDetails.GetValues("opType|freeName", "", "")
         '开始建表
         Dim tb As New Foxtable.DataTableBuilder("统计")
         tb.AddDef("收费日期", GetType(System.DateTime), "", "")
@@ -169,10 +169,9 @@ Partial Public Module UserCode
         ' current so the other views follow it.
         If e.Node.Level <> 0 Then
             Dim t As Foxtable.DataTable = DataTables("fangwuTable")
-            Dim Dr As Foxtable.DataRow = t.Find("ID = " & CType(e.Node, Foxtable.CustomTreeNodeProperty).Name, "", 0)
+            Dim Dr As Foxtable.DataRow = t.Find("ID = " & e.Node.Name, "", 0)
             Dim tab As Foxtable.Table = Tables("fangwuTable")
-            Dim ind As Integer = tab.FindRow(Dr)
-            tab.Position = ind
+            tab.Position = tab.FindRow(Dr)
         End If
 
         Dim tb As Foxtable.WinForm.TabControl = e.Form.Controls("Tab_loufang")
@@ -219,12 +218,12 @@ Partial Public Module UserCode
                         e.Cancel = True
                     Else
 
-                        dt.ReplaceFor("fwName", e.NewText, "[ID] = " & DirectCast(e.Node, Foxtable.CustomTreeNodeProperty).Name)
+                        dt.ReplaceFor("fwName", e.NewText, "[ID] = " & e.Node.Name)
 
                         If Forms("日常管理").Opened = True Then
                             ' This compares with the node's Text, not NewText, so it matches the
                             ' old name shown in 日常管理.
-                            If DirectCast(e.Node, Foxtable.CustomTreeNodeProperty).Text = Forms("日常管理").Controls("fwLouFang").Value Then
+                            If e.Node.Text = Forms("日常管理").Controls("fwLouFang").Value Then
                                 Forms("日常管理").Controls("fwLouFang").Value = e.NewText
                             End If
                         End If
@@ -233,18 +232,18 @@ Partial Public Module UserCode
 
                 Case 2
                     ' A floor name only has to be unique under its own parent building.
-                    If Not dt.Find("[fwName] = '" & Replace(e.NewText, "'", "''") & "' and [fuID] =  " & CType(e.Node.ParentNode, Foxtable.CustomTreeNodeProperty).Name, "", 0) Is Nothing Then
+                    If Not dt.Find("[fwName] = '" & Replace(e.NewText, "'", "''") & "' and [fuID] =  " & e.Node.ParentNode.Name, "", 0) Is Nothing Then
                         MessageBox.Show("已经有相同名称的楼层了", "提示", MessageBoxButtons.OK, MessageBoxIcon.Error)
                         e.Cancel = True
                     Else
                         ' The list view's first group is taken to be the floor being renamed.
                         fwlvw.Groups(0).Text = e.NewText
-                        dt.ReplaceFor("fwName", e.NewText, "[ID] = " & DirectCast(e.Node, Foxtable.CustomTreeNodeProperty).Name)
+                        dt.ReplaceFor("fwName", e.NewText, "[ID] = " & e.Node.Name)
 
                         If Forms("日常管理").Opened = True Then
                             Dim cmbloufang As Foxtable.WinForm.ComboBox = Forms("日常管理").Controls("fwLouFang")
                             Dim cmbloucend As Foxtable.WinForm.ComboBox = Forms("日常管理").Controls("fwLouCeng")
-                            If DirectCast(e.Node, Foxtable.CustomTreeNodeProperty).Text = cmbloucend.Value Then
+                            If e.Node.Text = cmbloucend.Value Then
                                 cmbloucend.Value = e.NewText
                             Else
                                 ' When another floor was shown, the floor list is rebuilt for the
