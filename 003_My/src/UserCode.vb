@@ -15,8 +15,8 @@ Sub DoubleClick(ByVal e As Foxtable.RowColEventArgs)
 End Sub
 
 Sub KeyDown(ByVal e As Foxtable.KeyEventArgs)
-    ' 13 is the Enter key; it takes the template like a double-click.
-    If e.KeyCode = 13 Then
+    ' Enter takes the template like a double-click.
+    If e.KeyCode = System.Windows.Forms.Keys.Enter Then
         Forms("短信模板").DropDownBox.CloseDropdown()
     End If
 End Sub
