@@ -17,8 +17,8 @@ Public Module UserCode
 
 
 	Public Sub DoubleClick(ByVal e As Foxtable.RowColEventArgs)
-		Dim frm1 = CType(e.Form.Controls("定位"), Foxtable.WinForm.Button)
-		frm1.PerformClick()
+		Dim btn = CType(e.Form.Controls("定位"), Foxtable.WinForm.Button)
+		btn.PerformClick()
 
 	End Sub
 
