@@ -57,10 +57,10 @@ Public Module UserCode
         Select Case e.DataCol.Name
             Case "paraValue"
                 If e.DataRow("paraName") = "房屋用途" Then
-                    Dim a As String = e.NewValue
+                    Dim text As String = e.NewValue
                     ' Trim removes dashes only at both ends and keeps inner ones, so "--shop-a-"
                     ' becomes "shop-a". A cleared cell stays empty.
-                    If a IsNot Nothing Then e.NewValue = a.Trim("-"c)
+                    If text IsNot Nothing Then e.NewValue = text.Trim("-"c)
                 End If
         End Select
     End Sub
