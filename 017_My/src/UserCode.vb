@@ -31,7 +31,7 @@ Public Sub ARPKLXShmXypCMBN3(ByVal e As Foxtable.RibbonButtonEventArgs)
 End Sub
 
 Public Sub AY6f1nZk4Tn2l6mDL(ByVal e As Foxtable.RibbonButtonEventArgs)
-    VisualStyle = 4
+    VisualStyle = VisualStyleEnum.Energy
     ' Each theme button pairs a VisualStyle value with its own colour for Panel1 on the Top form.
     ' CType throws if that control is not a Panel.
     CType(Forms("Top").Controls("Panel1"),Panel).BackColor = Color.DodgerBlue
@@ -77,8 +77,8 @@ Public Sub AntWHluNSPJy0pJx3(ByVal e As Foxtable.RibbonButtonEventArgs)
 End Sub
 
 Public Sub AJ165lnEwMpKybTL1(ByVal e As Foxtable.RibbonButtonEventArgs)
-    VisualStyle = 3
-    ' DimGray goes with style 3, DodgerBlue with style 4 and DeepSkyBlue with style 0. A new theme
+    VisualStyle = VisualStyleEnum.Origin
+    ' DimGray goes with Origin, DodgerBlue with Energy and DeepSkyBlue with Office2007Blue. A new theme
     ' button should set both values the same way.
     CType(Forms("Top").Controls("Panel1"),Panel).BackColor = Color.DimGray
     
@@ -121,14 +121,14 @@ End Sub
 Public Sub AG5Ky5hBSNXTb8pFD(ByVal e As Foxtable.RibbonSplitButtonEventArgs)
     ' Only the visual style changes here, so Panel1 keeps whatever colour the last theme button
     ' gave it.
-    VisualStyle = 5
+    VisualStyle = VisualStyleEnum.Office2010Gray
 End Sub
 
 ''' <summary>
 ''' 单击了“默认”
 ''' </summary>
 Public Sub A2Nqe2KbtK4lXuehh(ByVal e As Foxtable.RibbonButtonEventArgs)
-    VisualStyle = 0
+    VisualStyle = VisualStyleEnum.Office2007Blue
     CType(Forms("Top").Controls("Panel1"),Panel).BackColor = Color.DeepSkyBlue
 End Sub
 
