@@ -8,8 +8,8 @@ Public Module UserCode
     Sub CurrentChanged(ByVal e As Foxtable.TableEventArgs)
         If Not e.Table.Current Is Nothing Then
             Dim fangwutable As Foxtable.Table = Tables("fangwuTable")
-            Dim finddralet As Foxtable.DataRow = fangwutable.DataTable.Find("ID = " & e.Table.Current("roomID"))
-            Tables("fangwuTable").Position = Tables("fangwuTable").FindRow(finddralet)
+            Dim fwRow As Foxtable.DataRow = fangwutable.DataTable.Find("ID = " & e.Table.Current("roomID"))
+            Tables("fangwuTable").Position = Tables("fangwuTable").FindRow(fwRow)
             fangwutable = Nothing
         End If
     End Sub
@@ -45,9 +45,9 @@ Public Module UserCode
 
     Sub DoubleClick(ByVal e As Foxtable.RowColEventArgs)
         Dim fangwutable As Foxtable.Table = Tables("fangwuTable")
-        Dim finddralet As Foxtable.DataRow = fangwutable.DataTable.Find("ID = " & e.Table.Current("roomID"))
+        Dim fwRow As Foxtable.DataRow = fangwutable.DataTable.Find("ID = " & e.Table.Current("roomID"))
         ' The room is selected before the form opens, so it opens on this reading's room.
-        Tables("fangwuTable").Position = Tables("fangwuTable").FindRow(finddralet)
+        Tables("fangwuTable").Position = Tables("fangwuTable").FindRow(fwRow)
         fangwutable = Nothing
         Forms("临时抄表").Open(Int32.MaxValue, Int32.MaxValue)
     End Sub
