@@ -414,7 +414,7 @@ Partial Public Module UserCode
 
     '设置文件路径
     Function AhgGthnBLhZBX2iOa(ByVal Args() As Object)
-        Dim result As String, tp As String, aft As String
+        Dim tp As String, aft As String
         tp = Args(0)
         aft = Args(1)
         If tp = "df" Then
@@ -433,8 +433,7 @@ Partial Public Module UserCode
         If FileSys.DirectoryExists(tp) = False Then
             FileSys.CreateDirectory(tp)
         End If
-        result = tp
-        Return result
+        Return tp
     End Function
 
 End Module
