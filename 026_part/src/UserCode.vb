@@ -246,18 +246,18 @@ Partial Public Module UserCode
                 doc.Preview()
             Case "PDF预览"
                 '保存为PDF文件
-                Dim dol1 As String = OO_00oOO.ProjectPath & "单据PDF文件\"
-                If OO_00oOO.FileSys.DirectoryExists(dol1) Then
+                Dim pdfDir As String = OO_00oOO.ProjectPath & "单据PDF文件\"
+                If OO_00oOO.FileSys.DirectoryExists(pdfDir) Then
                     ' The folder is emptied on every call, so only the latest PDF is kept. The
                     ' name includes seconds to keep it unique.
-                    OO_00oOO.FileSys.DeleteDirectory(dol1, UIOption.OnlyErrorDialogs, RecycleOption.DeletePermanently)
+                    OO_00oOO.FileSys.DeleteDirectory(pdfDir, UIOption.OnlyErrorDialogs, RecycleOption.DeletePermanently)
                 End If
-                OO_00oOO.FileSys.CreateDirectory(dol1)
-                Dim fillName As String = dol1 & "费用单据-" & Format(Date.Now, "yyyy-MM-dd-HHmmss") & ".PDF"
-                doc.SavePDF(fillName)
-                If OO_00oOO.FileSys.FileExists(fillName) Then
+                OO_00oOO.FileSys.CreateDirectory(pdfDir)
+                Dim pdfFile As String = pdfDir & "费用单据-" & Format(Date.Now, "yyyy-MM-dd-HHmmss") & ".PDF"
+                doc.SavePDF(pdfFile)
+                If OO_00oOO.FileSys.FileExists(pdfFile) Then
                     Dim p As New Process()
-                    p.File = fillName
+                    p.File = pdfFile
                     p.Start()
                 End If
             Case "自动打印"
