@@ -37,8 +37,7 @@ Partial Public Module UserCode
             ' connection lacks it too. It is then loaded so that its DataCols can be checked
             ' below.
             If Not OO_00oOO.DataTables.Contains(dotTextl(0)) Then
-                Dim List1 As List(Of String) = OO_00oOO.Connections("lorvedexData").GetTableNames
-                If Not List1.Contains(dotTextl(0)) Then
+                If Not OO_00oOO.Connections("lorvedexData").GetTableNames.Contains(dotTextl(0)) Then
                     tab.Open()
                     Dim Tabl As ADOXTable = tab.NewTable(dotTextl(0))
                     tab.AddTable(Tabl, True, True)
