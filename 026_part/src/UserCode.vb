@@ -62,8 +62,8 @@ Partial Public Module UserCode
                 If colattr Like "String*" Then
                     ' For string columns the length follows the comma, so "String,50" makes a
                     ' 50-character column.
-                    Dim colllength As Integer = colattr.Split(","c)(1)
-                    addtabl.AddColumn(colName, ADOXType.String, colllength)
+                    Dim colLength As Integer = colattr.Split(","c)(1)
+                    addtabl.AddColumn(colName, ADOXType.String, colLength)
                 Else
                     ' Type names not listed here add no column and raise no error.
                     Select Case colattr
