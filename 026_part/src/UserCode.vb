@@ -37,8 +37,7 @@ Partial Public Module UserCode
             ' connection lacks it too. It is then loaded so that its DataCols can be checked
             ' below.
             If Not OO_00oOO.DataTables.Contains(dotTextl(0)) Then
-                Dim List1 As List(Of String) = OO_00oOO.Connections("lorvedexData").GetTableNames
-                If Not List1.Contains(dotTextl(0)) Then
+                If Not OO_00oOO.Connections("lorvedexData").GetTableNames.Contains(dotTextl(0)) Then
                     tab.Open()
                     Dim Tabl As ADOXTable = tab.NewTable(dotTextl(0))
                     tab.AddTable(Tabl, True, True)
@@ -63,8 +62,8 @@ Partial Public Module UserCode
                 If colattr Like "String*" Then
                     ' For string columns the length follows the comma, so "String,50" makes a
                     ' 50-character column.
-                    Dim colllength As Integer = colattr.Split(","c)(1)
-                    addtabl.AddColumn(colName, ADOXType.String, colllength)
+                    Dim colLength As Integer = colattr.Split(","c)(1)
+                    addtabl.AddColumn(colName, ADOXType.String, colLength)
                 Else
                     ' Type names not listed here add no column and raise no error.
                     Select Case colattr
@@ -246,18 +245,18 @@ Partial Public Module UserCode
                 doc.Preview()
             Case "PDF预览"
                 '保存为PDF文件
-                Dim dol1 As String = OO_00oOO.ProjectPath & "单据PDF文件\"
-                If OO_00oOO.FileSys.DirectoryExists(dol1) Then
+                Dim pdfDir As String = OO_00oOO.ProjectPath & "单据PDF文件\"
+                If OO_00oOO.FileSys.DirectoryExists(pdfDir) Then
                     ' The folder is emptied on every call, so only the latest PDF is kept. The
                     ' name includes seconds to keep it unique.
-                    OO_00oOO.FileSys.DeleteDirectory(dol1, UIOption.OnlyErrorDialogs, RecycleOption.DeletePermanently)
+                    OO_00oOO.FileSys.DeleteDirectory(pdfDir, UIOption.OnlyErrorDialogs, RecycleOption.DeletePermanently)
                 End If
-                OO_00oOO.FileSys.CreateDirectory(dol1)
-                Dim fillName As String = dol1 & "费用单据-" & Format(Date.Now, "yyyy-MM-dd-HHmmss") & ".PDF"
-                doc.SavePDF(fillName)
-                If OO_00oOO.FileSys.FileExists(fillName) Then
+                OO_00oOO.FileSys.CreateDirectory(pdfDir)
+                Dim pdfFile As String = pdfDir & "费用单据-" & Format(Date.Now, "yyyy-MM-dd-HHmmss") & ".PDF"
+                doc.SavePDF(pdfFile)
+                If OO_00oOO.FileSys.FileExists(pdfFile) Then
                     Dim p As New Process()
-                    p.File = fillName
+                    p.File = pdfFile
                     p.Start()
                 End If
             Case "自动打印"
@@ -414,7 +413,7 @@ Partial Public Module UserCode
 
     '设置文件路径
     Function AhgGthnBLhZBX2iOa(ByVal Args() As Object)
-        Dim result As String, tp As String, aft As String
+        Dim tp As String, aft As String
         tp = Args(0)
         aft = Args(1)
         If tp = "df" Then
@@ -433,8 +432,7 @@ Partial Public Module UserCode
         If FileSys.DirectoryExists(tp) = False Then
             FileSys.CreateDirectory(tp)
         End If
-        result = tp
-        Return result
+        Return tp
     End Function
 
 End Module
