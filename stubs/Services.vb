@@ -66,10 +66,4 @@ Namespace Foxtable
         End Property
     End Class
 
-    ''' <summary>A tree node's key (Name) and text; WinForm.TreeNode inherits it.</summary>
-    Public Class CustomTreeNodeProperty
-        Public Overridable Property Name As String
-        Public Overridable Property Text As String
-    End Class
-
 End Namespace

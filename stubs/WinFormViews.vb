@@ -109,7 +109,6 @@ Namespace Foxtable.WinForm
     End Class
 
     Public Class TreeNode
-        Inherits CustomTreeNodeProperty
         Friend ReadOnly Base As SWF.TreeNode
 
         Private Sub New(node As SWF.TreeNode)
@@ -123,7 +122,7 @@ Namespace Foxtable.WinForm
             Return If(TryCast(node.Tag, TreeNode), New TreeNode(node))
         End Function
 
-        Public Overrides Property Name As String
+        Public Property Name As String
             Get
                 Return Base.Name
             End Get
@@ -132,7 +131,7 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        Public Overrides Property Text As String
+        Public Property Text As String
             Get
                 Return Base.Text
             End Get
