@@ -54,9 +54,6 @@ Namespace Foxtable
 
 End Namespace
 
-Namespace Foxtable.WinForm.DockStyleBonus
-End Namespace
-
 Namespace Foxtable.WinForm
 
     Public Class Form
