@@ -171,16 +171,16 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub AMTvYVtGp8lb4rEFs(ByVal e As Foxtable.ControlEventArgs)
-        Dim Fframe_t As DataTable = DataTables("fangwuTable")
+        Dim fwTable As DataTable = DataTables("fangwuTable")
         Dim gongTanTable As Table = Tables("公摊管理")
         Dim rentedcount As Integer
         ' Every room with rentalState = 1 counts, and that number becomes the household count the
         ' shared cost is split across.
-        rentedcount = Fframe_t.Compute("count([fwName])", "rentalState = 1")
+        rentedcount = fwTable.Compute("count([fwName])", "rentalState = 1")
         Dim louRow As DataRow
-        Dim frame_cbx As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_选楼房")
+        Dim comb_lf As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_选楼房")
         Dim itemxyb As Foxtable.WinForm.ComboBox = e.Form.controls("comb_xyb")
-        louRow = frame_cbx.SelectedItem
+        louRow = comb_lf.SelectedItem
         Dim feiyongIds As String
         If louRow Is Nothing Then
             MessageBox.Show("未选择楼房信息", "提示")
@@ -294,51 +294,51 @@ Partial Public Module UserCode
     Public Sub A0mGyU1WgPUT4sWtZ(ByVal e As Foxtable.ControlEventArgs)
         ' The to-do table is rebuilt from scratch on each click. Every count covers only rooms
         ' with usingState = 1 and levelType 房间.
-        Dim FForm_t As Table = Tables(e.Form.Name & "_Tab_待办提醒")
-        Dim rOOm_r As Row
+        Dim remindTable As Table = Tables(e.Form.Name & "_Tab_待办提醒")
+        Dim remindRow As Row
         Dim dataTB As New DataTableBuilder("收支")
         With dataTB
             .AddDef("类型", GetType(String), "", "类型")
             .AddDef("提醒项目", GetType(String), "", "提醒项目")
             .AddDef("数量", GetType(Double), "", "数量")
         End With
-        With FForm_t
+        With remindTable
             .DataSource = dataTB.BuildDataSource
             .SetColVisibleWidth("提醒项目|180|数量|160")
         End With
-        Dim fFw_t As DataTable = DataTables("fangwuTable")
-        rOOm_r = FForm_t.AddNew
-        rOOm_r("类型") = ""
-        rOOm_r("提醒项目") = "待抄表房间数量 :"
-        rOOm_r("数量") = fFw_t.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and Ischaobiao = 1")
-        rOOm_r = FForm_t.AddNew
-        rOOm_r("类型") = ""
-        rOOm_r("提醒项目") = "已欠费房间数量 :"
-        rOOm_r("数量") = fFw_t.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and chargeState = 1")
-        rOOm_r = FForm_t.AddNew
-        rOOm_r("类型") = ""
-        rOOm_r("提醒项目") = "待进账房间数量 :"
-        rOOm_r("数量") = fFw_t.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and IsHouston = 1")
-        rOOm_r = FForm_t.AddNew
-        rOOm_r("类型") = ""
-        rOOm_r("提醒项目") = "合同到期房间数 :"
-        rOOm_r("数量") = fFw_t.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and contractStatus = 1")
-        rOOm_r = FForm_t.AddNew
-        rOOm_r("类型") = ""
-        rOOm_r("提醒项目") = "已预订房间数量 :"
-        rOOm_r("数量") = fFw_t.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and IsBook = 1")
-        rOOm_r = FForm_t.AddNew
-        rOOm_r("类型") = ""
-        rOOm_r("提醒项目") = "已标记房间数量 :"
-        rOOm_r("数量") = fFw_t.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and flagState = 1")
-        rOOm_r = FForm_t.AddNew
-        rOOm_r("类型") = ""
-        rOOm_r("提醒项目") = "已出租房间数量 :"
-        rOOm_r("数量") = fFw_t.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and rentalState = 1")
-        rOOm_r = FForm_t.AddNew
-        rOOm_r("类型") = ""
-        rOOm_r("提醒项目") = "所有的房间数量 :"
-        rOOm_r("数量") = fFw_t.Compute("Count(fwName)", "usingState = 1 and levelType = '房间'")
+        Dim fwTable As DataTable = DataTables("fangwuTable")
+        remindRow = remindTable.AddNew
+        remindRow("类型") = ""
+        remindRow("提醒项目") = "待抄表房间数量 :"
+        remindRow("数量") = fwTable.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and Ischaobiao = 1")
+        remindRow = remindTable.AddNew
+        remindRow("类型") = ""
+        remindRow("提醒项目") = "已欠费房间数量 :"
+        remindRow("数量") = fwTable.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and chargeState = 1")
+        remindRow = remindTable.AddNew
+        remindRow("类型") = ""
+        remindRow("提醒项目") = "待进账房间数量 :"
+        remindRow("数量") = fwTable.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and IsHouston = 1")
+        remindRow = remindTable.AddNew
+        remindRow("类型") = ""
+        remindRow("提醒项目") = "合同到期房间数 :"
+        remindRow("数量") = fwTable.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and contractStatus = 1")
+        remindRow = remindTable.AddNew
+        remindRow("类型") = ""
+        remindRow("提醒项目") = "已预订房间数量 :"
+        remindRow("数量") = fwTable.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and IsBook = 1")
+        remindRow = remindTable.AddNew
+        remindRow("类型") = ""
+        remindRow("提醒项目") = "已标记房间数量 :"
+        remindRow("数量") = fwTable.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and flagState = 1")
+        remindRow = remindTable.AddNew
+        remindRow("类型") = ""
+        remindRow("提醒项目") = "已出租房间数量 :"
+        remindRow("数量") = fwTable.Compute("Count(fwName)", "usingState = 1 and levelType = '房间' and rentalState = 1")
+        remindRow = remindTable.AddNew
+        remindRow("类型") = ""
+        remindRow("提醒项目") = "所有的房间数量 :"
+        remindRow("数量") = fwTable.Compute("Count(fwName)", "usingState = 1 and levelType = '房间'")
         e.Form.Controls("标题").Text = Format(Date.Today, "yyyy 年 MM 月 dd 日 待办提醒")
     End Sub
 
