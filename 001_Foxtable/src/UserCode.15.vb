@@ -164,7 +164,7 @@ Partial Public Module UserCode
         Dim myTable_fangwu As Foxtable.Table = Foxtable.Tables("fangwuTable")
         Dim myTable_receiptList As Foxtable.Table = Foxtable.Tables("ChargeDetails")
 
-        Dim myTable_808 As Foxtable.Table = Foxtable.Tables("财务中心_Table_本月情况")
+        Dim monthTable As Foxtable.Table = Foxtable.Tables("财务中心_Table_本月情况")
 
         '获取控件
         Dim myComb_bylf As Foxtable.WinForm.ComboBox = e.Form.Controls("Comb_bylf")
@@ -200,10 +200,10 @@ Partial Public Module UserCode
 
 
 
-            myTable_808.StopRedraw()
+            monthTable.StopRedraw()
             ' Removes all summary rows before rebuilding. StopRedraw here is paired with
             ' ResumeRedraw after the loop.
-            myTable_808.DataTable.DeleteFor("")
+            monthTable.DataTable.DeleteFor("")
 
 
             '根据楼栋遍历房间
@@ -213,8 +213,8 @@ Partial Public Module UserCode
                 '找到房间对应的收费记录
                 rows_receiptOnDateItem = myTable_receiptList.DataTable.Select("roomID = " & row_fangjian("ID") & " And Houston = 1 and State = '正常' And addDate >= #" & yearMonth & "# and addDate <= #" & LastYearMonth & "#")
 
-                Dim row_808 As Foxtable.Row
-                row_808 = myTable_808.AddNew()
+                Dim monthRow As Foxtable.Row
+                monthRow = monthTable.AddNew()
 
 
                 Dim row_fangwu As Foxtable.DataRow
@@ -225,9 +225,9 @@ Partial Public Module UserCode
                 ' subtotal grouping key.
                 row_fangwu = myTable_fangwu.DataTable.Find("ID = " & row_fangjian("fuID"))
                 If row_fangwu IsNot Nothing Then
-                    row_808.Item("所在楼层") = row_fangwu("fwName")
+                    monthRow.Item("所在楼层") = row_fangwu("fwName")
                 End If
-                row_808.Item("房间名称") = row_fangjian("fwName")
+                monthRow.Item("房间名称") = row_fangjian("fwName")
 
                 row_kehu = DataTables("RentManagement").Find("roomID = " & row_fangjian("ID"))
                 ' A room with no rental record keeps its row with only floor and room name, and
@@ -238,7 +238,7 @@ Partial Public Module UserCode
 
                 row_kehu = DataTables("customerInfo").Find("ID = " & row_kehu("customerID"))
                 If row_kehu IsNot Nothing Then
-                    row_808.Item("当前住户") = row_kehu("customerName")
+                    monthRow.Item("当前住户") = row_kehu("customerName")
                 End If
 
                 totalHjNian = 0
@@ -247,7 +247,7 @@ Partial Public Module UserCode
                 '比对每一列所对应的收费记录的总数
                 '找到收费类型
 
-                For Each myColNian As Foxtable.Col In myTable_808.Cols
+                For Each myColNian As Foxtable.Col In monthTable.Cols
 
 
                     '列所对应的收费类型
@@ -257,9 +257,9 @@ Partial Public Module UserCode
 
                     '遍历每一行
                     For Each row_receiptOnDateItem As Foxtable.DataRow In rows_receiptOnDateItem
-                        '相等赋值 row_808< row_receiptDate
+                        '相等赋值 monthRow< row_receiptDate
                         If row_receiptOnDateItem("opType") = "收费" And row_receiptOnDateItem("freeName") = myColNian.Name Then
-                            row_808.Item(myColNian.Name) = row_808.Item(myColNian.Name) + row_receiptOnDateItem("xiaoji")
+                            monthRow.Item(myColNian.Name) = monthRow.Item(myColNian.Name) + row_receiptOnDateItem("xiaoji")
                             totalHjNian = totalHjNian + row_receiptOnDateItem("xiaoji")
                             ' Columns that received an amount are collected here, and the list
                             ' becomes the column set summed by the subtotal groups.
@@ -269,7 +269,7 @@ Partial Public Module UserCode
                         '是否含"."（水表情况)
                         If myColNian.Name.Contains(".") Then
                             If row_receiptOnDateItem("opType") = "退费" And row_receiptOnDateItem("freeName") = myColNian.Name.Trim("."c) Then
-                                row_808.Item(myColNian.Name) = row_808.Item(myColNian.Name) + row_receiptOnDateItem("xiaoji")
+                                monthRow.Item(myColNian.Name) = monthRow.Item(myColNian.Name) + row_receiptOnDateItem("xiaoji")
                                 totalHjNian = totalHjNian + row_receiptOnDateItem("xiaoji")
                                 lieName = lieName + myColNian.Name + ","
                             End If
@@ -277,18 +277,18 @@ Partial Public Module UserCode
 
                     Next
 
-                    If row_808.Item(myColNian.Name) = 0 Then
-                        row_808.Item(myColNian.Name) = 0
+                    If monthRow.Item(myColNian.Name) = 0 Then
+                        monthRow.Item(myColNian.Name) = 0
                     End If
 
 
                 Next
 
-                row_808.Item("合计") = totalHjNian
+                monthRow.Item("合计") = totalHjNian
             Next
 
             lieName = lieName + "合计"
-            myTable_808.ResumeRedraw()
+            monthTable.ResumeRedraw()
 
             Dim myCheck_Month As Foxtable.WinForm.CheckBox
             myCheck_Month = e.Form.Controls("Check_本月筛选")
