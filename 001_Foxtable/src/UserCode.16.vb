@@ -9,34 +9,34 @@ Partial Public Module UserCode
         e.Form.Text = Format(DateTime.Today(), "yyyy 年 MM 月 dd日") & "  收费统计"
         Dim topicBar1 As TopicBar = e.Form.Controls("TopicBar1")
         Dim dt As DateTime = DateTime.Today
-        Dim strSum As Double
-        Dim strSum1 As Double
-        Dim strSum2 As Double
-        Dim strSum3 As Double
+        Dim postedIncome As Double
+        Dim unpostedIncome As Double
+        Dim postedRefund As Double
+        Dim unpostedRefund As Double
 
         '今日收费统计 已进账收入
-        strSum = DataTables("Waterfee").Compute("sum(paid)", "payDate = #" & dt & "# and opType = '收费' and Houston = 1")
+        postedIncome = DataTables("Waterfee").Compute("sum(paid)", "payDate = #" & dt & "# and opType = '收费' and Houston = 1")
         ' Plain equality on the date, so only rows whose payDate is exactly today at midnight are
         ' counted, as written by Date.Today elsewhere.
-        topicBar1.Pages("今日收费统计").Links("已进账收入总计").Text = "已进账收入总计 : " & strSum & " 元"
+        topicBar1.Pages("今日收费统计").Links("已进账收入总计").Text = "已进账收入总计 : " & postedIncome & " 元"
 
         '今日 未进账收入
-        strSum1 = DataTables("Waterfee").Compute("sum(paid)", "payDate = #" & dt & "# and opType = '收费' and Houston = 0")
-        topicBar1.Pages("今日收费统计").Links("未进账收入总计").Text = "未进账收入总计 : " & strSum1 & " 元"
+        unpostedIncome = DataTables("Waterfee").Compute("sum(paid)", "payDate = #" & dt & "# and opType = '收费' and Houston = 0")
+        topicBar1.Pages("今日收费统计").Links("未进账收入总计").Text = "未进账收入总计 : " & unpostedIncome & " 元"
 
         '今日 已进账支出
-        strSum2 = DataTables("Waterfee").Compute("sum(paid)", "payDate = #" & dt & "# and opType = '退费' and Houston = 1")
-        topicBar1.Pages("今日收费统计").Links("已进账支出总计").Text = "已进账支出总计 : " & strSum2 & " 元"
+        postedRefund = DataTables("Waterfee").Compute("sum(paid)", "payDate = #" & dt & "# and opType = '退费' and Houston = 1")
+        topicBar1.Pages("今日收费统计").Links("已进账支出总计").Text = "已进账支出总计 : " & postedRefund & " 元"
 
         '今日 未进账支出
-        strSum3 = DataTables("Waterfee").Compute("sum(paid)", "payDate = #" & dt & "# and opType = '退费' and Houston = 0")
-        topicBar1.Pages("今日收费统计").Links("未进账支出总计").Text = "未进账支出总计 : " & strSum3 & " 元"
+        unpostedRefund = DataTables("Waterfee").Compute("sum(paid)", "payDate = #" & dt & "# and opType = '退费' and Houston = 0")
+        topicBar1.Pages("今日收费统计").Links("未进账支出总计").Text = "未进账支出总计 : " & unpostedRefund & " 元"
 
         '今日 未进账利润
-        topicBar1.Pages("今日收费统计").Links("未进账利润").Text = "未进账利润总计 : " & (strSum1 + strSum3) & " 元"
+        topicBar1.Pages("今日收费统计").Links("未进账利润").Text = "未进账利润总计 : " & (unpostedIncome + unpostedRefund) & " 元"
 
         '今日 已进账利润
-        topicBar1.Pages("今日收费统计").Links("已进账利润").Text = "已进账利润总计 : " & (strSum + strSum2) & " 元"
+        topicBar1.Pages("今日收费统计").Links("已进账利润").Text = "已进账利润总计 : " & (postedIncome + postedRefund) & " 元"
 
 
         '本月收费统计
@@ -47,26 +47,26 @@ Partial Public Module UserCode
         dat2 = New DateTime(dt.Year, dt.Month, DateTime.DaysInMonth(dt.Year, dt.Month))
 
         '本月收费统计 已进账收入
-        strSum = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '收费' and Houston = 1")
-        topicBar1.Pages("本月收费统计").Links("已进账收入总计").Text = "已进账收入总计 : " & strSum & " 元"
+        postedIncome = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '收费' and Houston = 1")
+        topicBar1.Pages("本月收费统计").Links("已进账收入总计").Text = "已进账收入总计 : " & postedIncome & " 元"
 
         '本月 未进账收入
-        strSum1 = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '收费' and Houston = 0")
-        topicBar1.Pages("本月收费统计").Links("未进账收入总计").Text = "未进账收入总计 : " & strSum1 & " 元"
+        unpostedIncome = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '收费' and Houston = 0")
+        topicBar1.Pages("本月收费统计").Links("未进账收入总计").Text = "未进账收入总计 : " & unpostedIncome & " 元"
 
         '本月 已进账支出
-        strSum2 = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '退费' and Houston = 1")
-        topicBar1.Pages("本月收费统计").Links("已进账支出总计").Text = "已进账支出总计 : " & strSum2 & " 元"
+        postedRefund = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '退费' and Houston = 1")
+        topicBar1.Pages("本月收费统计").Links("已进账支出总计").Text = "已进账支出总计 : " & postedRefund & " 元"
 
         '本月 未进账支出
-        strSum3 = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '退费' and Houston = 0")
-        topicBar1.Pages("本月收费统计").Links("未进账支出总计").Text = "未进账支出总计 : " & strSum3 & " 元"
+        unpostedRefund = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '退费' and Houston = 0")
+        topicBar1.Pages("本月收费统计").Links("未进账支出总计").Text = "未进账支出总计 : " & unpostedRefund & " 元"
 
         '本月 未进账利润
-        topicBar1.Pages("本月收费统计").Links("未进账利润").Text = "未进账利润总计 : " & (strSum1 + strSum3) & " 元"
+        topicBar1.Pages("本月收费统计").Links("未进账利润").Text = "未进账利润总计 : " & (unpostedIncome + unpostedRefund) & " 元"
 
         '本月 已进账利润
-        topicBar1.Pages("本月收费统计").Links("已进账利润").Text = "已进账利润总计 : " & (strSum + strSum2) & " 元"
+        topicBar1.Pages("本月收费统计").Links("已进账利润").Text = "已进账利润总计 : " & (postedIncome + postedRefund) & " 元"
 
 
         '本年第一天至本月最后一天
@@ -74,26 +74,26 @@ Partial Public Module UserCode
         dat2 = New DateTime(dt.Year, dt.Month, DateTime.DaysInMonth(dt.Year, dt.Month))
 
         '本年收费统计 已进账收入
-        strSum = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '收费' and Houston = 1")
-        topicBar1.Pages("本年收费统计").Links("已进账收入总计").Text = "已进账收入总计 : " & strSum & " 元"
+        postedIncome = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '收费' and Houston = 1")
+        topicBar1.Pages("本年收费统计").Links("已进账收入总计").Text = "已进账收入总计 : " & postedIncome & " 元"
 
         '本年 未进账收入
-        strSum1 = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '收费' and Houston = 0")
-        topicBar1.Pages("本年收费统计").Links("未进账收入总计").Text = "未进账收入总计 : " & strSum1 & " 元"
+        unpostedIncome = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '收费' and Houston = 0")
+        topicBar1.Pages("本年收费统计").Links("未进账收入总计").Text = "未进账收入总计 : " & unpostedIncome & " 元"
 
         '本年收费统计 已进账支出
-        strSum2 = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '退费' and Houston = 1")
-        topicBar1.Pages("本年收费统计").Links("已进账支出总计").Text = "已进账支出总计 : " & strSum2 & " 元"
+        postedRefund = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '退费' and Houston = 1")
+        topicBar1.Pages("本年收费统计").Links("已进账支出总计").Text = "已进账支出总计 : " & postedRefund & " 元"
 
         '本年 未进账支出
-        strSum3 = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '退费' and Houston = 0")
-        topicBar1.Pages("本年收费统计").Links("未进账支出总计").Text = "未进账支出总计 : " & strSum3 & " 元"
+        unpostedRefund = DataTables("Waterfee").Compute("sum(paid)", "payDate >= #" & dat & "# and  payDate <= #" & dat2 & "# and opType = '退费' and Houston = 0")
+        topicBar1.Pages("本年收费统计").Links("未进账支出总计").Text = "未进账支出总计 : " & unpostedRefund & " 元"
 
         '本年 未进账利润
-        topicBar1.Pages("本年收费统计").Links("未进账利润").Text = "未进账利润总计 : " & (strSum1 + strSum3) & " 元"
+        topicBar1.Pages("本年收费统计").Links("未进账利润").Text = "未进账利润总计 : " & (unpostedIncome + unpostedRefund) & " 元"
 
         '本年 已进账利润
-        topicBar1.Pages("本年收费统计").Links("已进账利润").Text = "已进账利润总计 : " & (strSum + strSum2) & " 元"
+        topicBar1.Pages("本年收费统计").Links("已进账利润").Text = "已进账利润总计 : " & (postedIncome + postedRefund) & " 元"
 
     End Sub
 
