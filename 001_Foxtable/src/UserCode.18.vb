@@ -188,13 +188,13 @@ Fist:
         Dim shishis As DateTime = e.Form.Controls("时段开始").Value
         Dim shishie As DateTime = e.Form.Controls("时段结束").Value
         Dim ChargeCur As DataRow
-        Dim jingdu As Double
+        Dim rowSum As Double
         Dim DeCharges As New List(Of DataRow)
         Dim louCurrent As DataRow = LvouFang.SelectedItem
         Dim QCRows As New List(Of DataRow)
 
-        Dim Sub_Test As SubtotalGroup
-        Dim FuJu As String
+        Dim grp As SubtotalGroup
+        Dim totalCols As String
 
         Dim Row As Row
         Dim Table1 As Table
@@ -235,7 +235,7 @@ Fist:
                     End If
                 End If
 
-                jingdu = 0
+                rowSum = 0
                 For Each col As Col In 时段房间.Cols
                     If col.IsNumeric = False Then
                         Continue For
@@ -244,14 +244,14 @@ Fist:
                     For Each DeCharge In DeCharges
                         If DeCharge.Item("opType") = "收费" And DeCharge.Item("freeName") = col.Name Then
                             Row.Item(col.Name) = Row.Item(col.Name) + DeCharge.Item("xiaoji")
-                            jingdu += DeCharge.Item("xiaoji")
-                            FuJu = FuJu & col.Name & ","
+                            rowSum += DeCharge.Item("xiaoji")
+                            totalCols = totalCols & col.Name & ","
                         End If
                         If col.Name.Contains(".") Then
                             If DeCharge.Item("opType") = "退费" And DeCharge.Item("freeName") = col.Name.Trim(".") Then
                                 Row.Item(col.Name) = Row.Item(col.Name) + DeCharge.Item("xiaoji")
-                                jingdu += DeCharge.Item("xiaoji")
-                                FuJu = FuJu & col.Name & ","
+                                rowSum += DeCharge.Item("xiaoji")
+                                totalCols = totalCols & col.Name & ","
                             End If
                         End If
                     Next
@@ -262,10 +262,10 @@ Fist:
 
                 Next
 
-                Row.Item("合计") = jingdu
+                Row.Item("合计") = rowSum
 
             Next
-            FuJu = FuJu & "合计"
+            totalCols = totalCols & "合计"
             时段房间.ResumeRedraw()
 
             Tables("财务中心_Table_时段").Filter = IIf(e.Form.Controls("Check_时段筛选").Checked, "合计 <> 0", "")
@@ -277,26 +277,26 @@ Fist:
             Table1.GroupAboveData = e.Form.Controls("IsAbove_时段").Checked
             Table1.TreeVisible = True
             Table1.SpillNode = True
-            Sub_Test = New SubtotalGroup
-            Sub_Test.Aggregate = AggregateEnum.Sum
-            Sub_Test.GroupOn = "所在楼层"
-            Sub_Test.TotalOn = FuJu
-            Sub_Test.Caption = "{0} 小计"
-            Table1.SubtotalGroups.Add(Sub_Test)
+            grp = New SubtotalGroup
+            grp.Aggregate = AggregateEnum.Sum
+            grp.GroupOn = "所在楼层"
+            grp.TotalOn = totalCols
+            grp.Caption = "{0} 小计"
+            Table1.SubtotalGroups.Add(grp)
 
-            Sub_Test = New SubtotalGroup
-            Sub_Test.Aggregate = AggregateEnum.Sum
-            Sub_Test.GroupOn = "楼房名称"
-            Sub_Test.TotalOn = FuJu
-            Sub_Test.Caption = "{0} 小计"
-            Table1.SubtotalGroups.Add(Sub_Test)
+            grp = New SubtotalGroup
+            grp.Aggregate = AggregateEnum.Sum
+            grp.GroupOn = "楼房名称"
+            grp.TotalOn = totalCols
+            grp.Caption = "{0} 小计"
+            Table1.SubtotalGroups.Add(grp)
 
-            Sub_Test = New SubtotalGroup
-            Sub_Test.Aggregate = AggregateEnum.Sum
-            Sub_Test.GroupOn = "*"
-            Sub_Test.TotalOn = FuJu
-            Sub_Test.Caption = "总计"
-            Table1.SubtotalGroups.Add(Sub_Test)
+            grp = New SubtotalGroup
+            grp.Aggregate = AggregateEnum.Sum
+            grp.GroupOn = "*"
+            grp.TotalOn = totalCols
+            grp.Caption = "总计"
+            Table1.SubtotalGroups.Add(grp)
 
             Table1.Subtotal(False)
 
