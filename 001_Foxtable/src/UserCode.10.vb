@@ -187,8 +187,8 @@ Partial Public Module UserCode
                         MessageBox.Show("楼房下有楼层,不允许删除楼房,请先删除楼层!","提示")
                         Return 
                     End If
-                    dt.DataTable.REplaceFor ("usingState",False,"ID = " & tree.SelectedNode.Name  )
-                    dt.DataTable .REplaceFor("usingState",FAlse,"louID = " & tree.SelectedNode.Name  )
+                    dt.DataTable.ReplaceFor ("usingState",False,"ID = " & tree.SelectedNode.Name  )
+                    dt.DataTable .ReplaceFor("usingState",False,"louID = " & tree.SelectedNode.Name  )
                     dt.DataTable .Save   
                     tree.SelectedNode.Delete    
                     MessageBox.Show("删除成功!","提示")
@@ -209,8 +209,8 @@ Partial Public Module UserCode
                         MessageBox.Show("楼层下有房间,不允许删除楼层,请先删除房间!","提示")
                         Return 
                     End IF
-                    dt.DataTable.REplaceFor ("usingState",False,"ID = " & tree.SelectedNode.Name  )
-                    dt.DataTable.REplaceFor ("usingState",False,"fuID = " & tree.SelectedNode.Name  )
+                    dt.DataTable.ReplaceFor ("usingState",False,"ID = " & tree.SelectedNode.Name  )
+                    dt.DataTable.ReplaceFor ("usingState",False,"fuID = " & tree.SelectedNode.Name  )
                     dt.DataTable .Save   
                     tree.SelectedNode.Delete    
                     MessageBox.Show("删除成功!","提示")
@@ -361,7 +361,7 @@ Partial Public Module UserCode
     ' 确认 is clicked first. Houston is then set False on rows whose Serial equals the global
     ' Serial.
     btn.PerformClick
-    OO.DataTables("Waterfee").REplaceFor ("Houston",FAlse,"Serial = '" & OO.Vars("Serial") & "'")
+    OO.DataTables("Waterfee").ReplaceFor ("Houston",False,"Serial = '" & OO.Vars("Serial") & "'")
     End Sub
 
     Public Sub ASLjiSQg6JiTXcQiR(ByVal e As Foxtable.ControlEventArgs)    '自定义查询，回车键事件
