@@ -31,32 +31,32 @@ Partial Public Module UserCode
         For i As Integer = 0 To txt.Length - 1
             ' Each record has the form Table/Col(Type)|Col(String,len)|..., with the table name
             ' before the slash and the columns after it.
-            Dim dotTextl() As String = txt(i).Split("/"c)
+            Dim tableParts() As String = txt(i).Split("/"c)
             Dim tab As ADOXBuilder = New ADOXBuilder("lorvedexData")
             ' A table missing from the loaded tables is created in the database only if the
             ' connection lacks it too. It is then loaded so that its DataCols can be checked
             ' below.
-            If Not OO_00oOO.DataTables.Contains(dotTextl(0)) Then
-                If Not OO_00oOO.Connections("lorvedexData").GetTableNames.Contains(dotTextl(0)) Then
+            If Not OO_00oOO.DataTables.Contains(tableParts(0)) Then
+                If Not OO_00oOO.Connections("lorvedexData").GetTableNames.Contains(tableParts(0)) Then
                     tab.Open()
-                    Dim Tabl As ADOXTable = tab.NewTable(dotTextl(0))
+                    Dim Tabl As ADOXTable = tab.NewTable(tableParts(0))
                     tab.AddTable(Tabl, True, True)
                     tab.Close()
                 End If
                 MessageBox.Show(1)
-                OO_00oOO.DataTables.Load(dotTextl(0))
+                OO_00oOO.DataTables.Load(tableParts(0))
             End If
             MessageBox.Show(2)
             tab = New ADOXBuilder("lorvedexData")
             tab.Open()
-            Dim arrCOl() As String = dotTextl(1).Split("|"c)
-            Dim addtabl As ADOXTable = tab.Tables(dotTextl(0))
-            For j As Integer = 0 To arrCOl.Length - 1
-                Dim colName As String = arrCOl(j).Split("("c)(0)
-                Dim colattr As String = arrCOl(j).Split("("c)(1).Split(")"c)(0)
+            Dim arrCol() As String = tableParts(1).Split("|"c)
+            Dim addtabl As ADOXTable = tab.Tables(tableParts(0))
+            For j As Integer = 0 To arrCol.Length - 1
+                Dim colName As String = arrCol(j).Split("("c)(0)
+                Dim colattr As String = arrCol(j).Split("("c)(1).Split(")"c)(0)
                 ' Columns that already exist are skipped, so running the same file again adds no
                 ' duplicates.
-                If OO_00oOO.DataTables(dotTextl(0)).DataCols.Contains(arrCOl(j).Split("("c)(0)) Then
+                If OO_00oOO.DataTables(tableParts(0)).DataCols.Contains(arrCol(j).Split("("c)(0)) Then
                     Continue For
                 End If
                 If colattr Like "String*" Then
@@ -91,9 +91,9 @@ Partial Public Module UserCode
             Next
             addtabl = Nothing
             tab.Close()
-            MessageBox.Show(dotTextl(0))
+            MessageBox.Show(tableParts(0))
             ' The rows are read again after the columns are added.
-            OO_00oOO.DataTables(dotTextl(0)).Fill("Select  * From {" & dotTextl(0) & "}", "", False)
+            OO_00oOO.DataTables(tableParts(0)).Fill("Select  * From {" & tableParts(0) & "}", "", False)
         Next
         ' The file is deleted only after every record succeeds, so an exception leaves it to be
         ' run again.
