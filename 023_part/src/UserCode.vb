@@ -8,7 +8,7 @@ Public Module UserCode
     Sub DrawCell(ByVal e As Foxtable.DrawCellEventArgs)
         Select Case e.Table.Name
             Case e.Form.Name + "_chaobiaoTable"
-                Dim combox1 As Foxtable.WinForm.ComboBox = e.Form.Controls("抄表状态")
+                Dim stateCombo As Foxtable.WinForm.ComboBox = e.Form.Controls("抄表状态")
                 Select Case e.Col.Name
                     '读数格
                     Case "dushu"
@@ -19,7 +19,7 @@ Public Module UserCode
                             e.Graphics.FillRectangle(Brushes.Azure, e.X, e.Y, e.Width - 2, e.Height - 2)
                         End If
                         '如果已经抄表，则绘制小麦色
-                        If combox1.Value = "本月已抄表" Then
+                        If stateCombo.Value = "本月已抄表" Then
                             e.Graphics.FillRectangle(Brushes.Wheat, e.X, e.Y, e.Width - 2, e.Height - 2)
                         End If
                     Case "roomName", "ybName", "preDushu", "yongliang"
@@ -29,7 +29,7 @@ Public Module UserCode
                     Case "riqi"
                         ' Only the first row's date shows as editable, because the other rows take
                         ' their date from it.
-                        If e.Row.Index = 0 And combox1.Value = "本月未抄表" Then
+                        If e.Row.Index = 0 And stateCombo.Value = "本月未抄表" Then
                             e.Graphics.FillRectangle(Brushes.LimeGreen, e.X, e.Y, e.Width - 2, e.Height - 2)
                         Else
                             e.Graphics.FillRectangle(Brushes.Wheat, e.X, e.Y, e.Width - 2, e.Height - 2)
@@ -42,8 +42,8 @@ Public Module UserCode
     Sub Click(ByVal e As Foxtable.RowColEventArgs)
         Select Case e.Col.Name
             Case "dushu"
-                Dim Combobox2 As Foxtable.WinForm.ComboBox = e.Form.Controls("抄表状态")
-                If Combobox2.SelectedValue = "本月未抄表" Then
+                Dim stateCombo As Foxtable.WinForm.ComboBox = e.Form.Controls("抄表状态")
+                If stateCombo.SelectedValue = "本月未抄表" Then
                     e.Table.StartEditing()
                 End If
         End Select
@@ -58,13 +58,13 @@ Public Module UserCode
     Sub PrepareEdit(ByVal e As Foxtable.RowColEventArgs)
         Select Case e.Table.Name
             Case e.Form.Name + "_chaobiaoTable"
-                Dim Combobox1 As Foxtable.WinForm.ComboBox = e.Form.Controls("抄表状态")
+                Dim stateCombo As Foxtable.WinForm.ComboBox = e.Form.Controls("抄表状态")
                 Select Case e.Col.Name
                     ' These columns are shown only and are never edited.
                     Case "roomName", "ybName", "preDushu", "yongliang"
                         e.Cancel = True
                     Case "dushu", "riqi"
-                        If Combobox1.Value = "本月已抄表" Then
+                        If stateCombo.Value = "本月已抄表" Then
                             e.Cancel = True
                         End If
                 End Select
