@@ -61,9 +61,10 @@ Partial Public Module UserCode
 
         Else
             Dim ts As Foxtable.DataRow = OO_00oOO.DataTables("fangwuTable").Find("fwName = '" & Replace(cob.Value & "", "'", "''") & "'")
+            Dim louFilter As String = If(ts Is Nothing, "", "louID = " & ts("ID"))
             ' Sorting by payDate returns the building's earliest payment (every building's for
             ' 全部楼房). The DESC sort below returns the latest.
-            dr = myTable.Find(If(ts Is Nothing, "", "louID = " & ts("ID")), "payDate")
+            dr = myTable.Find(louFilter, "payDate")
 
             If dr IsNot Nothing Then
                 Dim t As Date = dr("payDate")
@@ -72,7 +73,7 @@ Partial Public Module UserCode
                 MinYear = 0
             End If
 
-            dr = myTable.Find(If(ts Is Nothing, "", "louID = " & ts("ID")), "payDate DESC")
+            dr = myTable.Find(louFilter, "payDate DESC")
 
             If dr IsNot Nothing Then
                 Dim t As Date = dr("payDate")

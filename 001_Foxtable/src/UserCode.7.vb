@@ -260,11 +260,6 @@ Sub 创建订单表Click(ByVal e As Foxtable.ControlEventArgs)
     If cc = False Then
         table = builder.NewTable("订单")
         builder.AddTable(table, True, True)
-    Else
-        table = builder.Tables("订单")
-    End If
-
-    If cc = False Then
         With table
             .AddColumn("日期", ADOXType.DateTime, 16) 'DateTime类型，长度字段可以省略
 
@@ -276,6 +271,8 @@ Sub 创建订单表Click(ByVal e As Foxtable.ControlEventArgs)
             .AddColumn("数量", ADOXType.Long, 16) '长度字段对数字等列可以省略
             .AddColumn("备注", ADOXType.Memo, 16) '长度字段对备注等列可以省略
         End With
+    Else
+        table = builder.Tables("订单")
     End If
     builder.Close()
 End Sub
